@@ -1,0 +1,75 @@
+using System;
+using System.Web;
+using System.Web.SessionState;
+
+namespace Chapter17
+{
+	/// <summary>
+	/// Global에 대한 요약 설명입니다.
+	/// </summary>
+	public class Global : System.Web.HttpApplication
+	{
+		/// <summary>
+		/// The constructor runs InitializeComponent, which the designer maintains and leaves empty.
+		/// </summary>
+		public Global()
+		{
+			InitializeComponent();
+		}	
+		
+		/// <summary>
+		/// ASP.NET binds these handlers by name. All of them are empty, so no application or
+		/// session event does any work.
+		/// </summary>
+		protected void Application_Start(Object sender, EventArgs e)
+		{
+
+		}
+ 
+		protected void Session_Start(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Application_BeginRequest(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Application_EndRequest(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Application_AuthenticateRequest(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Application_Error(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Session_End(Object sender, EventArgs e)
+		{
+
+		}
+
+		protected void Application_End(Object sender, EventArgs e)
+		{
+
+		}
+			
+		#region Web Form 디자이너에서 생성한 코드 
+		/// <summary>
+		///		디자이너 지원에 필요한 메서드입니다. 
+		///		이 메서드의 내용을 코드 편집기로 수정하지 마십시오.
+		/// </summary>
+		private void InitializeComponent()
+		{    
+
+		}
+		#endregion
+	}
+}

@@ -1,0 +1,49 @@
+namespace WebServices
+{
+	/// <summary>
+	/// Service1에 대한 요약 설명입니다.
+	/// </summary>
+	public class Service1 : System.Web.Services.WebService
+	{
+		private System.ComponentModel.IContainer components = null;
+
+		public Service1()
+		{
+			//디자인된 구성 요소를 사용하는 데 필요합니다.
+			InitializeComponent();
+		}
+
+		#region 구성 요소 디자이너에서 생성한 코드 
+		
+		/// <summary>
+		/// 디자이너 지원에 필요한 메서드입니다. 이 메서드의 내용을 
+		/// 코드 편집기로 수정하지 마십시오.
+		/// </summary>
+		private void InitializeComponent()
+		{
+		}
+		#endregion
+
+		/// <summary>
+		/// 사용 중인 모든 리소스를 정리합니다.
+		/// </summary>
+		protected override void Dispose( bool disposing )
+		{
+			if(disposing && components != null)
+			{
+				components.Dispose();
+			}
+			base.Dispose(disposing);		
+		}
+		/// <summary>
+		/// The Description text, including its leading space, appears on the service help page and
+		/// in the service description.
+		/// </summary>
+		[System.Web.Services.WebMethodAttribute(Description=" GetData 메소드의 설명입니다.")]
+		public string GetData() {
+			// The method always returns this fixed string.
+			string	retVal = " GetData의 반환 값";
+			return (retVal);
+		}
+	}
+}
