@@ -106,7 +106,7 @@ case "${1:-}" in
     exit $status ;;
   [0-9][0-9][0-9]_*)
     part=${1%/}; shift
-    dotnet build "$(ls "$ROOT/$part"/src/*.*proj | head -n 1)" -v q -nologo > "$RUN/build-$part.log" 2>&1 \
+    flock "$RUN/build.lock" dotnet build "$(ls "$ROOT/$part"/src/*.*proj | head -n 1)" -v q -nologo > "$RUN/build-$part.log" 2>&1 \
       || { tail -n 30 "$RUN/build-$part.log"; exit 1; }
     exe=$(ls "$ROOT/$part"/src/bin/Debug/*.exe 2>/dev/null | head -n 1)
     [ -n "$exe" ] || { echo "start.sh: $part is no program; see README" >&2; exit 1; }
@@ -119,7 +119,7 @@ case "${1:-}" in
   *) echo "usage: ./start.sh [stop|test|NNN_Part]" >&2; exit 2 ;;
 esac
 
-dotnet build "$ROOT/Enterprise.sln" -v q -nologo > "$RUN/build.log" 2>&1 || { tail -n 30 "$RUN/build.log"; exit 1; }
+flock "$RUN/build.lock" dotnet build "$ROOT/Enterprise.sln" -v q -nologo > "$RUN/build.log" 2>&1 || { tail -n 30 "$RUN/build.log"; exit 1; }
 start_mariadb
 start_stubs
 WEB_PARTS=""
