@@ -9,6 +9,10 @@ ROOT=$(cd "$(dirname "$0")" && pwd)
 RUN=$ROOT/.run
 mkdir -p "$RUN"
 export MONO_IOMAP=all
+# Integrated Security=SSPI logins (013, 027, 029): Mono's client speaks NTLM through gss-ntlmssp with any
+# credentials from this file, and the SQL Server stand-in lets them in.
+export NTLM_USER_FILE=$RUN/ntlm-user
+[ -f "$NTLM_USER_FILE" ] || echo "WORKGROUP:sa:sa" > "$NTLM_USER_FILE"
 
 up() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 
@@ -49,6 +53,13 @@ start_stubs() {
     dotnet "$dll" > "$RUN/sqlserver.log" 2>&1 & echo $! > "$RUN/sqlserver.pid"
     wait_port 1433 "the SQL Server stand-in"
   fi
+  # The SMTP stand-in runs in .run/web like the web host: its mail root is .run/web/C:/Inetpub/mailroot.
+  local smtp=$ROOT/stubs/Smtp/bin/Debug/Smtp.exe
+  if [ -f "$smtp" ] && ! up 25; then
+    mkdir -p "$RUN/web/C:"
+    (cd "$RUN/web" && exec mono "$smtp" "$ROOT/stubs/Smtp/sinks.txt") > "$RUN/smtp.log" 2>&1 & echo $! > "$RUN/smtp.pid"
+    wait_port 25 "the SMTP stand-in"
+  fi
 }
 
 # Every web part in the build (a src/ folder with web.config and a built bin/) is one application of
@@ -72,7 +83,7 @@ start_web() {
       --logfile="$RUN/fastcgi-pelvora.log" --loglevels=Standard > "$RUN/fastcgi-pelvora.out" 2>&1) &
     echo $! > "$RUN/fastcgi-pelvora.pid"
   fi
-  local fcgi='include /etc/nginx/fastcgi.conf; fastcgi_param PATH_INFO "";'
+  local fcgi='include /etc/nginx/fastcgi.conf; fastcgi_param PATH_INFO ""; fastcgi_index Default.aspx;'
   cat > "$RUN/nginx/nginx.conf" <<EOF
 $([ "$(id -u)" = 0 ] && echo "user root;")
 pid $RUN/nginx.pid;

@@ -168,7 +168,7 @@ namespace CADOExceptions
 				// The adapter counts the rows each update affects, and an update that affects zero
 				// rows raises DBConcurrencyException.
 				sda.UpdateCommand = new SqlCommand("update customers set contactname = 'Dorbevel Press' where customerid = 'PARIS'", sda.SelectCommand.Connection);
-				sda.Update (ds, "customers");
+				sda.Update (new DataRow[] { drCustomers });
 			}
 			catch (DBConcurrencyException eDBCex)
 			{

@@ -50,7 +50,7 @@ namespace Chapter08
 			HttpCookie cookie_rm = Request.Cookies["multi_cookie_b"];
 
 			// 쿠키에 들은 키 개수 : cookie_rm.Values.Count
-			string nValue = Request.Cookies["multi_cookie_b"]["mc_ba"];
+			string nValue = cookie_rm == null ? null : cookie_rm["mc_ba"];
 		
 			// 쿠키 삭제
 			Response.Cookies["cookie_a"].Expires = System.DateTime.MinValue;

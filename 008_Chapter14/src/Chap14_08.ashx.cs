@@ -21,6 +21,9 @@ namespace Chapter14
 				int angle = Convert.ToInt32(context.Request.QueryString["angle"]);
 				Bitmap bitmap = new Bitmap(100, 100);
 				Graphics graphics = Graphics.FromImage(bitmap);
+				// The picture goes out alone, without the text the LogEvent module wrote first.
+				context.Response.Clear();
+				context.Response.ContentType = "image/gif";
 
 				try 
 				{

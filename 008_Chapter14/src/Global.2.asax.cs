@@ -4,7 +4,7 @@ using System.Web.SessionState;
 
 namespace Chapter14
 {
-	public class Global : System.Web.HttpApplication
+	public class Global : Chapter14.Ex01.Global
 	{
 		/// <summary>
 		/// Writes a line of HTML into the response; the br tag ends it.

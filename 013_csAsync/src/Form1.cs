@@ -38,6 +38,15 @@ namespace csAsync
 			Application.Run(new Form1());
 		}
 
+		// User clicked the Open button; open the connection on a worker thread, which reports
+		// back through m_NotifyParent.
+		private void m_btnOpen_Click(object sender, System.EventArgs e)
+		{
+			m_NotifyParent = new NotifyConnectionEventHandler( OnNotifyConnection );
+			m_btnOpen.Enabled = false;
+			new System.Threading.Thread( new System.Threading.ThreadStart( OnThreadStart ) ).Start();
+		}
+
 		// User clicked the Close button; close the connection (if it's not already closed).
 		private void m_btnClose_Click(object sender, System.EventArgs e)
 		{

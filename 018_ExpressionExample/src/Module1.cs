@@ -1,5 +1,5 @@
 namespace ExpressionExample {
-    [Microsoft.VisualBasic.Globals.StandardModuleAttribute()]
+    [Microsoft.VisualBasic.CompilerServices.StandardModuleAttribute()]
     sealed class Module1 {
         [System.STAThread()]
         public static void Main() {

@@ -37,6 +37,7 @@ namespace WindowsApplication1
 			SqlDataAdapter daAuthors = new SqlDataAdapter("SELECT au_id,au_fname,au_lname,contract " +
 			    "FROM authors",dbConn);
 			daAuthors.Fill(dtAuthors);
+			dvAuthors.Table = dtAuthors;
 			dgAuthors.DataSource = dvAuthors;
 
 

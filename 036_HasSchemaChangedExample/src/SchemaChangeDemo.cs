@@ -22,7 +22,7 @@ namespace HasSchemaChangedExample
 			System.Console.WriteLine(objDS.SchemaChanged().ToString());
 		}
 		
-		public class AuthorsDataSet:System.Data.DataSet
+		public class AuthorsDataSet:SchemaDataSet
 		{
 			/// <summary>
 			/// Exposes the inherited HasSchemaChanged result to callers outside this subclass.

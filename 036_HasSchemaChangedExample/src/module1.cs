@@ -27,7 +27,7 @@ namespace HasSchemaChangedExample {
 // extends the Dataset object and exposes the function as
 // public.
 
-public class AuthorsDataSet : System.Data.DataSet {
+public class AuthorsDataSet : SchemaDataSet {
 	public AuthorsDataSet() {
 		return;
 	}

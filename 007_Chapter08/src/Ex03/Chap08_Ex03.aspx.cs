@@ -87,7 +87,7 @@ namespace Chapter08.Ex03
 			strResult += "<br>";
 
 			strResult += "Params :<br>";
-			foreach (string str in Request.Params.Keys)
+			foreach (string str in Request.Params.AllKeys)
 			{
 				strResult += strIndent + Server.HtmlEncode(str) + " : " +
 							  Server.HtmlEncode(Request.Params[str]) + "<br>";

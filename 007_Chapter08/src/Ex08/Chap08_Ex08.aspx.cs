@@ -24,8 +24,7 @@ namespace Chapter08.Ex08
 
 			// URL 인코드, 디코드 예 (System.Web.HttpUtility 클래스와 동일)
 			string strURLTest = Request.FilePath
-								 + "?encodeTest=" + "인코드테스트";
-			strURLTest = Server.UrlEncode(strURLTest);
+								 + "?encodeTest=" + Server.UrlEncode("인코드테스트");
 
 			Response.Write("<A HREF = " + strURLTest + "> URL 인코드 테스트 <br>");
 

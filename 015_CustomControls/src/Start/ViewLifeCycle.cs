@@ -78,7 +78,7 @@ namespace CustomControls.Start
 
         protected override void Render(HtmlTextWriter writer)
         {
-            writer.AddAttribute(HtmlTextWriterAttribute.Id, UniqueID);
+            writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID);
             writer.AddAttribute(HtmlTextWriterAttribute.Type, "text");
             writer.RenderBeginTag(HtmlTextWriterTag.Input);
             writer.RenderEndTag();

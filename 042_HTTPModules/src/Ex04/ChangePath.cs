@@ -21,7 +21,7 @@ namespace HTTPModules.Ex04 {
                 string rawpath = _application.Request.RawUrl.ToLower();
                 int start = rawpath.IndexOf("/home.aspx");
                 string UserName = _application.User.Identity.Name;
-                string uspath = rawpath.Substring(0, start);
+                string uspath = _application.Request.RawUrl.Substring(0, start);
 
                 uspath += "/users/" + UserName;
                 // The original RawUrl keeps the query string's case, e.g.

@@ -1,0 +1,1 @@
+<%@ Application Inherits="Chapter04.Global" %>

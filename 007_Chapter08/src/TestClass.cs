@@ -1,0 +1,19 @@
+using System;
+
+namespace Chapter08
+{
+	/// <summary>
+	/// Ex99Cookie에서 세션 객체에 저장하는 클래스입니다.
+	/// </summary>
+	public class TestClass
+	{
+		private string _a;
+		private string _b;
+
+		public TestClass(string a, string b)
+		{
+			_a = a;
+			_b = b;
+		}
+	}
+}

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="Chapter14.Ex06.HttpHandler1" %>

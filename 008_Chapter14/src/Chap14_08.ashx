@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="Chapter14.Ex08.Chap14_08" %>

@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="Chapter17.WebForm1" %>
+<html>
+<head><title>WebForm1</title></head>
+<body>
+</body>
+</html>

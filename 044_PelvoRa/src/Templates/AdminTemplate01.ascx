@@ -1,0 +1,12 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="PelvoRa.Templates.AdminTemplate01" %>
+<input type="hidden" id="psup" runat="server">
+<table class="AdminTemplate01" width="100%" border="0" cellspacing="0" cellpadding="0">
+<tr>
+<td id="LeftPane" runat="server" visible="false" valign="top" width="180"></td>
+<td id="ContentPane" runat="server" visible="false" valign="top"></td>
+<td id="RightPane" runat="server" visible="false" valign="top" width="200"></td>
+</tr>
+<tr>
+<td id="BottomPane" runat="server" visible="false" valign="top" colspan="3"></td>
+</tr>
+</table>

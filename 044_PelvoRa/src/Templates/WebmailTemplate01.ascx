@@ -1,0 +1,7 @@
+<%@ Control Language="C#" AutoEventWireup="false" Inherits="PelvoRa.Templates.WebmailTemplate01" %>
+<table class="WebmailTemplate01" width="100%" border="0" cellspacing="0" cellpadding="0">
+<tr>
+<td id="LeftPane" runat="server" visible="false" valign="top" width="180"></td>
+<td id="ContentPane" runat="server" visible="false" valign="top"></td>
+</tr>
+</table>

@@ -1,0 +1,1 @@
+<%@ Page language="c#" AutoEventWireup="false" Inherits="QuavoTo.CDO_Exam.CdoGetDropDirectory" %>

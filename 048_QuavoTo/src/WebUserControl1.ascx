@@ -1,0 +1,1 @@
+<%@ Control language="c#" AutoEventWireup="false" Inherits="QuavoTo.WebUserControl1" %>

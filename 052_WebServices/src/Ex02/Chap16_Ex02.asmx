@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="WebServices.Ex02.Chap16_Ex02" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="WebServices.Ex03.Chap16_Ex03" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="WebServices.Ex05.Chap16_Ex05" %>

@@ -1,0 +1,114 @@
+using System;
+using System.Data;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Runtime.InteropServices;
+using System.Transactions;
+using MemoDb;
+using ServicedComponents;
+using Xunit;
+
+namespace Enterprise.Tests
+{
+    /// <summary>The COM+ components of 021, 045 and 051 under the stand-in host (stubs/EnterpriseServices).</summary>
+    public class ServicedComponentsTests
+    {
+        /// <summary>Asserts that the lines appear in this order (others may lie between them).</summary>
+        static void InOrder(string output, params string[] lines)
+        {
+            int at = 0;
+            foreach (string line in lines)
+            {
+                int found = output.IndexOf(line + Environment.NewLine, at, StringComparison.Ordinal);
+                Assert.True(found >= 0, $"'{line}' after position {at} in:\n{output}");
+                at = found + line.Length;
+            }
+        }
+
+        /// <summary>The components' Trace lines while the action runs.</summary>
+        static string Traced(Action action)
+        {
+            var log = new StringWriter();
+            var listener = new TextWriterTraceListener(log);
+            Trace.Listeners.Add(listener);
+            try { action(); }
+            finally { Trace.Listeners.Remove(listener); }
+            return log.ToString();
+        }
+
+        static string Section(string output, string name) =>
+            output.Split(new[] { "-- " }, StringSplitOptions.None).First(s => s.StartsWith(name));
+
+        [Fact]
+        public void Example_CallsEachComponentInItsLifeCycle()
+        {
+            string output = Program.Run("ServicedExample");
+            InOrder(Section(output, "ScDemo (021)"), "Default Object construction", "Construct(string constructString)",
+                "Activate()1111111", "HelloTest(string userName)", "Deactivate()", "홍길동님 안녕하세요?");
+            InOrder(Section(output, "BasicDemo"), "COM+ 메소드 호출!  ");
+            InOrder(Section(output, "ConstructDemo"), "기본 구성 문자열");
+            InOrder(Section(output, "JITADemo"), "클레스 생성자 : JITADemo()", "Activate()", "JITATest()", "Deactivate()");
+            InOrder(Section(output, "ObjectPoolingDemo"), "Activate()", "ObjectPoolingTest()", "Deactivate()", "CanBePooled()");
+            InOrder(Section(output, "ScDemo1"), "ScDemo1 : Activate()", "ScDemo1 : HelloTest(string userName)",
+                "ScDemo1 : Deactivate()", "ScDemo1 : CanBePooled()", "홍길동님 안녕하세요?");
+            InOrder(Section(output, "ScTest"), "Activate()", "HelloTest(string userName)", "Deactivate()", "CanBePooled()",
+                "홍길동님 안녕하세요?");
+        }
+
+        [Fact]
+        public void Example_AddsChangesAndDeletesAMemo()
+        {
+            string memo = Section(Program.Run("ServicedExample"), "MemoDB (045)");
+            InOrder(memo, "InsertMemo: 1", "GetList:", " 새 메모", "UpdateMemo: 1", "GetList:", " 고친 메모", "DeleteMemo: 1", "GetList:");
+            string last = memo.Substring(memo.LastIndexOf("GetList:"));
+            Assert.DoesNotContain("고친 메모", last);
+            Assert.Contains("회의 자료 준비", last);
+        }
+
+        [Fact]
+        public void JustInTimeActivation_GivesEachCallANewObject()
+        {
+            var jita = new JITADemo();
+            string trace = Traced(() => { jita.JITATest(); jita.JITATest(); });
+            Assert.Equal(new[] { "JITATest()", "Deactivate()", "클레스 생성자 : JITADemo()", "Activate()", "JITATest()", "Deactivate()" },
+                trace.Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
+        }
+
+        [Fact]
+        public void ObjectPooling_ReusesObjectsAndWaitsAtMaxPoolSize()
+        {
+            // MaxPoolSize 5, CreationTimeout 30 ms; an object stays active from its creation until a call ends.
+            var held = Enumerable.Range(0, 5).Select(i => new ObjectPoolingDemo()).ToList();
+            var watch = Stopwatch.StartNew();
+            Assert.Throws<COMException>(() => new ObjectPoolingDemo());
+            Assert.InRange(watch.ElapsedMilliseconds, 25, 5000);
+
+            held[0].ObjectPoolingTest();
+            string trace = Traced(() => held.Add(new ObjectPoolingDemo()));
+            Assert.Equal("Activate()", trace.Trim());
+            foreach (ObjectPoolingDemo demo in held.Skip(1))
+                demo.ObjectPoolingTest();
+        }
+
+        static int Memos() => new MemoDB_nTx().GetList().Tables["tbMemo"].Rows.Count;
+
+        [Fact]
+        public void MemoDb_AFailedStatementRollsTheTransactionBack()
+        {
+            int before = Memos();
+            var memo = new MemoDB_Tx();
+            Assert.ThrowsAny<Exception>(() => memo.InsertMemo(null));
+            Assert.Equal(before, Memos());
+
+            // The components join their caller's transaction: the failed call dooms it, so the insert before it is undone.
+            using (var scope = new TransactionScope())
+            {
+                Assert.Equal(1, memo.InsertMemo("남지 않을 메모"));
+                Assert.ThrowsAny<Exception>(() => memo.InsertMemo(null));
+            }
+            Assert.Equal(before, Memos());
+            Assert.Equal(0, memo.DeleteMemo(-1));
+        }
+    }
+}
