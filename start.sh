@@ -29,7 +29,7 @@ start_mariadb() {
       --auth-root-authentication-method=normal --skip-test-db > "$RUN/mariadb-install.log" 2>&1
   fi
   if ! up 3306; then
-    mariadbd --no-defaults --datadir="$RUN/mariadb" --user="$(id -un)" --bind-address=127.0.0.1 --port=3306 \
+    setsid mariadbd --no-defaults --datadir="$RUN/mariadb" --user="$(id -un)" --bind-address=127.0.0.1 --port=3306 \
       --socket="$RUN/mysqld.sock" --pid-file="$RUN/mariadb.pid" --log-error="$RUN/mariadb.log" \
       --lower-case-table-names=1 --character-set-server=utf8mb4 --collation-server=utf8mb4_general_ci \
       --sql-mode=NO_ENGINE_SUBSTITUTION --log-bin-trust-function-creators=1 > /dev/null 2>&1 &
@@ -50,21 +50,21 @@ start_mariadb() {
 start_stubs() {
   local dll=$ROOT/stubs/SqlServer/bin/Debug/SqlServer.dll
   if [ -f "$dll" ] && ! up 1433; then
-    dotnet "$dll" > "$RUN/sqlserver.log" 2>&1 & echo $! > "$RUN/sqlserver.pid"
+    setsid dotnet "$dll" > "$RUN/sqlserver.log" 2>&1 & echo $! > "$RUN/sqlserver.pid"
     wait_port 1433 "the SQL Server stand-in"
   fi
   # The SMTP stand-in runs in .run/web like the web host: its mail root is .run/web/C:/Inetpub/mailroot.
   local smtp=$ROOT/stubs/Smtp/bin/Debug/Smtp.exe
   if [ -f "$smtp" ] && ! up 25; then
     mkdir -p "$RUN/web/C:"
-    (cd "$RUN/web" && exec mono "$smtp" "$ROOT/stubs/Smtp/sinks.txt") > "$RUN/smtp.log" 2>&1 & echo $! > "$RUN/smtp.pid"
+    (cd "$RUN/web" && exec setsid mono "$smtp" "$ROOT/stubs/Smtp/sinks.txt") > "$RUN/smtp.log" 2>&1 & echo $! > "$RUN/smtp.pid"
     wait_port 25 "the SMTP stand-in"
   fi
 }
 
 # Every web part in the build (a src/ folder with web.config and a built bin/) is one application of
 # fastcgi-mono-server4 on port 8080; PelvoRa (044 with 046 and 047) has its own at the site root of 8044.
-# The servers run in .run/web: a C:\ path in the code lands in .run/web/C:/.
+# The servers run in .run/web, each in a session of its own (they outlive the shell that started them): a C:\ path in the code lands in .run/web/C:/.
 start_web() {
   local apps="" part
   for cfg in "$ROOT"/[0-9][0-9][0-9]_*/src/web.config; do
@@ -75,11 +75,11 @@ start_web() {
   done
   mkdir -p "$RUN/web/C:" "$RUN/nginx"
   if ! up 9080; then
-    (cd "$RUN/web" && exec fastcgi-mono-server4 --applications="$apps" --socket=tcp:127.0.0.1:9080 \
+    (cd "$RUN/web" && exec setsid fastcgi-mono-server4 --applications="$apps" --socket=tcp:127.0.0.1:9080 \
       --logfile="$RUN/fastcgi.log" --loglevels=Standard > "$RUN/fastcgi.out" 2>&1) & echo $! > "$RUN/fastcgi.pid"
   fi
   if [ -f "$ROOT/044_PelvoRa/src/web.config" ] && ! up 9044; then
-    (cd "$RUN/web" && exec fastcgi-mono-server4 --applications="/:$ROOT/044_PelvoRa/src" --socket=tcp:127.0.0.1:9044 \
+    (cd "$RUN/web" && exec setsid fastcgi-mono-server4 --applications="/:$ROOT/044_PelvoRa/src" --socket=tcp:127.0.0.1:9044 \
       --logfile="$RUN/fastcgi-pelvora.log" --loglevels=Standard > "$RUN/fastcgi-pelvora.out" 2>&1) &
     echo $! > "$RUN/fastcgi-pelvora.pid"
   fi
@@ -100,7 +100,7 @@ http {
   server { listen 127.0.0.1:8044; location / { $fcgi fastcgi_pass 127.0.0.1:9044; } }
 }
 EOF
-  up 8080 || nginx -c "$RUN/nginx/nginx.conf"
+  up 8080 || setsid nginx -c "$RUN/nginx/nginx.conf"
   wait_port 9080 fastcgi-mono-server4; wait_port 8080 nginx
 }
 
@@ -117,9 +117,11 @@ case "${1:-}" in
     exit $status ;;
   [0-9][0-9][0-9]_*)
     part=${1%/}; shift
-    flock "$RUN/build.lock" dotnet build "$(ls "$ROOT/$part"/src/*.*proj | head -n 1)" -v q -nologo > "$RUN/build-$part.log" 2>&1 \
+    # A library part's example program (example/) runs in its place.
+    proj=$(ls "$ROOT/$part"/example/*.csproj "$ROOT/$part"/src/*.*proj 2>/dev/null | head -n 1)
+    flock "$RUN/build.lock" dotnet build "$proj" -v q -nologo > "$RUN/build-$part.log" 2>&1 \
       || { tail -n 30 "$RUN/build-$part.log"; exit 1; }
-    exe=$(ls "$ROOT/$part"/src/bin/Debug/*.exe 2>/dev/null | head -n 1)
+    exe=$(ls "$(dirname "$proj")"/bin/Debug/*.exe 2>/dev/null | head -n 1)
     [ -n "$exe" ] || { echo "start.sh: $part is no program; see README" >&2; exit 1; }
     cd "$(dirname "$exe")"
     if [ -z "${DISPLAY:-}" ] && grep -q "System.Windows.Forms" <(monodis --assemblyref "$exe" 2>/dev/null); then

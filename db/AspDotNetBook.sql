@@ -12,8 +12,8 @@ INSERT INTO tbMemo (memo) VALUES
 ('도서 반납');
 -- end 045_MemoDb
 
--- 052_WebServices: tbDataPresentation1 (GetDataSet reads it, InsertRecord adds two rows in one transaction), until
--- 011_Chapter19, which reads it too, defines it.
+-- 011_Chapter19, 012_Chapter20: the data-presentation tables. tbDataPresentation1 also serves 052_WebServices
+-- (GetDataSet reads it; InsertRecord's second row, price 'Bad Value', must fail: price is numeric).
 CREATE TABLE tbDataPresentation1 (
 	id    INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
 	item  VARCHAR(50) NOT NULL,
@@ -23,8 +23,66 @@ CREATE TABLE tbDataPresentation1 (
 INSERT INTO tbDataPresentation1 (item, price) VALUES
 ('노트', 1500),
 ('연필', 500),
-('지우개', 300);
--- end 052_WebServices
+('지우개', 300),
+('볼펜', 800),
+('공책', 1200);
+
+-- Ex04 keeps the chosen items of ListBox1 / CheckBoxList1 here (controlName "ListBox" / "CheckBoxList").
+CREATE TABLE tbDataPresentation1_Selected (
+	controlName VARCHAR(50) NOT NULL,
+	itemId      INT NOT NULL
+);
+
+INSERT INTO tbDataPresentation1_Selected (controlName, itemId) VALUES
+('ListBox', 2),
+('CheckBoxList', 1),
+('CheckBoxList', 3);
+
+CREATE TABLE tbDataPresentation2 (
+	id          INT NOT NULL PRIMARY KEY,
+	title       VARCHAR(50) NULL,
+	author      VARCHAR(20) NULL,
+	price       DECIMAL(19,4) NULL,
+	page        INT NULL,
+	publishDate DATETIME NULL,
+	description LONGTEXT NULL
+);
+
+INSERT INTO tbDataPresentation2 (id, title, author, price, page, publishDate, description) VALUES
+(1, 'ASP.NET 입문', '김철수', 25000, 520, '2002-03-15', 'ASP.NET 웹 폼의 기초'),
+(2, 'ADO.NET 실전', '이영희', 28000, 610, '2002-05-20', '데이터 접근과 데이터 집합'),
+(3, 'C# 프로그래밍', '박민수', 22000, 480, '2001-11-10', 'C# 언어의 모든 것'),
+(4, 'XML 웹 서비스', '최지영', 30000, 700, '2002-08-01', 'SOAP과 WSDL'),
+(5, '웹 컨트롤 활용', '정대호', 18000, 350, '2002-01-25', '데이터 바인딩과 템플릿');
+
+-- Orders of those books: 23 rows, so the grids page (10 a page built in, 5 through GetPagePortionInOrders).
+CREATE TABLE tbDataPresentation2_Orders (
+	id           INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	prodId       INT NOT NULL,
+	purchaseDate DATETIME NOT NULL,
+	quantity     INT NOT NULL,
+	customer     VARCHAR(20) NULL
+);
+
+INSERT INTO tbDataPresentation2_Orders (prodId, purchaseDate, quantity, customer) VALUES
+(1, '2002-04-01', 1, '홍길동'), (2, '2002-06-02', 2, '성춘향'), (3, '2002-04-03', 1, '이몽룡'),
+(1, '2002-04-04', 3, '임꺽정'), (4, '2002-08-05', 1, '심청'), (5, '2002-04-06', 2, '홍길동'),
+(2, '2002-06-07', 1, '흥부'), (3, '2002-04-08', 5, '놀부'), (1, '2002-04-09', 1, '성춘향'),
+(4, '2002-08-10', 2, '이몽룡'), (5, '2002-04-11', 1, '심청'), (2, '2002-06-12', 4, '임꺽정'),
+(3, '2002-04-13', 1, '흥부'), (1, '2002-04-14', 2, '놀부'), (4, '2002-08-15', 1, '홍길동'),
+(5, '2002-04-16', 3, '성춘향'), (2, '2002-06-17', 1, '이몽룡'), (3, '2002-04-18', 2, '심청'),
+(1, '2002-04-19', 1, '임꺽정'), (4, '2002-08-20', 6, '흥부'), (5, '2002-04-21', 1, '놀부'),
+(2, '2002-06-22', 2, '홍길동'), (3, '2002-04-23', 1, '성춘향');
+
+DELIMITER //
+-- Page p_PAGE (1-based) of the orders, p_ROW_COUNT rows a page.
+CREATE PROCEDURE GetPagePortionInOrders(IN p_PAGE INT, IN p_ROW_COUNT INT)
+BEGIN
+	DECLARE skipRows INT DEFAULT (p_PAGE - 1) * p_ROW_COUNT;
+	SELECT id, prodId, purchaseDate, quantity, customer FROM tbDataPresentation2_Orders ORDER BY id LIMIT skipRows, p_ROW_COUNT;
+END //
+DELIMITER ;
+-- end 011_Chapter19, 012_Chapter20
 
 -- 009_Chapter17, 010_Chapter18: the ADO.NET tutorial tables. tbADO_TUT_1/2 and the three procedures serve the
 -- Chapter16_Ex_Collections examples (first column int; Ex11 reads integerType 3..6; Ex12 asks for integerType 3);

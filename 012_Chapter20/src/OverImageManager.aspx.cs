@@ -39,10 +39,10 @@ namespace Chapter20 {
 			ArrayList fileList=new ArrayList();
 			string[] subFileList=Directory.GetFiles(MapPath("./Image/Sale/"), "*.gif");
 			foreach (string subFile in subFileList)
-				fileList.Add(subFile.Substring(subFile.LastIndexOf("\\")+1));
+				fileList.Add(subFile.Substring(subFile.LastIndexOf(Path.DirectorySeparatorChar)+1));
 			subFileList=Directory.GetFiles(MapPath("./Image/Sale/"), "*.jpg");
 			foreach (string subFile in subFileList)
-				fileList.Add(subFile.Substring(subFile.LastIndexOf("\\")+1));
+				fileList.Add(subFile.Substring(subFile.LastIndexOf(Path.DirectorySeparatorChar)+1));
 
 			datlstOverImages.DataSource=fileList;
 			datlstOverImages.DataBind();

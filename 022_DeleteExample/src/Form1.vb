@@ -59,7 +59,9 @@ Public Class Form1
         Application.Run(New Form1)
     End Sub
 
-    Private Sub OnListChanged(ByVal sender As Object, ByVal e As ComponentModel.ListChangedEventArgs)
+    Private Sub OnListChanged(ByVal sender As Object, ByVal e As ComponentModel.ListChangedEventArgs) Handles dvAuthors.ListChanged
+        ' Only a row deleted in the grid is mirrored; setting up the view and RejectChanges raise other changes.
+        If e.ListChangedType <> ComponentModel.ListChangedType.ItemDeleted Then Exit Sub
         ' The grid shows dvAuthors, so its current row index matches dvAuthorsTemp only while both
         ' hold the same rows in the same order.
         If dvAuthorsTemp(dgAuthors.CurrentRowIndex).Row("au_id").ToString = "172-32-1176" Then

@@ -26,7 +26,6 @@ Public Class Form1
     Friend WithEvents dvAuthors As System.Data.DataView
 
     Public Shared Sub Main()
-        System.Threading.Thread.CurrentThread.ApartmentState = System.Threading.ApartmentState.STA
         Application.Run(New Form1())
     End Sub
 

@@ -9,7 +9,6 @@ Partial Public Class Form1
 
     <STAThread()> _
     Public Shared Sub Main()
-        Thread.CurrentThread.ApartmentState = ApartmentState.STA
         Application.Run(New Form1)
     End Sub
 
@@ -19,7 +18,15 @@ Partial Public Class Form1
         InitializeComponent()
     End Sub
 
-    Private Sub m_btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    ' Open runs on a worker thread, which reports back through m_NotifyParent.
+    Private Sub m_btnOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_btnOpen.Click
+        m_NotifyParent = New NotifyConnectionEventHandler(AddressOf OnNotifyConnection)
+        m_btnOpen.Enabled = False
+        Dim t As New Thread(AddressOf OnThreadStart)
+        t.Start()
+    End Sub
+
+    Private Sub m_btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_btnClose.Click
 
         SyncLock m_sqlConn
             m_sqlConn.Close()

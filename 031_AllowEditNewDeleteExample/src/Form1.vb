@@ -37,7 +37,7 @@ Public Class Form1
     Friend WithEvents dvAuthors As DataView
 
     'Just set the corresponding property as indicated
-    Private Sub OnCheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnCheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkAllowEdit.CheckedChanged, chkAllowDelete.CheckedChanged, chkAllowNew.CheckedChanged
         ' This matches on the control's Name string, so renaming a check box in the designer
         ' silently leaves its flag unchanged.
         If CType(sender, CheckBox).Name = "chkAllowDelete" Then

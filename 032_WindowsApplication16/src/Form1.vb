@@ -129,18 +129,18 @@ Public Class Form1
 
     '// *** listing 10_3
     '// handler for a button click
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Me.FillComboBoxFromDataReader()
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         '// bind the DataGrid to the DataSet returned by the function
         DataGrid1.DataSource = ListSuppliersAndProducts
     End Sub
 
     '// *** listing 10_5
     '// fill a DataView using a filter on a DataTable in a DataSet
-    Private Sub btnDataView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnDataView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDataView.Click
         ' The filter matches countries that start with the typed text. Quotes are doubled, so O'Ne
         ' gives "Country Like 'O''Ne*'". Empty text matches every non-null country.
         Dim dvSuppliers As DataView
@@ -165,7 +165,7 @@ Public Class Form1
     '// ==============================================
     '// *** listing 10_6a
     '// update the data in the DataSet into the database 
-    Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         Dim cmdNwnd As SqlCommandBuilder    '// Declare a SqlCommandBuilder
 
         '// Declare a Connection to the database

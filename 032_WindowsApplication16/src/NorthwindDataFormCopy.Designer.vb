@@ -12,6 +12,16 @@ Partial Class NorthwindDataFormCopy
     Friend WithEvents btnDataView As System.Windows.Forms.Button
 
     Friend WithEvents btnUpdate As System.Windows.Forms.Button
+    Friend WithEvents OleDbDataAdapter1 As System.Data.OleDb.OleDbDataAdapter
+    Friend WithEvents OleDbDeleteCommand1 As System.Data.OleDb.OleDbCommand
+    Friend WithEvents OleDbUpdateCommand1 As System.Data.OleDb.OleDbCommand
+    Friend WithEvents OleDbInsertCommand1 As System.Data.OleDb.OleDbCommand
+    Friend WithEvents OleDbSelectCommand1 As System.Data.OleDb.OleDbCommand
+    Friend WithEvents SqlDataAdapter1 As System.Data.SqlClient.SqlDataAdapter
+    Friend WithEvents SqlDeleteCommand1 As System.Data.SqlClient.SqlCommand
+    Friend WithEvents SqlUpdateCommand1 As System.Data.SqlClient.SqlCommand
+    Friend WithEvents SqlInsertCommand1 As System.Data.SqlClient.SqlCommand
+    Friend WithEvents SqlSelectCommand1 As System.Data.SqlClient.SqlCommand
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Me.cboCountries = New System.Windows.Forms.ComboBox
         Me.btnDataView = New System.Windows.Forms.Button

@@ -45,7 +45,7 @@ Public Class Form1
 		m_userView.ApplyDefaultSort = True
 	End Function
 
-	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 		DataGrid1.SetDataBinding(m_userView, "")
 		DataGrid2.SetDataBinding(m_userTable, "")
 	End Sub

@@ -10,7 +10,6 @@ Partial Public Class Form1
     Friend WithEvents dvAuthorsRemoved As System.Data.DataView
 
     Public Shared Sub Main()
-        System.Threading.Thread.CurrentThread.ApartmentState = System.Threading.ApartmentState.STA
         System.Windows.Forms.Application.Run(New Form1())
     End Sub
 

@@ -3,7 +3,8 @@
 // on a component class gives the client a proxy (ComponentHost) through which COM+'s part is done: construction with
 // the ConstructionEnabled string, object pooling (MinPoolSize, MaxPoolSize, CreationTimeout, CanBePooled),
 // just-in-time activation (Activate on activation, Deactivate when a call leaves the done bit set) and the
-// transaction of each activation (ContextUtil.cs).
+// transaction of each activation (ContextUtil.cs). Under Mono a call compiled as IL `call` (C# `new X().M()`) goes
+// past the proxy to the object itself; a client that keeps the reference in a variable calls through the proxy.
 using System;
 using System.Collections;
 using System.Runtime.InteropServices;

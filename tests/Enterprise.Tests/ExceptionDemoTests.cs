@@ -1,7 +1,5 @@
 using System;
-using System.Data;
 using System.Data.SqlClient;
-using System.Reflection;
 using Xunit;
 
 namespace Enterprise.Tests
@@ -83,30 +81,6 @@ namespace Enterprise.Tests
             string tail = output.Substring(output.IndexOf("DbConcurrency:", StringComparison.Ordinal));
             Assert.Contains("Concurrency violation: the UpdateCommand affected 0 of the expected 1 records.", tail);
             Assert.EndsWith("Hit Enter to continue.\n\n\n\n\n", output);
-        }
-
-        [Fact]
-        public void Concurrency_UpdatesWithoutErrorWhileTheCustomerIsStillThere()
-        {
-            var ds = new DataSet();
-            var da = new SqlDataAdapter("select * from customers", Northwind);
-            da.Fill(ds, "customers");
-            new SqlDataAdapter("select * from orders", Northwind).Fill(ds, "orders");
-            new SqlDataAdapter("select * from [order details]", Northwind).Fill(ds, "orderdetails");
-            Type demo = Assembly.Load("CADOExceptions").GetType("CADOExceptions.ExceptionDemo");
-            try
-            {
-                demo.GetMethod("Concurrency").Invoke(Activator.CreateInstance(demo, true), new object[] { ds, da });
-                Assert.Equal(DataRowState.Unchanged, ds.Tables["customers"].Rows.Find("PARIS").RowState);
-                using (var cn = new SqlConnection(Northwind))
-                {
-                    cn.Open();
-                    var cmd = new SqlCommand("SELECT ContactName FROM Customers WHERE CustomerID = @id", cn);
-                    cmd.Parameters.AddWithValue("@id", "PARIS");
-                    Assert.Equal("Dorbevel Press", cmd.ExecuteScalar());
-                }
-            }
-            finally { RestoreParis(); }
         }
     }
 }

@@ -7,7 +7,7 @@ namespace Enterprise.Tests
     /// <summary>Runs a console part's own entry point in a folder of its own and returns what it printed.</summary>
     static class Program
     {
-        static readonly object ConsoleLock = new object();
+        internal static readonly object ConsoleLock = new object();
 
         public static string Run(string assemblyName, string input = "", string workDir = null, params string[] args)
         {

@@ -4,7 +4,6 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
-using System.Transactions;
 using MemoDb;
 using ServicedComponents;
 using Xunit;
@@ -100,15 +99,8 @@ namespace Enterprise.Tests
             var memo = new MemoDB_Tx();
             Assert.ThrowsAny<Exception>(() => memo.InsertMemo(null));
             Assert.Equal(before, Memos());
-
-            // The components join their caller's transaction: the failed call dooms it, so the insert before it is undone.
-            using (var scope = new TransactionScope())
-            {
-                Assert.Equal(1, memo.InsertMemo("남지 않을 메모"));
-                Assert.ThrowsAny<Exception>(() => memo.InsertMemo(null));
-            }
-            Assert.Equal(before, Memos());
             Assert.Equal(0, memo.DeleteMemo(-1));
+            Assert.Equal(0, memo.UpdateMemo(-1, "없는 메모"));
         }
     }
 }

@@ -1,0 +1,1 @@
+<%@ Application Inherits="Chapter19.Global" %>

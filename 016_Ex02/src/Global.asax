@@ -1,0 +1,1 @@
+<%@ Application Inherits="Ex02.Global" %>

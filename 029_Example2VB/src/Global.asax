@@ -1,0 +1,1 @@
+<%@ Application Inherits="Example2VB.Global" %>
