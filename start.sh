@@ -112,7 +112,8 @@ case "${1:-}" in
   test)
     "$0"
     status=0
-    dotnet test "$ROOT/Enterprise.sln" --no-build --logger "console;verbosity=normal" || status=$?
+    # The WinForms tests need a display: Xvfb gives one.
+    xvfb-run -a dotnet test "$ROOT/Enterprise.sln" --no-build --logger "console;verbosity=normal" || status=$?
     "$0" stop
     exit $status ;;
   [0-9][0-9][0-9]_*)
