@@ -7,8 +7,8 @@
 --   Products        001, 032 (every SupplierID matches a supplier)
 --   Categories      001
 --   Suppliers       032
---   Authors         029 (not in the standard sample: a pubs-shaped table; au_id is an identity and the other
---                   columns take NULL, so rows added with names only can be inserted)
+--   Authors         029 (not in the standard sample: a pubs-shaped table; rows added with names only can be
+--                   inserted, and deleted again by the key they hold: the key is the name, au_id may be NULL)
 -- 002 deletes customer PARIS (it has no orders) and needs another customer before it.
 
 CREATE TABLE Customers (
@@ -92,15 +92,16 @@ CREATE TABLE `Order Details` (
 );
 
 CREATE TABLE Authors (
-	au_id    INT AUTO_INCREMENT PRIMARY KEY,
-	au_lname VARCHAR(40) NULL,
-	au_fname VARCHAR(40) NULL,
+	au_id    INT         NULL,
+	au_lname VARCHAR(40) NOT NULL,
+	au_fname VARCHAR(40) NOT NULL,
 	phone    CHAR(12)    NULL,
 	address  VARCHAR(40) NULL,
 	city     VARCHAR(20) NULL,
 	state    CHAR(2)     NULL,
 	zip      CHAR(5)     NULL,
-	contract BIT         NULL
+	contract BIT         NULL,
+	PRIMARY KEY (au_lname, au_fname)
 );
 
 INSERT INTO Customers VALUES

@@ -333,3 +333,1065 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- == issue 15: lecture boards ==
+-- Boards of NewStudy/Lacture (BoardLactureDB): one BBSInfo row per board; each board keeps its posts in the
+-- table BBSTable and their attachments in `<BBSTable>Files`, both made by LactureCreateBoard (UpdateBBSInfo
+-- makes them for a board the administrator adds). A post: ID, its thread (GroupID), its place in the list
+-- (`Order`: the list shows Order descending; a new post takes the highest, a reply the place just under its
+-- parent) and its depth (TreeID). Board 1 is the lecture board of the 강좌게시판_* pages; board 2 ('클럽 공지사항',
+-- table ClubMainAnnouncement01, which ClubsDB.GetClubAnnouncementRecent also reads) is a lecture board too,
+-- shown by the 클럽일반보드_* pages (FragAnnouncements finds it by its subject).
+CREATE TABLE BBSInfo (
+	BBSID			INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	BBSSubject		VARCHAR(50) NOT NULL,
+	BBSTable		VARCHAR(50) NOT NULL,
+	BBSHtml			MEDIUMTEXT NOT NULL,
+	BBSDisplayType		TINYINT UNSIGNED NOT NULL DEFAULT 0,	-- 0 subject text, 1 image, 2 html
+	BBSImage		VARCHAR(80) NOT NULL DEFAULT '',
+	BBSRoles		VARCHAR(50) NOT NULL DEFAULT '',	-- roles that write and manage ("A;B;")
+	BBSImageHeadName	VARCHAR(40) NOT NULL DEFAULT '',
+	BBSCssClassHead		VARCHAR(20) NOT NULL DEFAULT '',
+	BBSMessage		VARCHAR(50) NOT NULL DEFAULT '',
+	BBSMsgContent		VARCHAR(50) NOT NULL DEFAULT '',
+	BBSMsgDisplay		BOOLEAN NOT NULL DEFAULT 0,
+	BBSType			TINYINT UNSIGNED NOT NULL DEFAULT 0,	-- 0: every user writes, replies, edits own posts
+	BBSPageNameContent	VARCHAR(50) NOT NULL,
+	BBSPageNameEdit		VARCHAR(50) NOT NULL,
+	BBSPageNameList		VARCHAR(50) NOT NULL,
+	BBSPageNameReply	VARCHAR(50) NOT NULL,
+	BBSPageNameWrite	VARCHAR(50) NOT NULL
+);
+
+-- The board a home-page fragment module shows (Home/FragBoard1, Home/Admin/EditFragBoard).
+CREATE TABLE FragBoardSettings (
+	ModuleID		INT NOT NULL PRIMARY KEY,
+	bbsId			INT NOT NULL,
+	fragBoardType		TINYINT UNSIGNED NOT NULL,	-- FragBoardTemplate1..3 (0 = popup links)
+	openWindowAtStart	BOOLEAN NOT NULL
+);
+
+DELIMITER //
+
+-- A board's post table and its Files table, unless they exist.
+CREATE PROCEDURE LactureCreateBoard(IN TableName VARCHAR(50))
+BEGIN
+	SET @lacture_sql = CONCAT('CREATE TABLE IF NOT EXISTS `', REPLACE(TableName, '`', '``'), '` (',
+		'ID BIGINT NOT NULL AUTO_INCREMENT PRIMARY KEY, GroupID INT NOT NULL, `Order` INT NOT NULL, ',
+		'TreeID INT NOT NULL DEFAULT 0, Subject VARCHAR(100) NOT NULL, Writer VARCHAR(20) NOT NULL, ',
+		'UserID VARCHAR(12) NOT NULL DEFAULT '''', Email VARCHAR(40) NOT NULL DEFAULT '''', Content LONGTEXT NOT NULL, ',
+		'Password VARCHAR(12) NOT NULL DEFAULT '''', UserIP VARCHAR(20) NOT NULL DEFAULT '''', ',
+		'Format TINYINT UNSIGNED NOT NULL DEFAULT 0, FileCount TINYINT UNSIGNED NOT NULL DEFAULT 0, ',
+		'UseAvatar BOOLEAN NOT NULL DEFAULT 0, AvatarExpression TINYINT UNSIGNED NOT NULL DEFAULT 0, ',
+		'Viewed INT NOT NULL DEFAULT 0, RegDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP, KEY (GroupID), KEY (`Order`))');
+	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+	SET @lacture_sql = CONCAT('CREATE TABLE IF NOT EXISTS `', REPLACE(CONCAT(TableName, 'Files'), '`', '``'), '` (',
+		'blfID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, blfPID BIGINT NOT NULL, blfFileName CHAR(30) NOT NULL, ',
+		'blfSize INT NOT NULL, blfContent LONGBLOB NOT NULL, KEY (blfPID))');
+	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_LACTURE_GET_ALL_BOARD_INFO()
+BEGIN
+	SELECT b.BBSID, b.BBSSubject FROM BBSInfo b ORDER BY b.BBSID;
+END //
+
+CREATE PROCEDURE SP_LACTURE_GET_BOARD_INFO(IN BoardID INT)
+BEGIN
+	SELECT b.* FROM BBSInfo b WHERE b.BBSID = BoardID;
+END //
+
+-- Adds a board (BoardID -1) or updates one; returns its ID.
+CREATE PROCEDURE UpdateBBSInfo(OUT RETURN_VALUE INT, IN BoardID INT, IN BBSSubject VARCHAR(50), IN BBSTable VARCHAR(50),
+	IN BBSHtml MEDIUMTEXT, IN BBSDisplayType TINYINT UNSIGNED, IN BBSImage VARCHAR(80), IN BBSRoles VARCHAR(50),
+	IN BBSImageHeadName VARCHAR(40), IN BBSCssClassHead VARCHAR(20), IN BBSMessage VARCHAR(50),
+	IN BBSMsgContent VARCHAR(50), IN BBSMsgDisplay BOOLEAN, IN BBSType TINYINT UNSIGNED,
+	IN BBSPageNameContent VARCHAR(50), IN BBSPageNameEdit VARCHAR(50), IN BBSPageNameList VARCHAR(50),
+	IN BBSPageNameReply VARCHAR(50), IN BBSPageNameWrite VARCHAR(50))
+BEGIN
+	IF BoardID = -1 THEN
+		INSERT INTO BBSInfo (BBSSubject, BBSTable, BBSHtml, BBSDisplayType, BBSImage, BBSRoles, BBSImageHeadName,
+			BBSCssClassHead, BBSMessage, BBSMsgContent, BBSMsgDisplay, BBSType, BBSPageNameContent, BBSPageNameEdit,
+			BBSPageNameList, BBSPageNameReply, BBSPageNameWrite)
+		VALUES (BBSSubject, BBSTable, BBSHtml, BBSDisplayType, BBSImage, BBSRoles, BBSImageHeadName, BBSCssClassHead,
+			BBSMessage, BBSMsgContent, BBSMsgDisplay, BBSType, BBSPageNameContent, BBSPageNameEdit, BBSPageNameList,
+			BBSPageNameReply, BBSPageNameWrite);
+		SET RETURN_VALUE = LAST_INSERT_ID();
+	ELSE
+		UPDATE BBSInfo b SET b.BBSSubject = BBSSubject, b.BBSTable = BBSTable, b.BBSHtml = BBSHtml,
+			b.BBSDisplayType = BBSDisplayType, b.BBSImage = BBSImage, b.BBSRoles = BBSRoles,
+			b.BBSImageHeadName = BBSImageHeadName, b.BBSCssClassHead = BBSCssClassHead, b.BBSMessage = BBSMessage,
+			b.BBSMsgContent = BBSMsgContent, b.BBSMsgDisplay = BBSMsgDisplay, b.BBSType = BBSType,
+			b.BBSPageNameContent = BBSPageNameContent, b.BBSPageNameEdit = BBSPageNameEdit,
+			b.BBSPageNameList = BBSPageNameList, b.BBSPageNameReply = BBSPageNameReply,
+			b.BBSPageNameWrite = BBSPageNameWrite
+		WHERE b.BBSID = BoardID;
+		SET RETURN_VALUE = BoardID;
+	END IF;
+	CALL LactureCreateBoard(BBSTable);
+END //
+
+-- The newest TopCount posts in list order.
+CREATE PROCEDURE SP_LACTURE_GET_Recent_List(IN TableName VARCHAR(50), IN TopCount CHAR(3))
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT ID, Subject, TreeID, Writer, RegDate, GroupID, Content, Format FROM `',
+		REPLACE(TableName, '`', '``'), '` ORDER BY `Order` DESC LIMIT ', CAST(TRIM(TopCount) AS UNSIGNED));
+	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+END //
+
+-- Paging in two steps (BoardLactureDB.GetList): the count gives RecCount, PageCount and ASC_Count, the number of
+-- posts from the first of page PAGE to the end of the list; the list takes those ASC_Count last posts and shows
+-- the first ROW_COUNT of them. WhereClause: the caller's " where <column> Like '%x%' and ... " or ''.
+CREATE PROCEDURE LactureListCount(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN PAGE INT,
+	INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT, OUT PageCount INT)
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT COUNT(*) INTO @lacture_count FROM `', REPLACE(TableName, '`', '``'), '` ',
+		IFNULL(WhereClause, ''));
+	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+	SET RecCount = @lacture_count;
+	SET PageCount = CEILING(RecCount / ROW_COUNT);
+	SET ASC_Count = GREATEST(RecCount - (PAGE - 1) * ROW_COUNT, 0);
+END //
+
+CREATE PROCEDURE LactureListPage(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN ASC_COUNT INT,
+	IN ROW_COUNT INT)
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT ID, Subject, Writer, Viewed, RegDate, Email, TreeID, GroupID, FileCount ',
+		'FROM (SELECT * FROM `', REPLACE(TableName, '`', '``'), '` ', IFNULL(WhereClause, ''),
+		' ORDER BY `Order` LIMIT ', GREATEST(ASC_COUNT, 0), ') p ORDER BY `Order` DESC LIMIT ', GREATEST(ROW_COUNT, 0));
+	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_LACTURE_BOARD_LIST_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT,
+	OUT PageCount INT, IN TableName VARCHAR(50))
+BEGIN
+	CALL LactureListCount(TableName, '', PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+END //
+
+CREATE PROCEDURE SP_LACTURE_BOARD_LIST(IN ASC_COUNT INT, IN ROW_COUNT INT, IN TableName VARCHAR(50))
+BEGIN
+	CALL LactureListPage(TableName, '', ASC_COUNT, ROW_COUNT);
+END //
+
+CREATE PROCEDURE SP_LACTURE_BOARD_LIST_WITH_WHERE_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT,
+	OUT RecCount INT, OUT PageCount INT, IN `Where` VARCHAR(200), IN TableName VARCHAR(50))
+BEGIN
+	CALL LactureListCount(TableName, `Where`, PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+END //
+
+CREATE PROCEDURE SP_LACTURE_BOARD_LIST_WITH_WHERE(IN ASC_COUNT INT, IN ROW_COUNT INT, IN WHERE_CLAUSE VARCHAR(200),
+	IN TableName VARCHAR(50))
+BEGIN
+	CALL LactureListPage(TableName, WHERE_CLAUSE, ASC_COUNT, ROW_COUNT);
+END //
+
+-- The posts of one thread, in list order.
+CREATE PROCEDURE SP_LACTURE_BOARD_LIST_BY_GroupID(IN GroupID INT, IN TableName VARCHAR(50))
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT ID, Subject, Writer, Viewed, RegDate, Email, TreeID FROM `',
+		REPLACE(TableName, '`', '``'), '` WHERE GroupID = ? ORDER BY `Order` DESC');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING GroupID; DEALLOCATE PREPARE s;
+END //
+
+-- One post: 0 Writer, 1 Subject, 2 RegDate, 3 Content, 4 Viewed, 5 Email, 6 Format, 7 UserIP, 8 FileCount,
+-- 9 UserID, 10 UseAvatar, 11 AvatarExpression.
+CREATE PROCEDURE SP_LACTURE_GET_CONTENT(IN ID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT Writer, Subject, RegDate, Content, Viewed, Email, Format, UserIP, FileCount, ',
+		'UserID, UseAvatar, AvatarExpression FROM `', REPLACE(TableName, '`', '``'), '` WHERE ID = ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING ID; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_LACTURE_GET_FILEINFO(IN ID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @lacture_sql = CONCAT('SELECT blfFileName, blfSize FROM `', REPLACE(CONCAT(TableName, 'Files'), '`', '``'),
+		'` WHERE blfPID = ? ORDER BY blfID');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING ID; DEALLOCATE PREPARE s;
+END //
+
+-- A new thread at the top of the list; returns the post's ID.
+CREATE PROCEDURE SP_LACTURE_ADD_ROW(OUT RETURN_VALUE INT, IN SUBJECT VARCHAR(100), IN WRITER VARCHAR(20),
+	IN UserID VARCHAR(12), IN EMAIL VARCHAR(40), IN CONTENT LONGTEXT, IN PASSWORD VARCHAR(12), IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	SET @lacture_sql = CONCAT('INSERT INTO `', REPLACE(TableName, '`', '``'), '` (GroupID, `Order`, TreeID, Subject, ',
+		'Writer, UserID, Email, Content, Password, UserIP, Format, FileCount, UseAvatar, AvatarExpression) ',
+		'SELECT IFNULL(MAX(GroupID), 0) + 1, IFNULL(MAX(`Order`), 0) + 1, 0, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ? FROM `',
+		REPLACE(TableName, '`', '``'), '`');
+	PREPARE s FROM @lacture_sql;
+	EXECUTE s USING SUBJECT, WRITER, UserID, EMAIL, CONTENT, IFNULL(PASSWORD, ''), USERIP, FORMAT, FILECOUNT,
+		UseAvatar, AvatarExpression;
+	DEALLOCATE PREPARE s;
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+CREATE PROCEDURE SP_LACTURE_MODIFY_ROW(IN ID BIGINT, IN SUBJECT VARCHAR(100), IN CONTENT LONGTEXT, IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	SET @lacture_sql = CONCAT('UPDATE `', REPLACE(TableName, '`', '``'), '` SET Subject = ?, Content = ?, UserIP = ?, ',
+		'Format = ?, UseAvatar = ?, AvatarExpression = ?, FileCount = ? WHERE ID = ?');
+	PREPARE s FROM @lacture_sql;
+	EXECUTE s USING SUBJECT, CONTENT, USERIP, FORMAT, UseAvatar, AvatarExpression, FILECOUNT, ID;
+	DEALLOCATE PREPARE s;
+END //
+
+-- A reply in the thread of post ID, just under it; returns the reply's ID.
+CREATE PROCEDURE SP_LACTURE_INSERT_REPLY_ROW(OUT RETURN_VALUE INT, IN ID BIGINT, IN SUBJECT VARCHAR(100),
+	IN WRITER VARCHAR(20), IN EMAIL VARCHAR(40), IN CONTENT LONGTEXT, IN UserID VARCHAR(20), IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	DECLARE t VARCHAR(110) DEFAULT CONCAT('`', REPLACE(TableName, '`', '``'), '`');
+	SET @lacture_sql = CONCAT('SELECT GroupID, `Order`, TreeID INTO @lacture_group, @lacture_order, @lacture_tree FROM ',
+		t, ' WHERE ID = ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING ID; DEALLOCATE PREPARE s;
+	SET @lacture_sql = CONCAT('UPDATE ', t, ' SET `Order` = `Order` + 1 WHERE `Order` >= ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING @lacture_order; DEALLOCATE PREPARE s;
+	SET @lacture_sql = CONCAT('INSERT INTO ', t, ' (GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, ',
+		'UserIP, Format, FileCount, UseAvatar, AvatarExpression) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)');
+	PREPARE s FROM @lacture_sql;
+	EXECUTE s USING @lacture_group, @lacture_order, @lacture_tree + 1, SUBJECT, WRITER, UserID, EMAIL, CONTENT, USERIP,
+		FORMAT, FILECOUNT, UseAvatar, AvatarExpression;
+	DEALLOCATE PREPARE s;
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+-- Deletes post FeedID unless it has replies (the post under it is deeper): then returns -1.
+CREATE PROCEDURE SP_LACTURE_BOARD_DELETE_ONE(OUT RETURN_VALUE INT, IN FeedID INT, IN FeedGroupID INT,
+	IN TableName VARCHAR(50))
+BEGIN
+	DECLARE t VARCHAR(110) DEFAULT CONCAT('`', REPLACE(TableName, '`', '``'), '`');
+	SET @lacture_order = NULL, @lacture_tree = NULL, @lacture_next = NULL;
+	SET @lacture_sql = CONCAT('SELECT `Order`, TreeID INTO @lacture_order, @lacture_tree FROM ', t,
+		' WHERE ID = ? AND GroupID = ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING FeedID, FeedGroupID; DEALLOCATE PREPARE s;
+	SET @lacture_sql = CONCAT('SELECT TreeID INTO @lacture_next FROM ', t, ' WHERE `Order` < ? ORDER BY `Order` DESC LIMIT 1');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING @lacture_order; DEALLOCATE PREPARE s;
+	IF @lacture_next > @lacture_tree THEN
+		SET RETURN_VALUE = -1;
+	ELSE
+		SET @lacture_sql = CONCAT('DELETE FROM ', t, ' WHERE ID = ?');
+		PREPARE s FROM @lacture_sql; EXECUTE s USING FeedID; DEALLOCATE PREPARE s;
+		SET RETURN_VALUE = 1;
+	END IF;
+END //
+
+CREATE PROCEDURE SP_LACTURE_INCREASE_VISTED(IN ID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @lacture_sql = CONCAT('UPDATE `', REPLACE(TableName, '`', '``'), '` SET Viewed = Viewed + 1 WHERE ID = ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING ID; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_LACTURE_SAVE_FRAG_BOARD_SETTING(IN moduleId INT, IN bbsId INT, IN fragBoardType TINYINT UNSIGNED,
+	IN openWindowAtStart BOOLEAN)
+BEGIN
+	REPLACE INTO FragBoardSettings (ModuleID, bbsId, fragBoardType, openWindowAtStart)
+	VALUES (moduleId, bbsId, fragBoardType, openWindowAtStart);
+END //
+
+CREATE PROCEDURE SP_LACTURE_DELETE_FRAG_BOARD_SETTING(IN moduleId INT)
+BEGIN
+	DELETE FROM FragBoardSettings WHERE FragBoardSettings.ModuleID = moduleId;
+END //
+
+CREATE PROCEDURE SP_LACTURE_GET_FRAG_BOARD_SETTING(IN ModuleID INT)
+BEGIN
+	SELECT f.fragBoardType, f.bbsId, f.openWindowAtStart FROM FragBoardSettings f WHERE f.ModuleID = ModuleID;
+END //
+
+DELIMITER ;
+
+INSERT INTO BBSInfo (BBSID, BBSSubject, BBSTable, BBSHtml, BBSRoles, BBSType, BBSPageNameContent, BBSPageNameEdit,
+	BBSPageNameList, BBSPageNameReply, BBSPageNameWrite) VALUES
+	(1, '강좌 게시판', 'Lacture01', '', 'Administrators;', 0,
+		'강좌게시판_내용', '강좌게시판_수정', '강좌게시판_목록', '강좌게시판_답변', '강좌게시판_쓰기'),
+	(2, '클럽 공지사항', 'ClubMainAnnouncement01', '', 'Administrators;', 1,
+		'클럽일반보드_내용', '클럽일반보드_수정', '클럽일반보드_목록', '클럽일반보드_답변', '클럽일반보드_쓰기');
+CALL LactureCreateBoard('Lacture01');
+CALL LactureCreateBoard('ClubMainAnnouncement01');
+
+INSERT INTO Lacture01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, Format, RegDate) VALUES
+	(1, 1, 2, 0, 'ASP.NET 강좌를 시작합니다', '관리자', 'admin', 'admin@127.0.0.1', '첫 강좌입니다.\n질문은 답글로 남겨 주세요.', 0, '2004-03-02 10:00:00'),
+	(2, 1, 1, 1, '[Re]ASP.NET 강좌를 시작합니다', '회원', 'member', 'member@127.0.0.1', '잘 부탁드립니다.', 0, '2004-03-03 09:00:00'),
+	(3, 2, 3, 0, 'HTML로 쓴 강좌', '관리자', 'admin', 'admin@127.0.0.1', '<b>굵은 글씨</b>로 쓴 <i>HTML</i> 본문입니다.', 1, '2004-03-05 11:00:00');
+INSERT INTO ClubMainAnnouncement01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, Format, RegDate) VALUES
+	(1, 1, 1, 0, '클럽 서비스를 시작합니다', '관리자', 'admin', 'admin@127.0.0.1', '누구나 클럽을 만들 수 있습니다.', 0, '2004-03-01 09:00:00');
+
+-- == issue 14: home, sign-in, joining, users, admin settings, announcements, contacts, documents ==
+-- Users/Roles/GlobalSettings/ModuleSettings are the framework's tables; these procedures read and write them.
+-- The sign-in page (로그인) keeps module 22 (Home/Login.ascx); the framework's stand-in module 23 goes. The home
+-- page's board fragment (module 14) is not output-cached: its popup links call a script the module registers
+-- on the page, which a cached copy of the module would lack. It shows board 1 with popup links.
+DELETE FROM Modules WHERE ModuleID = 23;
+UPDATE Modules SET CacheTime = 0 WHERE ModuleID = 14;
+INSERT INTO FragBoardSettings (ModuleID, bbsId, fragBoardType, openWindowAtStart) VALUES (14, 1, 0, 0);
+
+-- Addresses the joining page finds by the name of their dong (WebServices/Joining.asmx GetZipAddrs).
+CREATE TABLE ZipCodes (
+	ZipNumber	CHAR(7) NOT NULL,
+	Dong		VARCHAR(50) NOT NULL,
+	Address		VARCHAR(200) NOT NULL,
+	KEY (Dong)
+);
+
+CREATE TABLE Announcements (
+	ItemID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ModuleID	INT NOT NULL,
+	Title		VARCHAR(150) NOT NULL,
+	Description	VARCHAR(2000) NOT NULL,
+	CreatedDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE Contacts (
+	ItemID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ModuleID	INT NOT NULL,
+	Name		VARCHAR(50) NOT NULL,
+	Role		VARCHAR(100) NOT NULL,
+	Email		VARCHAR(100) NOT NULL,
+	Contact1	VARCHAR(250) NOT NULL,
+	Contact2	VARCHAR(250) NOT NULL
+);
+
+-- Stored documents (ViewDocument.aspx?DocumentId=N).
+CREATE TABLE Documents (
+	DocumentID	INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	FileName	VARCHAR(250) NOT NULL,
+	ContentType	VARCHAR(50) NOT NULL,
+	Content		LONGBLOB NOT NULL,
+	ContentSize	INT NOT NULL
+);
+
+INSERT INTO ZipCodes VALUES
+	('135-080', '역삼동', '서울시 강남구 역삼동'),
+	('135-081', '역삼1동', '서울시 강남구 역삼1동'),
+	('137-070', '서초동', '서울시 서초구 서초동'),
+	('100-011', '충무로1가', '서울시 중구 충무로1가');
+
+INSERT INTO Announcements (ModuleID, Title, Description, CreatedDate) VALUES
+	(42, 'PelvoRa를 열었습니다', '강좌, 자료실, 클럽, 쇼핑, 메일을 쓸 수 있습니다.', '2004-03-01 09:00:00'),
+	(42, '회원 가입 안내', '회원가입 페이지에서 가입하시면 메일과 마이페이지를 쓰실 수 있습니다.', '2004-03-02 09:00:00');
+
+INSERT INTO Contacts (ModuleID, Name, Role, Email, Contact1, Contact2) VALUES
+	(43, '관리자', '운영', 'admin@127.0.0.1', '02-000-0000', ''),
+	(43, '회원', '강좌', 'member@127.0.0.1', '02-000-0001', '');
+
+INSERT INTO Documents (FileName, ContentType, Content, ContentSize)
+	SELECT d.FileName, d.ContentType, d.Content, LENGTH(d.Content)
+	FROM (SELECT 'PelvoRa.txt' AS FileName, 'text/plain; charset=utf-8' AS ContentType,
+		CAST('PelvoRa 이용 안내입니다.' AS BINARY) AS Content) d;
+
+DELIMITER //
+
+-- The user's ID when the ID and password fit (UsersDB.Login); no row otherwise.
+CREATE PROCEDURE UserLogin(IN UserID VARCHAR(12), IN Password VARCHAR(20))
+BEGIN
+	SELECT u.UserID FROM Users u WHERE u.UserID = UserID AND u.Password = Password;
+END //
+
+CREATE PROCEDURE GetSingleUser(IN UserID VARCHAR(12))
+BEGIN
+	SELECT u.* FROM Users u WHERE u.UserID = UserID;
+END //
+
+CREATE PROCEDURE JoiningCountUserID(IN UserID VARCHAR(12))
+BEGIN
+	SELECT COUNT(*) FROM Users u WHERE u.UserID = UserID;
+END //
+
+CREATE PROCEDURE JoiningGetZipAddress(IN Dong VARCHAR(50))
+BEGIN
+	SELECT z.ZipNumber, z.Address FROM ZipCodes z WHERE z.Dong LIKE CONCAT(Dong, '%') ORDER BY z.ZipNumber;
+END //
+
+-- -1: the ID exists; -2: the resident number (Joomin) exists; 0: added.
+CREATE PROCEDURE JoiningAddUser(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Name VARCHAR(20), IN Email VARCHAR(100),
+	IN Password VARCHAR(20), IN Joomin CHAR(14), IN Birthday DATETIME, IN ZipNumber CHAR(7), IN Phone VARCHAR(20),
+	IN Address1 VARCHAR(100), IN Address2 VARCHAR(100), IN UserDirectory VARCHAR(50))
+BEGIN
+	IF EXISTS (SELECT 1 FROM Users u WHERE u.UserID = UserID) THEN
+		SET RETURN_VALUE = -1;
+	ELSEIF EXISTS (SELECT 1 FROM Users u WHERE u.Joomin = Joomin) THEN
+		SET RETURN_VALUE = -2;
+	ELSE
+		INSERT INTO Users (UserID, Password, Name, Email, Joomin, Birthday, ZipNumber, Phone, Address1, Address2, UserDirectory)
+		VALUES (UserID, Password, Name, Email, Joomin, Birthday, ZipNumber, Phone, Address1, Address2, UserDirectory);
+		SET RETURN_VALUE = 0;
+	END IF;
+END //
+
+-- -2: the new resident number is another user's; 0: changed.
+CREATE PROCEDURE JoiningModifyUserInfo(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Name VARCHAR(20),
+	IN Email VARCHAR(100), IN Password VARCHAR(20), IN Joomin CHAR(14), IN Birthday DATETIME, IN ZipNumber CHAR(7),
+	IN Phone VARCHAR(20), IN Address1 VARCHAR(100), IN Address2 VARCHAR(100), IN JoominChanged BOOLEAN)
+BEGIN
+	IF JoominChanged AND EXISTS (SELECT 1 FROM Users u WHERE u.Joomin = Joomin AND u.UserID <> UserID) THEN
+		SET RETURN_VALUE = -2;
+	ELSE
+		UPDATE Users u SET u.Name = Name, u.Email = Email, u.Password = Password, u.Joomin = Joomin,
+			u.Birthday = Birthday, u.ZipNumber = ZipNumber, u.Phone = Phone, u.Address1 = Address1,
+			u.Address2 = Address2
+		WHERE u.UserID = UserID;
+		SET RETURN_VALUE = 0;
+	END IF;
+END //
+
+CREATE PROCEDURE GetGlobalSetting(IN SettingName VARCHAR(50))
+BEGIN
+	SELECT g.SettingValue FROM GlobalSettings g WHERE g.SettingName = SettingName;
+END //
+
+CREATE PROCEDURE SaveGlobalSetting(IN SettingName VARCHAR(50), IN SettingValue TEXT)
+BEGIN
+	INSERT INTO GlobalSettings (SettingName, SettingValue) VALUES (SettingName, SettingValue)
+	ON DUPLICATE KEY UPDATE SettingValue = VALUES(SettingValue);
+END //
+
+CREATE PROCEDURE GetPortalRoles(IN PortalID INT)
+BEGIN
+	SELECT r.RoleID, r.RoleName FROM Roles r WHERE r.PortalID = PortalID ORDER BY r.RoleID;
+END //
+
+CREATE PROCEDURE UpdateModuleSetting(IN ModuleID INT, IN SettingName VARCHAR(50), IN SettingValue VARCHAR(1500))
+BEGIN
+	INSERT INTO ModuleSettings (ModuleID, SettingName, SettingValue) VALUES (ModuleID, SettingName, SettingValue)
+	ON DUPLICATE KEY UPDATE SettingValue = VALUES(SettingValue);
+END //
+
+CREATE PROCEDURE GetAnnouncements(IN ModuleID INT)
+BEGIN
+	SELECT a.Title, a.Description, a.CreatedDate FROM Announcements a WHERE a.ModuleID = ModuleID
+	ORDER BY a.CreatedDate DESC;
+END //
+
+CREATE PROCEDURE GetContacts(IN ModuleID INT)
+BEGIN
+	SELECT c.Name, c.Role, c.Email, c.Contact1, c.Contact2 FROM Contacts c WHERE c.ModuleID = ModuleID
+	ORDER BY c.ItemID;
+END //
+
+CREATE PROCEDURE GetDocumentContent(IN DocumentID INT)
+BEGIN
+	SELECT d.FileName, d.ContentType, d.Content, d.ContentSize FROM Documents d WHERE d.DocumentID = DocumentID;
+END //
+
+DELIMITER ;
+
+-- == issue 17: clubs ==
+-- Clubs (ClubsDB; Clubs/*, Templates/ClubsTemplate01). A club belongs to a class (ClubClasses) and has members
+-- (ClubUsers: Agreement 1 = member, 0 = waiting for the sysop's approval; withdrawing or being expelled deletes the
+-- row), so Club_CheckClubUser returns 1 (member), 0 (waiting) or -1 (not a member). ClubsDB.CreateNewClub makes a
+-- club with Club_NewClubInfoAdd (a name already used: RETURN_VALUE -1, nothing made), then five boards
+-- (ClubsBoardInfo rows, SortOrder 0..4, Club_BoardInfoAdd) with their tables (Club_CreateBoardTable), the sysop as
+-- first member (Club_UserJoin) and the folder /Clubs/ClubsDir/clubId_<id>/; RemoveClub undoes it (Club_DeleteClub,
+-- Club_RemoveClubBoard).
+--
+-- Club boards (for BoardClubDB and its SP_Club_* procedures): board <ID> of ClubsBoardInfo keeps its posts in the
+-- table TableName = FrontTableName of its club ('Club<clubId>_') + '01'..'05', and their attachments in
+-- `<TableName>Files`; both are made by Club_CreateBoardTable:
+--   <TableName>:      PID BIGINT AUTO_INCREMENT key; MID INT = the thread (PID of its first post); LinkID INT = the
+--                     place in the list (lists show LinkID descending: a new post takes the highest LinkID + 1, a
+--                     reply the place just under its parent, the rows below moving down one); TreeID INT = reply
+--                     depth (0 = first post); Subject VARCHAR(100); Writer VARCHAR(20); UserID VARCHAR(20);
+--                     Email VARCHAR(40); Content LONGTEXT; Password VARCHAR(12); UserIP VARCHAR(20);
+--                     Format TINYINT UNSIGNED (0 text, 1 HTML); FileCount TINYINT UNSIGNED; UseAvatar BOOLEAN;
+--                     AvatarExpression TINYINT UNSIGNED; Visited INT; RegDate DATETIME.
+--                     ClubsDB.GetBoardListUsingTop reads PID, MID, Subject, Writer, Visited, RegDate by LinkID desc;
+--                     BoardClubDB.GetSqlRecentSubject reads Subject, Writer, TreeID by LinkID desc.
+--   <TableName>Files: blfID INT AUTO_INCREMENT key, blfPID BIGINT (the post), blfFileName CHAR(30), blfSize INT,
+--                     blfContent LONGBLOB.
+-- ClubsBoardInfo holds what SP_Club_GET_BOARD_INFO returns (ID, Subject, TableName, Html, DisplayType, Image,
+-- ImageHeadName, CssClassHead, Type, PageName*); Type 0 일반, 1 공지사항, 2 가입인사, 3 탈퇴인사.
+-- The club announcements (FragAnnouncements) are the posts of lecture board 2, table ClubMainAnnouncement01 (issue 15).
+CREATE TABLE ClubClasses (
+	ID		INT NOT NULL PRIMARY KEY,
+	Name		VARCHAR(50) NOT NULL,
+	ImagePath	VARCHAR(100) NOT NULL
+);
+
+CREATE TABLE Clubs (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	Subject		VARCHAR(50) NOT NULL,
+	ClassID		INT NOT NULL,
+	PublicType	TINYINT UNSIGNED NOT NULL,		-- 0 Free, 1 공개, 2 비공개 (joining waits for the sysop)
+	SysopID		VARCHAR(12) NOT NULL,
+	ViceSysopIDs	VARCHAR(50) NOT NULL DEFAULT '',	-- ';'-separated
+	IntroHtml	VARCHAR(500) NOT NULL,
+	MainHtml	MEDIUMTEXT NOT NULL,			-- the home page's skin when SkinType is 0
+	SkinType	TINYINT UNSIGNED NOT NULL DEFAULT 1,	-- n > 0: the n-th skin file of appSettings ClubSkinTypes
+	FrontTableName	VARCHAR(30) NOT NULL DEFAULT '',
+	CreatedDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE ClubUsers (
+	ClubID			INT NOT NULL,
+	UserID			VARCHAR(12) NOT NULL,
+	SelfIntroduction	VARCHAR(300) NOT NULL,
+	OpenInformations	VARCHAR(200) NOT NULL,		-- labels of appSettings ClubUserOpenInformations, ';'-separated
+	Agreement		BOOLEAN NOT NULL,
+	VisitedCount		INT NOT NULL DEFAULT 0,
+	JoinDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	PRIMARY KEY (ClubID, UserID)
+);
+
+CREATE TABLE ClubsBoardInfo (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ClubID		INT NOT NULL,
+	SortOrder	INT NOT NULL,
+	Subject		VARCHAR(50) NOT NULL,
+	TableName	VARCHAR(50) NOT NULL,
+	Html		MEDIUMTEXT NOT NULL,
+	DisplayType	TINYINT UNSIGNED NOT NULL DEFAULT 0,
+	Image		VARCHAR(80) NOT NULL DEFAULT '',
+	ImageHeadName	VARCHAR(40) NOT NULL DEFAULT '',
+	CssClassHead	VARCHAR(20) NOT NULL DEFAULT '',
+	Type		TINYINT UNSIGNED NOT NULL DEFAULT 0,
+	PageNameContent	VARCHAR(50) NOT NULL,
+	PageNameEdit	VARCHAR(50) NOT NULL,
+	PageNameList	VARCHAR(50) NOT NULL,
+	PageNameReply	VARCHAR(50) NOT NULL,
+	PageNameWrite	VARCHAR(50) NOT NULL,
+	KEY (ClubID)
+);
+
+-- The club side menu (Clubs/SubClubMenu: board choice kept in dlIdx2) above the member list and the board list.
+INSERT INTO Modules VALUES
+	(350, 35, 0, 'ContentPane', '클럽 메뉴', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;'),
+	(360, 36, 0, 'ContentPane', '클럽 메뉴', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;');
+
+DELIMITER //
+
+CREATE PROCEDURE Club_NewClubInfoAdd(IN Subject VARCHAR(50), IN ClassID INT, IN PublicType TINYINT UNSIGNED,
+	IN SysopID VARCHAR(12), IN IntroHtml VARCHAR(500), OUT FrontTableName VARCHAR(30), OUT RETURN_VALUE INT)
+BEGIN
+	IF EXISTS (SELECT 1 FROM Clubs c WHERE c.Subject = Subject) THEN
+		SET RETURN_VALUE = -1;
+	ELSE
+		INSERT INTO Clubs (Subject, ClassID, PublicType, SysopID, IntroHtml, MainHtml)
+		VALUES (Subject, ClassID, PublicType, SysopID, IntroHtml, '');
+		SET RETURN_VALUE = LAST_INSERT_ID();
+		SET FrontTableName = CONCAT('Club', RETURN_VALUE, '_');
+		UPDATE Clubs c SET c.FrontTableName = FrontTableName WHERE c.ID = RETURN_VALUE;
+	END IF;
+END //
+
+-- ClubID is -1 after a refused name: nothing is added.
+CREATE PROCEDURE Club_BoardInfoAdd(IN ClubID INT, IN Subject VARCHAR(50), IN TableName VARCHAR(50), IN Html MEDIUMTEXT,
+	IN DisplayType TINYINT UNSIGNED, IN Image VARCHAR(80), IN ImageHeadName VARCHAR(40), IN CssClassHead VARCHAR(20),
+	IN Type TINYINT UNSIGNED, IN PageNameList VARCHAR(50), IN PageNameWrite VARCHAR(50), IN PageNameEdit VARCHAR(50),
+	IN PageNameReply VARCHAR(50), IN PageNameContent VARCHAR(50), IN SortOrder INT)
+BEGIN
+	IF ClubID > 0 THEN
+		INSERT INTO ClubsBoardInfo (ClubID, SortOrder, Subject, TableName, Html, DisplayType, Image, ImageHeadName,
+			CssClassHead, Type, PageNameContent, PageNameEdit, PageNameList, PageNameReply, PageNameWrite)
+		VALUES (ClubID, SortOrder, Subject, TableName, Html, DisplayType, Image, ImageHeadName, CssClassHead, Type,
+			PageNameContent, PageNameEdit, PageNameList, PageNameReply, PageNameWrite);
+	END IF;
+END //
+
+-- The post table and Files table of a board that Club_BoardInfoAdd added (the shape is described above).
+CREATE PROCEDURE Club_CreateBoardTable(IN TableName VARCHAR(50))
+BEGIN
+	IF EXISTS (SELECT 1 FROM ClubsBoardInfo b WHERE b.TableName = TableName) THEN
+		SET @club_sql = CONCAT('CREATE TABLE `', REPLACE(TableName, '`', '``'), '` (',
+			'PID BIGINT NOT NULL AUTO_INCREMENT PRIMARY KEY, MID INT NOT NULL, LinkID INT NOT NULL, ',
+			'TreeID INT NOT NULL DEFAULT 0, Subject VARCHAR(100) NOT NULL, Writer VARCHAR(20) NOT NULL, ',
+			'UserID VARCHAR(20) NOT NULL DEFAULT '''', Email VARCHAR(40) NOT NULL DEFAULT '''', Content LONGTEXT NOT NULL, ',
+			'Password VARCHAR(12) NOT NULL DEFAULT '''', UserIP VARCHAR(20) NOT NULL DEFAULT '''', ',
+			'Format TINYINT UNSIGNED NOT NULL DEFAULT 0, FileCount TINYINT UNSIGNED NOT NULL DEFAULT 0, ',
+			'UseAvatar BOOLEAN NOT NULL DEFAULT 0, AvatarExpression TINYINT UNSIGNED NOT NULL DEFAULT 0, ',
+			'Visited INT NOT NULL DEFAULT 0, RegDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP, KEY (MID), KEY (LinkID))');
+		PREPARE s FROM @club_sql; EXECUTE s; DEALLOCATE PREPARE s;
+		SET @club_sql = CONCAT('CREATE TABLE `', REPLACE(CONCAT(TableName, 'Files'), '`', '``'), '` (',
+			'blfID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, blfPID BIGINT NOT NULL, blfFileName CHAR(30) NOT NULL, ',
+			'blfSize INT NOT NULL, blfContent LONGBLOB NOT NULL, KEY (blfPID))');
+		PREPARE s FROM @club_sql; EXECUTE s; DEALLOCATE PREPARE s;
+	END IF;
+END //
+
+CREATE PROCEDURE Club_UserJoin(IN ClubID INT, IN UserID VARCHAR(12), IN SelfIntroduction VARCHAR(300),
+	IN OpenInformations VARCHAR(200), IN Agreement BOOLEAN)
+BEGIN
+	IF ClubID > 0 THEN
+		INSERT INTO ClubUsers (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement)
+		VALUES (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement);
+	END IF;
+END //
+
+CREATE PROCEDURE Club_JoinClubUser(IN ClubID INT, IN UserID VARCHAR(12), IN SelfIntroduction VARCHAR(300),
+	IN OpenInformations VARCHAR(200), IN Agreement BOOLEAN, OUT RETURN_VALUE INT)
+BEGIN
+	INSERT INTO ClubUsers (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement)
+	VALUES (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement);
+	SET RETURN_VALUE = 1;
+END //
+
+CREATE PROCEDURE Club_CheckClubUser(IN ClubID INT, IN UserID VARCHAR(12), OUT RETURN_VALUE INT)
+BEGIN
+	DECLARE agreed BOOLEAN;
+	SET agreed = (SELECT m.Agreement FROM ClubUsers m WHERE m.ClubID = ClubID AND m.UserID = UserID);
+	SET RETURN_VALUE = IF(agreed IS NULL, -1, IF(agreed, 1, 0));
+END //
+
+-- 1 withdrawn, 0 not a member, -2 the sysop (who stays).
+CREATE PROCEDURE Club_WithdrawalFromClub(IN ClubID INT, IN UserID VARCHAR(12), OUT RETURN_VALUE INT)
+BEGIN
+	IF EXISTS (SELECT 1 FROM Clubs c WHERE c.ID = ClubID AND c.SysopID = UserID) THEN
+		SET RETURN_VALUE = -2;
+	ELSE
+		DELETE FROM ClubUsers WHERE ClubUsers.ClubID = ClubID AND ClubUsers.UserID = UserID;
+		SET RETURN_VALUE = IF(ROW_COUNT() > 0, 1, 0);
+	END IF;
+END //
+
+CREATE PROCEDURE Club_UserAgreement(IN ClubID INT, IN UserID VARCHAR(12))
+BEGIN
+	UPDATE ClubUsers m SET m.Agreement = 1 WHERE m.ClubID = ClubID AND m.UserID = UserID;
+END //
+
+CREATE PROCEDURE Club_UpdateMemberInfo(IN ClubID INT, IN UserID VARCHAR(12), IN SelfIntroduction VARCHAR(300),
+	IN OpenInformations VARCHAR(200))
+BEGIN
+	UPDATE ClubUsers m SET m.SelfIntroduction = SelfIntroduction, m.OpenInformations = OpenInformations
+	WHERE m.ClubID = ClubID AND m.UserID = UserID;
+END //
+
+CREATE PROCEDURE Club_UserVisitedCountIncrease(IN UserID VARCHAR(12), IN ClubID INT)
+BEGIN
+	UPDATE ClubUsers m SET m.VisitedCount = m.VisitedCount + 1 WHERE m.ClubID = ClubID AND m.UserID = UserID;
+END //
+
+-- The clubs the user belongs to (ClubsTemplate01's "my clubs", MyPage/MyPageMain).
+CREATE PROCEDURE Club_GetUserClubs(IN UserID VARCHAR(12))
+BEGIN
+	SELECT c.ID AS ClubID, c.Subject, c.PublicType, m.JoinDate, m.VisitedCount
+	FROM ClubUsers m JOIN Clubs c ON c.ID = m.ClubID
+	WHERE m.UserID = UserID AND m.Agreement = 1
+	ORDER BY c.Subject;
+END //
+
+-- The sysop's Name and Email come from Users; MemberCount counts the approved members.
+CREATE PROCEDURE Club_GetClub(IN ClubID INT)
+BEGIN
+	SELECT c.Subject, c.SysopID, c.ViceSysopIDs, u.Name, u.Email,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount,
+		c.CreatedDate, c.FrontTableName, c.IntroHtml, c.MainHtml, c.SkinType AS skinType, c.ClassID, c.PublicType
+	FROM Clubs c LEFT JOIN Users u ON u.UserID = c.SysopID
+	WHERE c.ID = ClubID;
+END //
+
+CREATE PROCEDURE Club_UpdateClub(IN ID INT, IN Subject VARCHAR(50), IN ClassID INT, IN PublicType TINYINT UNSIGNED,
+	IN SysopID VARCHAR(12), IN ViceSysopIDs VARCHAR(50), IN IntroHtml VARCHAR(500), IN MainHtml MEDIUMTEXT,
+	IN SkinType TINYINT UNSIGNED)
+BEGIN
+	UPDATE Clubs c SET c.Subject = Subject, c.ClassID = ClassID, c.PublicType = PublicType, c.SysopID = SysopID,
+		c.ViceSysopIDs = ViceSysopIDs, c.IntroHtml = IntroHtml, c.MainHtml = MainHtml, c.SkinType = SkinType
+	WHERE c.ID = ID;
+END //
+
+CREATE PROCEDURE Club_DeleteClub(IN ClubID INT)
+BEGIN
+	DELETE FROM ClubUsers WHERE ClubUsers.ClubID = ClubID;
+	DELETE FROM ClubsBoardInfo WHERE ClubsBoardInfo.ClubID = ClubID;
+	DELETE FROM Clubs WHERE Clubs.ID = ClubID;
+END //
+
+CREATE PROCEDURE Club_RemoveClubBoard(IN TableName VARCHAR(50))
+BEGIN
+	SET @club_sql = CONCAT('DROP TABLE IF EXISTS `', REPLACE(TableName, '`', '``'), '`, `',
+		REPLACE(CONCAT(TableName, 'Files'), '`', '``'), '`');
+	PREPARE s FROM @club_sql; EXECUTE s; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE Club_GetBoardList(IN ClubID INT)
+BEGIN
+	SELECT b.ID, b.Subject, b.Type, b.TableName FROM ClubsBoardInfo b WHERE b.ClubID = ClubID ORDER BY b.SortOrder;
+END //
+
+CREATE PROCEDURE Club_GetBoardBySortOrder(IN ClubID INT, IN SortOrder INT)
+BEGIN
+	SELECT b.TableName, b.ID AS id, b.Subject FROM ClubsBoardInfo b WHERE b.ClubID = ClubID AND b.SortOrder = SortOrder;
+END //
+
+CREATE PROCEDURE Club_UpdateBoardNameAndType(IN ID INT, IN Subject VARCHAR(50), IN Type TINYINT UNSIGNED)
+BEGIN
+	UPDATE ClubsBoardInfo b SET b.Subject = Subject, b.Type = Type WHERE b.ID = ID;
+END //
+
+-- The members (Agreement 1) with their Users row.
+CREATE PROCEDURE Club_GetClubUserList(IN ClubID INT)
+BEGIN
+	SELECT m.UserID, u.Name, u.Email, m.JoinDate, m.VisitedCount
+	FROM ClubUsers m JOIN Users u ON u.UserID = m.UserID
+	WHERE m.ClubID = ClubID AND m.Agreement = 1
+	ORDER BY m.JoinDate, m.UserID;
+END //
+
+CREATE PROCEDURE Club_GetWaitingUsers(IN ClubID INT)
+BEGIN
+	SELECT m.UserID, u.Name, m.SelfIntroduction, m.JoinDate
+	FROM ClubUsers m JOIN Users u ON u.UserID = m.UserID
+	WHERE m.ClubID = ClubID AND m.Agreement = 0
+	ORDER BY m.JoinDate, m.UserID;
+END //
+
+-- One member (or one waiting to join); Email, birthday and Phone are the columns ClubUserOpenInformations names.
+CREATE PROCEDURE Club_GetClubUserInfo(IN ClubID INT, IN UserID VARCHAR(12))
+BEGIN
+	SELECT u.Name, u.Email, u.Birthday AS birthday, u.Phone, m.OpenInformations, m.SelfIntroduction, m.Agreement
+	FROM ClubUsers m JOIN Users u ON u.UserID = m.UserID
+	WHERE m.ClubID = ClubID AND m.UserID = UserID;
+END //
+
+CREATE PROCEDURE Club_GetClassList()
+BEGIN
+	SELECT k.ID, k.Name, k.ImagePath FROM ClubClasses k ORDER BY k.ID;
+END //
+
+CREATE PROCEDURE Club_GetClass(IN ID INT)
+BEGIN
+	SELECT k.Name, k.ImagePath FROM ClubClasses k WHERE k.ID = ID;
+END //
+
+-- Club lists (ClubsMain, ClubClassList): ID, Subject, class, PublicType, sysop, MemberCount, CreatedDate, IntroHtml.
+CREATE PROCEDURE Club_GetClubList(IN ClassID INT)
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	WHERE c.ClassID = ClassID
+	ORDER BY c.Subject;
+END //
+
+CREATE PROCEDURE Club_GetClubListOrderByCreatedDate()
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	ORDER BY c.CreatedDate DESC, c.ID DESC
+	LIMIT 10;
+END //
+
+CREATE PROCEDURE Club_GetClubListOrderByMemberCount()
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	ORDER BY MemberCount DESC, c.ID
+	LIMIT 10;
+END //
+
+CREATE PROCEDURE Club_GetClubListWhereSubject(IN Subject VARCHAR(50))
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	WHERE c.Subject LIKE CONCAT('%', Subject, '%')
+	ORDER BY c.Subject;
+END //
+
+CREATE PROCEDURE Club_GetClubListWhereIntroHtml(IN IntroHtml VARCHAR(50))
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	WHERE c.IntroHtml LIKE CONCAT('%', IntroHtml, '%')
+	ORDER BY c.Subject;
+END //
+
+CREATE PROCEDURE Club_GetClubListWhereSysopId(IN SysopID VARCHAR(12))
+BEGIN
+	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
+	WHERE c.SysopID = SysopID
+	ORDER BY c.Subject;
+END //
+
+DELIMITER ;
+
+-- Classes and three clubs of our own (Free, 공개, 비공개), each with its five boards and their tables; a few posts.
+INSERT INTO ClubClasses VALUES
+	(1, '컴퓨터/인터넷', '/Clubs/Images/ClubClass.gif'),
+	(2, '문화/예술', '/Clubs/Images/ClubClass.gif'),
+	(3, '스포츠/레저', '/Clubs/Images/ClubClass.gif');
+
+INSERT INTO Clubs (ID, Subject, ClassID, PublicType, SysopID, ViceSysopIDs, IntroHtml, MainHtml, SkinType, FrontTableName, CreatedDate) VALUES
+	(1, '닷넷 개발자 모임', 1, 0, 'admin', 'member;', 'ASP.NET과 C#을 함께 공부하는 모임입니다.', '', 1, 'Club1_', '2004-03-05 10:00:00'),
+	(2, '주말 산행', 3, 1, 'member', '', '주말마다 가까운 산에 오릅니다.', '', 1, 'Club2_', '2004-03-10 10:00:00'),
+	(3, '비밀 독서회', 2, 2, 'admin', '', '한 달에 한 권, 함께 읽고 이야기합니다.', '', 1, 'Club3_', '2004-03-15 10:00:00');
+
+INSERT INTO ClubUsers (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement, JoinDate) VALUES
+	(1, 'admin', '모임을 만든 사람입니다.', '이메일', 1, '2004-03-05 10:00:00'),
+	(1, 'member', 'C#을 배우고 있습니다.', '이메일;생일', 1, '2004-03-06 10:00:00'),
+	(2, 'member', '산을 좋아합니다.', '', 1, '2004-03-10 10:00:00'),
+	(3, 'admin', '', '', 1, '2004-03-15 10:00:00');
+
+INSERT INTO ClubsBoardInfo (ClubID, SortOrder, Subject, TableName, Html, Type, PageNameContent, PageNameEdit,
+	PageNameList, PageNameReply, PageNameWrite)
+SELECT c.ID, n.i - 1, IF(n.i = 1, '공지사항', CONCAT('게시판', n.i)), CONCAT(c.FrontTableName, '0', n.i), '', IF(n.i = 1, 1, 0),
+	'클럽보드_내용', '클럽보드_수정', '클럽보드_목록', '클럽보드_답변', '클럽보드_쓰기'
+FROM Clubs c JOIN (SELECT 1 AS i UNION SELECT 2 UNION SELECT 3 UNION SELECT 4 UNION SELECT 5) n
+ORDER BY c.ID, n.i;
+
+DELIMITER //
+BEGIN NOT ATOMIC
+	FOR b IN (SELECT TableName FROM ClubsBoardInfo) DO
+		CALL Club_CreateBoardTable(b.TableName);
+	END FOR;
+END //
+DELIMITER ;
+
+INSERT INTO Club1_01 (PID, MID, LinkID, TreeID, Subject, Writer, UserID, Email, Content, RegDate) VALUES
+	(1, 1, 1, 0, '모임을 시작합니다', '관리자', 'admin', 'admin@127.0.0.1', '매주 금요일에 모입니다.', '2004-03-05 11:00:00');
+INSERT INTO Club1_02 (PID, MID, LinkID, TreeID, Subject, Writer, UserID, Email, Content, RegDate) VALUES
+	(1, 1, 2, 0, 'DataGrid 질문입니다', '회원', 'member', 'member@127.0.0.1', '페이지 넘기기는 어떻게 하나요?', '2004-03-06 11:00:00'),
+	(2, 1, 1, 1, '[Re]DataGrid 질문입니다', '관리자', 'admin', 'admin@127.0.0.1', 'PageIndexChanged를 처리하세요.', '2004-03-06 12:00:00');
+
+INSERT INTO ClubMainAnnouncement01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, Format, RegDate) VALUES
+	(101, 101, 101, 0, '새 클럽 "닷넷 개발자 모임"이 열렸습니다', '관리자', 'admin', 'admin@127.0.0.1', '많이 참여해 주세요.', 0, '2004-03-05 12:00:00');
+
+-- == issue 19: my page, plans, short messages, avatars ==
+-- MyPageDB: a user's plan of a day (DailyPlans: one row per user and day) and the short messages users send each
+-- other (UserMessages; "new" messages are those received today).
+CREATE TABLE DailyPlans (
+	rtUserID	VARCHAR(12) NOT NULL,
+	rtDate		DATETIME NOT NULL,
+	rtNote		MEDIUMTEXT NOT NULL,
+	PRIMARY KEY (rtUserID, rtDate)
+);
+
+CREATE TABLE UserMessages (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ReciveUserID	VARCHAR(12) NOT NULL,
+	SendUserID	VARCHAR(12) NOT NULL,
+	Message		MEDIUMTEXT NOT NULL,
+	RecivedDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (ReciveUserID)
+);
+
+-- AvatarDB: an avatar is the images of its items drawn in layers (z-index = LayerNum). An item sits at a position
+-- (PositionID 30, 40, ...: its front images take layers PositionID+0..9 in /Avatar/ImageSource/Pos<PositionID>;
+-- back images take layers 10..19 in /Avatar/ImageSource/Pos10, behind the body). Category 1 items make the default
+-- avatar; categories 3 and 4 are sold on the avatar page. AvatarPositionMaps: the item AccessoryID depends on the
+-- position PositionID (it goes when that position is emptied). AvatarPositionAction: picking an item at a position
+-- empties the target position. The expression is drawn over the face (layer 35).
+CREATE TABLE AvatarPositionDef (
+	PositionID		INT NOT NULL PRIMARY KEY,
+	Description		VARCHAR(50) NOT NULL,
+	ExclusiveCircumference	BOOLEAN NOT NULL DEFAULT 0	-- the position is never left empty
+);
+
+CREATE TABLE AvatarCategory (
+	ID		INT NOT NULL PRIMARY KEY,
+	Subject		VARCHAR(50) NOT NULL
+);
+
+CREATE TABLE AvatarItems (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ItemName	VARCHAR(50) NOT NULL,
+	PositionID	INT NOT NULL,
+	CategoryID	INT NOT NULL,
+	Cost		INT NOT NULL DEFAULT 0,
+	Sex		TINYINT UNSIGNED NOT NULL DEFAULT 0,	-- 0 공용, 1 남, 2 여
+	ThumbnailImage	VARCHAR(150) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE AvatarItemImages (
+	ItemID		INT NOT NULL,
+	LayerNum	INT NOT NULL,
+	ImageName	VARCHAR(150) NOT NULL,
+	KEY (ItemID)
+);
+
+CREATE TABLE AvatarPositionMaps (
+	PositionID	INT NOT NULL,
+	AccessoryID	INT NOT NULL
+);
+
+CREATE TABLE AvatarPositionAction (
+	PositionID		INT NOT NULL,
+	OccurrenceTime		VARCHAR(20) NOT NULL,
+	Action			VARCHAR(20) NOT NULL,
+	TargetCircumference	BOOLEAN NOT NULL DEFAULT 0,
+	TargetPositionID	INT NOT NULL
+);
+
+CREATE TABLE UserAvatar (
+	UserID		VARCHAR(12) NOT NULL,
+	ItemID		INT NOT NULL,
+	KEY (UserID)
+);
+
+CREATE TABLE AvatarExpression (
+	ID		INT NOT NULL PRIMARY KEY,
+	Description	VARCHAR(50) NOT NULL,
+	LayerNum	INT NOT NULL,
+	ImageName	VARCHAR(150) NOT NULL
+);
+
+INSERT INTO AvatarPositionDef VALUES
+	(30, '몸', 1),
+	(40, '머리', 0),
+	(50, '상의', 0),
+	(60, '하의', 0),
+	(70, '한벌옷', 0),
+	(80, '머리장식', 0);
+
+INSERT INTO AvatarCategory VALUES
+	(1, '기본'),
+	(3, '옷'),
+	(4, '소품');
+
+INSERT INTO AvatarItems (ID, ItemName, PositionID, CategoryID, Cost, Sex, ThumbnailImage) VALUES
+	(1, '기본 몸', 30, 1, 0, 0, '/Avatar/ImageSource/Pos30/item1.gif'),
+	(2, '기본 머리', 40, 1, 0, 0, '/Avatar/ImageSource/Pos40/item1.gif'),
+	(3, '기본 티셔츠', 50, 1, 0, 0, '/Avatar/ImageSource/Pos50/item1.gif'),
+	(4, '기본 바지', 60, 1, 0, 0, '/Avatar/ImageSource/Pos60/item1.gif'),
+	(5, '줄무늬 티셔츠', 50, 3, 100, 0, '/Avatar/ImageSource/Pos50/item2.gif'),
+	(6, '청바지', 60, 3, 150, 0, '/Avatar/ImageSource/Pos60/item2.gif'),
+	(7, '원피스', 70, 3, 300, 2, '/Avatar/ImageSource/Pos70/item1.gif'),
+	(8, '긴 머리', 40, 4, 200, 2, '/Avatar/ImageSource/Pos40/item2.gif'),
+	(9, '리본', 80, 4, 50, 2, '/Avatar/ImageSource/Pos80/item1.gif');
+
+INSERT INTO AvatarItemImages VALUES
+	(1, 30, '/Avatar/ImageSource/Pos30/item1.gif'),
+	(2, 41, '/Avatar/ImageSource/Pos40/item1.gif'),
+	(3, 51, '/Avatar/ImageSource/Pos50/item1.gif'),
+	(4, 50, '/Avatar/ImageSource/Pos60/item1.gif'),
+	(5, 51, '/Avatar/ImageSource/Pos50/item2.gif'),
+	(6, 50, '/Avatar/ImageSource/Pos60/item2.gif'),
+	(7, 71, '/Avatar/ImageSource/Pos70/item1.gif'),
+	(8, 41, '/Avatar/ImageSource/Pos40/item2.gif'),
+	(8, 15, '/Avatar/ImageSource/Pos10/item1.gif'),
+	(9, 82, '/Avatar/ImageSource/Pos80/item1.gif');
+
+INSERT INTO AvatarPositionMaps VALUES
+	(40, 9);
+
+INSERT INTO AvatarPositionAction VALUES
+	(50, 'pick', 'remove', 0, 70),
+	(60, 'pick', 'remove', 0, 70),
+	(70, 'pick', 'remove', 0, 50),
+	(70, 'pick', 'remove', 0, 60);
+
+-- The administrator wears his own avatar; the member has none yet (the default one is drawn).
+INSERT INTO UserAvatar VALUES
+	('admin', 1),
+	('admin', 8),
+	('admin', 5),
+	('admin', 6),
+	('admin', 9);
+
+INSERT INTO AvatarExpression VALUES
+	(1, '웃음', 35, '/Avatar/ImageSource/Expression/exp1.gif'),
+	(2, '슬픔', 35, '/Avatar/ImageSource/Expression/exp2.gif'),
+	(3, '화남', 35, '/Avatar/ImageSource/Expression/exp3.gif');
+
+DELIMITER //
+
+-- The plans of the month of Month (DailyPlanCalendar: ordinal 1 the day, 2 the note).
+CREATE PROCEDURE MyPageReadMonthList(IN UserID VARCHAR(12), IN Month DATETIME)
+BEGIN
+	SELECT p.rtUserID, p.rtDate, p.rtNote
+	FROM DailyPlans p
+	WHERE p.rtUserID = UserID
+		AND p.rtDate >= DATE_FORMAT(Month, '%Y-%m-01')
+		AND p.rtDate < DATE_FORMAT(Month, '%Y-%m-01') + INTERVAL 1 MONTH
+	ORDER BY p.rtDate;
+END //
+
+CREATE PROCEDURE MyPageGetDateContent(IN UserID VARCHAR(12), IN Date DATETIME)
+BEGIN
+	SELECT p.rtNote FROM DailyPlans p WHERE p.rtUserID = UserID AND p.rtDate = DATE(Date);
+END //
+
+CREATE PROCEDURE MyPageEnterContent(IN UserID VARCHAR(12), IN Date DATETIME, IN Note MEDIUMTEXT)
+BEGIN
+	INSERT INTO DailyPlans (rtUserID, rtDate, rtNote) VALUES (UserID, DATE(Date), Note)
+		ON DUPLICATE KEY UPDATE rtNote = Note;
+END //
+
+CREATE PROCEDURE MyPageDeleteDate(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Date DATETIME)
+BEGIN
+	DELETE FROM DailyPlans WHERE DailyPlans.rtUserID = UserID AND DailyPlans.rtDate = DATE(Date);
+	SET RETURN_VALUE = ROW_COUNT();
+END //
+
+CREATE PROCEDURE MyPageGetNewMessageCount(IN UserID VARCHAR(12))
+BEGIN
+	SELECT COUNT(*) FROM UserMessages m WHERE m.ReciveUserID = UserID AND m.RecivedDate >= CURDATE();
+END //
+
+CREATE PROCEDURE MyPageGetUserMessageList(IN UserID VARCHAR(12))
+BEGIN
+	SELECT m.ID, m.SendUserID, m.RecivedDate, m.Message, u.Name, u.Email
+	FROM UserMessages m
+		LEFT JOIN Users u ON u.UserID = m.SendUserID
+	WHERE m.ReciveUserID = UserID
+	ORDER BY m.ID DESC;
+END //
+
+-- -1 when no user has the ID ReciveUserID, else the new message's ID.
+CREATE PROCEDURE MyPageSendUserMessage(OUT RETURN_VALUE INT, IN ReciveUserID VARCHAR(12), IN SendUserID VARCHAR(12),
+	IN Message MEDIUMTEXT)
+BEGIN
+	IF NOT EXISTS (SELECT 1 FROM Users u WHERE u.UserID = ReciveUserID) THEN
+		SET RETURN_VALUE = -1;
+	ELSE
+		INSERT INTO UserMessages (ReciveUserID, SendUserID, Message) VALUES (ReciveUserID, SendUserID, Message);
+		SET RETURN_VALUE = LAST_INSERT_ID();
+	END IF;
+END //
+
+CREATE PROCEDURE MyPageDeleteMessage(IN ID INT)
+BEGIN
+	DELETE FROM UserMessages WHERE UserMessages.ID = ID;
+END //
+
+-- Adds an item (ID -1) or updates one; returns its ID.
+CREATE PROCEDURE UpdateAvatarItems(OUT RETURN_VALUE INT, IN ID INT, IN ItemName VARCHAR(50), IN PositionID INT,
+	IN CategoryID INT, IN Cost DECIMAL(19,4), IN Sex TINYINT UNSIGNED, IN ThumbnailImage VARCHAR(150))
+BEGIN
+	IF ID = -1 THEN
+		INSERT INTO AvatarItems (ItemName, PositionID, CategoryID, Cost, Sex, ThumbnailImage)
+		VALUES (ItemName, PositionID, CategoryID, Cost, Sex, ThumbnailImage);
+		SET RETURN_VALUE = LAST_INSERT_ID();
+	ELSE
+		UPDATE AvatarItems a SET a.ItemName = ItemName, a.PositionID = PositionID, a.CategoryID = CategoryID,
+			a.Cost = Cost, a.Sex = Sex, a.ThumbnailImage = ThumbnailImage
+		WHERE a.ID = ID;
+		SET RETURN_VALUE = ID;
+	END IF;
+END //
+
+CREATE PROCEDURE GetUserAvatar(IN UserID VARCHAR(12))
+BEGIN
+	SELECT i.LayerNum, i.ImageName
+	FROM UserAvatar u
+		JOIN AvatarItemImages i ON i.ItemID = u.ItemID
+	WHERE u.UserID = UserID
+	ORDER BY i.LayerNum;
+END //
+
+CREATE PROCEDURE GetDefaultAvatar()
+BEGIN
+	SELECT i.LayerNum, i.ImageName
+	FROM AvatarItems a
+		JOIN AvatarItemImages i ON i.ItemID = a.ID
+	WHERE a.CategoryID = 1
+	ORDER BY i.LayerNum;
+END //
+
+CREATE PROCEDURE GetAvatarExpression()
+BEGIN
+	SELECT e.ID, e.Description FROM AvatarExpression e ORDER BY e.ID;
+END //
+
+CREATE PROCEDURE GetAvatarExpressionItem(IN ID INT)
+BEGIN
+	SELECT e.LayerNum, e.ImageName FROM AvatarExpression e WHERE e.ID = ID;
+END //
+
+DELIMITER ;

@@ -16,6 +16,8 @@ Public Class Form1
         ' BuildTable replaces m_userTable, so the view must be made after it.
         m_userView = New DataView(m_userTable)
         CustomizeView()
+        ' Mono's DataGrid throws when it loses the focus before it has a data source, so Fill holds it first.
+        ActiveControl = Button1
 
     End Sub
 

@@ -11,8 +11,8 @@
 </asp:TemplateColumn>
 <asp:BoundColumn DataField="id" HeaderText="ID"></asp:BoundColumn>
 <asp:BoundColumn DataField="title" HeaderText="제목"></asp:BoundColumn>
-<asp:TemplateColumn HeaderText="저자/가격">
-<ItemTemplate><%# DataBinder.Eval(Container.DataItem, "author") %> 저, <%# DataBinder.Eval(Container.DataItem, "price", "{0:0}") %>원</ItemTemplate>
+<asp:TemplateColumn HeaderText="저자">
+<ItemTemplate><%# DataBinder.Eval(Container.DataItem, "author") %></ItemTemplate>
 </asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>

@@ -66,7 +66,7 @@ namespace Chapter20
 				ServerFileName = ServerFileName.ToLower();
 				if (ServerFileName.EndsWith(".jpg") || ServerFileName.EndsWith(".gif"))
 				{
-					fileOverImage.PostedFile.SaveAs(Server.MapPath(@"/shop/Images/" + dirName + "/") + ServerFileName);
+					fileOverImage.PostedFile.SaveAs(Server.MapPath(@"/Shop/Images/" + dirName + "/") + ServerFileName);
 					OverImagesDataBind();
 				}
 				else
@@ -78,13 +78,13 @@ namespace Chapter20
 		{
 			ArrayList ImageFileNames = new ArrayList();
 
-			string[] GetFileNames = System.IO.Directory.GetFiles(Server.MapPath(@"/shop/Images/" + dirName + "/"), "*.gif");
+			string[] GetFileNames = System.IO.Directory.GetFiles(Server.MapPath(@"/Shop/Images/" + dirName + "/"), "*.gif");
 			foreach (string GetFileName in GetFileNames)
-				ImageFileNames.Add(GetFileName.Substring(GetFileName.LastIndexOf(@"\")+1));
+				ImageFileNames.Add(System.IO.Path.GetFileName(GetFileName));
 
-			GetFileNames = System.IO.Directory.GetFiles(Server.MapPath(@"/shop/Images/" + dirName + "/"), "*.jpg");
+			GetFileNames = System.IO.Directory.GetFiles(Server.MapPath(@"/Shop/Images/" + dirName + "/"), "*.jpg");
 			foreach (string GetFileName in GetFileNames)
-				ImageFileNames.Add(GetFileName.Substring(GetFileName.LastIndexOf(@"\")+1));
+				ImageFileNames.Add(System.IO.Path.GetFileName(GetFileName));
 
 			datlstOverImages.DataSource = ImageFileNames;
 			datlstOverImages.DataBind();	

@@ -135,7 +135,7 @@ namespace PelvoRa.Clubs
 				
 				foreach ( string file in clubFilesList )
 				{
-					string filename =  file.Substring(file.LastIndexOf("\\") + 1);
+					string filename =  Path.GetFileName(file);
 					lstboxClubFiles.Items.Add(new ListItem(filename, file));
 				}
 
@@ -181,7 +181,7 @@ namespace PelvoRa.Clubs
 			ClubInfo clubInfo = ClubsUtil.GetClubInfo(this, _clubId);
 			
 			ClubsDB db = new ClubsDB();
-			db.UpdateClub(_clubId, txtClubSubject.Text, clubInfo.classId, (byte)rdobtnlstType.SelectedIndex,
+			db.UpdateClub(_clubId, txtClubSubject.Text, Convert.ToInt32(drpdnlstClass.SelectedItem.Value), (byte)rdobtnlstType.SelectedIndex,
 				txtSysopID.Text, txtViceSysops.Text, txtClubIntorduction.Text, txtClubSkin.Text,
 				(byte)rdobtnlstSkinType.SelectedIndex);
 			

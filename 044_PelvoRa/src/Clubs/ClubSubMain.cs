@@ -132,6 +132,7 @@ namespace PelvoRa.Clubs
 			//클럽게시판 목록 구성
 			ClubsDB cDB = new ClubsDB();
 			_drpdnlstMenuList = new DropDownList();
+			_drpdnlstMenuList.ID = "drpdnlstMenuList";
 
 			SqlDataReader dr = cDB.GetBoardList(_clubId);
 			_drpdnlstMenuList.DataSource = dr;
@@ -313,7 +314,7 @@ namespace PelvoRa.Clubs
 				GetLink("클럽보드_목록") +
 				"&clubId=" + _clubId +
 				"&TableId=" + tableID +
-				"&ddlIndex=" + ((DropDownList)sender).SelectedIndex
+				"&dlIdx2=" + ((DropDownList)sender).SelectedIndex
 				); 
 		}
 		#endregion

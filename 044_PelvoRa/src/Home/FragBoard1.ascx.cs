@@ -157,7 +157,7 @@ namespace PelvoRa.Home
 <!--
 function OpenFragBoardChailWin(parm, windowName)
 {
-	var uri = ""/home/FragBoardChaild.aspx?bypass=true"" + parm;
+	var uri = ""/Home/FragBoardChaild.aspx?bypass=true"" + parm;
 	var childWin = window.open(uri, windowName, 
 		""height=450,width=400,toolbar=no,menubar=no,location=no,status=no,resizable=yes"");
 

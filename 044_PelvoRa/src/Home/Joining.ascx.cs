@@ -280,7 +280,7 @@ namespace PelvoRa.Home
 					string strPath = MapPath("/User/UserDir");
 					while(true)
 					{
-						if (!System.IO.Directory.Exists(strPath + @"\Users" + nInx))
+						if (!System.IO.Directory.Exists(strPath + "/Users" + nInx))
 						{
 							break;
 						}
@@ -289,11 +289,11 @@ namespace PelvoRa.Home
 						nInx++;
 					}
 
-					if (strDirName != string.Empty && System.IO.Directory.GetDirectories(strPath + @"\" + strDirName).Length < 200)
+					if (strDirName != string.Empty && System.IO.Directory.GetDirectories(strPath + "/" + strDirName).Length < 200)
 						strUserDirectory = strDirName;
 					else
 					{
-						System.IO.Directory.CreateDirectory(strPath + @"\Users" + nInx);
+						System.IO.Directory.CreateDirectory(strPath + "/Users" + nInx);
 						strUserDirectory = "Users" + nInx;
 					}
 
@@ -324,7 +324,7 @@ namespace PelvoRa.Home
 
 		private string GetUserDirectoryPath(string userDir, string userID)
 		{
-			string basePath = System.IO.Path.GetFullPath(MapPath("/User/UserDir")).TrimEnd('\\') + @"\";
+			string basePath = System.IO.Path.GetFullPath(MapPath("/User/UserDir")).TrimEnd(System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar;
 			string fullPath = System.IO.Path.GetFullPath(MapPath("/User/UserDir/" + userDir + "/" + userID));
 			if (!fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase))
 				throw new HttpException(400, "Invalid user directory.");

@@ -128,7 +128,7 @@ namespace PelvoRa.NewStudy.Lacture
 			{
 				HyperLink tmp = new HyperLink();
 
-				tmp.NavigateUrl = "GetLactureImage.ashx?mode=download&ID=" + _id.ToString() 
+				tmp.NavigateUrl = "/NewStudy/Lacture/GetLactureImage.ashx?mode=download&ID=" + _id.ToString() 
 					+ "&Table=" + _blInfo.BBSTable 
 					+ "&FileName=" + fileList.GetString(0);
 				

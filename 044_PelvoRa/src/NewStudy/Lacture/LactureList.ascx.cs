@@ -320,6 +320,7 @@ namespace PelvoRa.NewStudy.Lacture
 		{    
 			this.LactureGrid.PageIndexChanged += new System.Web.UI.WebControls.DataGridPageChangedEventHandler(this.LactureGrid_PageIndexChanged);
 			this.LactureGrid.ItemDataBound +=new DataGridItemEventHandler(LactureGrid_ItemDataBound);
+			this.LactureGrid.PreRender += new System.EventHandler(this.LactureGrid_PreRender);
 			this.btnSearch.Click += new System.EventHandler(this.btnSearch_Click);
 			this.btnPrevSearch.Click += new System.EventHandler(this.btnPrevSearch_Click);
 			this.Load += new System.EventHandler(this.Page_Load);

@@ -131,7 +131,7 @@ namespace PelvoRa.NewStudy.Lacture
 				AdminDB adminDB = new AdminDB();
 				adminDB.UpdateModuleSetting(moduleId,"TableID",lastInsertID.ToString());
 			}
-			Page.Cache.Remove("__Obj_BoardLactureTableInfo"+ lastInsertID );
+			Page.Cache.Remove("__ObjBoardLactureTableInfo"+ lastInsertID );
 			Page.Response.Redirect(this.hyplnkCancel.NavigateUrl);
 		}
 	}

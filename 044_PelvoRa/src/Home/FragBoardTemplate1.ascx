@@ -1,0 +1,3 @@
+<%@ Control Language="C#" %>
+<a href='<%# Eval("Link") %>'><%# Eval("Subject") %></a>
+<%# (bool)Eval("IsNew") ? "<font color=\"red\">new</font>" : "" %>

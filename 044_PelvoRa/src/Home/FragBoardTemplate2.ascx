@@ -1,0 +1,4 @@
+<%@ Control Language="C#" %>
+<a href='<%# Eval("Link") %>'><%# Eval("Subject") %></a>
+<%# (bool)Eval("IsNew") ? "<font color=\"red\">new</font>" : "" %>
+- <%# Eval("Writer") %> (<%# Eval("RegDate") %>)
