@@ -1173,7 +1173,7 @@ CREATE TABLE UserMessages (
 
 -- AvatarDB: an avatar is the images of its items drawn in layers (z-index = LayerNum). An item sits at a position
 -- (PositionID 30, 40, ...: its front images take layers PositionID+0..9 in /Avatar/ImageSource/Pos<PositionID>;
--- back images take layers 10..19 in /Avatar/ImageSource/Pos10, behind the body). Category 1 items make the default
+-- back images take layers 20..29 in /Avatar/ImageSource/Pos10, behind the body). Category 1 items make the default
 -- avatar; categories 3 and 4 are sold on the avatar page. AvatarPositionMaps: the item AccessoryID depends on the
 -- position PositionID (it goes when that position is emptied). AvatarPositionAction: picking an item at a position
 -- empties the target position. The expression is drawn over the face (layer 35).
@@ -1264,7 +1264,7 @@ INSERT INTO AvatarItemImages VALUES
 	(6, 50, '/Avatar/ImageSource/Pos60/item2.gif'),
 	(7, 71, '/Avatar/ImageSource/Pos70/item1.gif'),
 	(8, 41, '/Avatar/ImageSource/Pos40/item2.gif'),
-	(8, 15, '/Avatar/ImageSource/Pos10/item1.gif'),
+	(8, 25, '/Avatar/ImageSource/Pos10/item1.gif'),
 	(9, 82, '/Avatar/ImageSource/Pos80/item1.gif');
 
 INSERT INTO AvatarPositionMaps VALUES
@@ -1395,3 +1395,189 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- == issue 21: webmail ==
+-- WebmailDB: a user's mails (WebmailMessages; MailBoxType 0 받은 편지함, 1 보낸 편지함, 2 지운 편지함; Viewed once
+-- opened; MailSize in bytes, attachments included), their attachments (WebmailAttachFiles; the file is
+-- /User/UserDir/<UserDirectory>/<UserID>/mail_file/<SavedFileName>), the read receipts of sent mails
+-- (WebmailReceptionChecks; ReceptionDate is set when the receipt image in the mail is first fetched) and the address
+-- book (AddressBook, read by WebmailDB's own SELECT * with the sort column the page picks). The sent-box copy and
+-- mail arriving for a portal user (stubs/Smtp: user@DomainName) are both stored by WebmailDB.AddMail.
+CREATE TABLE WebmailMessages (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	UserID		VARCHAR(12) NOT NULL,
+	MailBoxType	TINYINT UNSIGNED NOT NULL,
+	Subject		VARCHAR(200) NOT NULL,
+	TextBody	LONGTEXT NOT NULL,
+	HtmlBody	LONGTEXT NOT NULL,
+	`From`		VARCHAR(100) NOT NULL,
+	`To`		VARCHAR(2000) NOT NULL,
+	Cc		VARCHAR(2000) NOT NULL,
+	Bcc		VARCHAR(2000) NOT NULL,
+	FileAttach	BOOLEAN NOT NULL DEFAULT 0,
+	MailSize	INT NOT NULL,
+	SentOn		VARCHAR(50) NOT NULL,
+	Viewed		BOOLEAN NOT NULL DEFAULT 0,
+	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (UserID, MailBoxType)
+);
+
+CREATE TABLE WebmailAttachFiles (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	MailID		INT NOT NULL,
+	FileName	VARCHAR(255) NOT NULL,
+	SavedFileName	VARCHAR(255) NOT NULL,
+	Size		INT NOT NULL,
+	KEY (MailID)
+);
+
+CREATE TABLE WebmailReceptionChecks (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	UserID		VARCHAR(12) NOT NULL,
+	Subject		VARCHAR(200) NOT NULL,
+	`To`		VARCHAR(2000) NOT NULL,
+	SentDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	ReceptionDate	DATETIME NULL,
+	KEY (UserID)
+);
+
+CREATE TABLE AddressBook (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	UserID		VARCHAR(12) NOT NULL,
+	Name		VARCHAR(20) NOT NULL,
+	Email		VARCHAR(100) NOT NULL,
+	FriendUserID	CHAR(12) NOT NULL,
+	Phone		VARCHAR(20) NOT NULL,
+	KEY (UserID)
+);
+
+INSERT INTO AddressBook (UserID, Name, Email, FriendUserID, Phone) VALUES
+	('admin', '회원', 'member@127.0.0.1:8044', 'member', '02-000-0001');
+
+DELIMITER //
+
+CREATE PROCEDURE WebmailGetUserMailList(IN UserID VARCHAR(12), IN MailBoxType TINYINT UNSIGNED)
+BEGIN
+	SELECT m.ID, m.FileAttach, m.Viewed, m.Subject, m.`From`, m.MailSize, m.RegDate
+	FROM WebmailMessages m
+	WHERE m.UserID = UserID AND m.MailBoxType = MailBoxType
+	ORDER BY m.ID DESC;
+END //
+
+CREATE PROCEDURE WebmailGetUserNetYetReadMailCount(IN UserID VARCHAR(12), IN MailBoxType TINYINT UNSIGNED)
+BEGIN
+	SELECT COUNT(*) FROM WebmailMessages m
+	WHERE m.UserID = UserID AND m.MailBoxType = MailBoxType AND m.Viewed = 0;
+END //
+
+CREATE PROCEDURE WebmailGetUserMailCount(IN UserID VARCHAR(12), IN MailBoxType TINYINT UNSIGNED)
+BEGIN
+	SELECT COUNT(*) FROM WebmailMessages m WHERE m.UserID = UserID AND m.MailBoxType = MailBoxType;
+END //
+
+-- Bytes in all three boxes.
+CREATE PROCEDURE WebmailUserMailTotalSize(IN UserID VARCHAR(12))
+BEGIN
+	SELECT IFNULL(SUM(m.MailSize), 0) FROM WebmailMessages m WHERE m.UserID = UserID;
+END //
+
+-- The mail, then its attachments.
+CREATE PROCEDURE WebmailGetMailContent(IN ID VARCHAR(12))
+BEGIN
+	SELECT m.Subject, m.`From`, m.RegDate, m.HtmlBody, m.TextBody, m.`To` FROM WebmailMessages m WHERE m.ID = ID;
+	SELECT f.FileName, f.SavedFileName, f.Size FROM WebmailAttachFiles f WHERE f.MailID = ID ORDER BY f.ID;
+END //
+
+CREATE PROCEDURE WebmailUserMailViewed(IN ID VARCHAR(12))
+BEGIN
+	UPDATE WebmailMessages m SET m.Viewed = 1 WHERE m.ID = ID;
+END //
+
+CREATE PROCEDURE WebmailMailBoxMove(IN ID INT, IN MailBoxType TINYINT UNSIGNED)
+BEGIN
+	UPDATE WebmailMessages m SET m.MailBoxType = MailBoxType WHERE m.ID = ID;
+END //
+
+CREATE PROCEDURE WebmailDeleteMail(IN ID INT, OUT RETURN_VALUE INT)
+BEGIN
+	DELETE FROM WebmailMessages WHERE WebmailMessages.ID = ID;
+	SET RETURN_VALUE = ROW_COUNT();
+END //
+
+-- Called after WebmailDeleteMail: the saved names of the deleted mail's attachments, whose files go next; their
+-- rows go with them.
+CREATE PROCEDURE WebmailGetMailAttachedInfo(IN ID INT)
+BEGIN
+	SELECT f.SavedFileName FROM WebmailAttachFiles f WHERE f.MailID = ID;
+	DELETE FROM WebmailAttachFiles
+	WHERE WebmailAttachFiles.MailID = ID AND NOT EXISTS (SELECT 1 FROM WebmailMessages m WHERE m.ID = ID);
+END //
+
+CREATE PROCEDURE WebmailInsertMessage(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Subject VARCHAR(200),
+	IN TextBody LONGTEXT, IN HtmlBody LONGTEXT, IN p_From VARCHAR(100), IN p_To VARCHAR(2000), IN Cc VARCHAR(2000),
+	IN Bcc VARCHAR(2000), IN FileAttach BOOLEAN, IN MailSize INT, IN SentOn VARCHAR(50), IN MailBoxType TINYINT UNSIGNED)
+BEGIN
+	INSERT INTO WebmailMessages (UserID, MailBoxType, Subject, TextBody, HtmlBody, `From`, `To`, Cc, Bcc, FileAttach,
+		MailSize, SentOn)
+	VALUES (UserID, MailBoxType, Subject, TextBody, HtmlBody, p_From, p_To, Cc, Bcc, FileAttach, MailSize, SentOn);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+CREATE PROCEDURE WebmailAddAttachFile(IN MailID INT, IN FileName VARCHAR(255), IN SavedFileName VARCHAR(255), IN Size INT)
+BEGIN
+	INSERT INTO WebmailAttachFiles (MailID, FileName, SavedFileName, Size) VALUES (MailID, FileName, SavedFileName, Size);
+END //
+
+CREATE PROCEDURE WebmailAddReceptionCheck(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Subject VARCHAR(200),
+	IN p_To VARCHAR(2000))
+BEGIN
+	INSERT INTO WebmailReceptionChecks (UserID, Subject, `To`) VALUES (UserID, Subject, p_To);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+-- The first fetch of the receipt image counts.
+CREATE PROCEDURE WebmailSetReception(IN ID INT)
+BEGIN
+	UPDATE WebmailReceptionChecks r SET r.ReceptionDate = NOW() WHERE r.ID = ID AND r.ReceptionDate IS NULL;
+END //
+
+CREATE PROCEDURE WebmailGetReceptionCheckList(IN UserID VARCHAR(12))
+BEGIN
+	SELECT r.ID, r.Subject, r.`To`, r.SentDate, r.ReceptionDate
+	FROM WebmailReceptionChecks r
+	WHERE r.UserID = UserID
+	ORDER BY r.ID DESC;
+END //
+
+CREATE PROCEDURE WebmailDeleteReception(IN ID INT)
+BEGIN
+	DELETE FROM WebmailReceptionChecks WHERE WebmailReceptionChecks.ID = ID;
+END //
+
+CREATE PROCEDURE AddAddressBook(OUT RETURN_VALUE INT, IN UserID VARCHAR(12), IN Name VARCHAR(20), IN Email VARCHAR(100),
+	IN FriendUserID CHAR(12), IN Phone VARCHAR(20))
+BEGIN
+	INSERT INTO AddressBook (UserID, Name, Email, FriendUserID, Phone) VALUES (UserID, Name, Email, FriendUserID, Phone);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+CREATE PROCEDURE DeleteAddressBook(IN ID INT)
+BEGIN
+	DELETE FROM AddressBook WHERE AddressBook.ID = ID;
+END //
+
+CREATE PROCEDURE GetOneAddressBook(IN ID INT)
+BEGIN
+	SELECT a.Name, a.Email, a.Phone, a.FriendUserID FROM AddressBook a WHERE a.ID = ID;
+END //
+
+CREATE PROCEDURE UpdateOneAddressBook(IN ID INT, IN Name VARCHAR(20), IN Email VARCHAR(100), IN Phone VARCHAR(20),
+	IN FriendUserID VARCHAR(12))
+BEGIN
+	UPDATE AddressBook a SET a.Name = Name, a.Email = Email, a.Phone = Phone, a.FriendUserID = FriendUserID
+	WHERE a.ID = ID;
+END //
+
+DELIMITER ;
+
+-- == issue 20: shop ==

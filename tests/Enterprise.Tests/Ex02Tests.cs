@@ -24,6 +24,9 @@ namespace Enterprise.Tests
             return dir;
         }
 
+        /// <summary>The application is started (Application_Start logged) before a test counts the lines.</summary>
+        public Ex02Tests() => Web.Get(Part + "WebForm1.aspx");
+
         static long Length() => File.Exists(Log) ? new FileInfo(Log).Length : 0;
 
         /// <summary>The event names logged since the given length, once the request's last one is there.</summary>

@@ -186,10 +186,9 @@ namespace PelvoRa.Components
 					imageCom.Parameters.Clear();
 
 					imageCom.Parameters.Add( new SqlParameter( "@ItemID", SqlDbType.Int ) ).Value = id;
-					// Back images always go in Pos10 with layer backLayer + 10. UpdateItem and
-					// DeleteItem treat layers 20–29 as the back range, so a backLayer of 10 to 19
-					// is needed for them to find it again.
-					imageCom.Parameters.Add( new SqlParameter( "@LayerNum", SqlDbType.Int ) ).Value = backLayer + 10;
+					// Back images always go in Pos10 with layer backLayer + 20, the range 20–29 that
+					// UpdateItem and DeleteItem treat as the back.
+					imageCom.Parameters.Add( new SqlParameter( "@LayerNum", SqlDbType.Int ) ).Value = backLayer + 20;
                     string folderName = "/Avatar/ImageSource/Pos10";
 					int count = 1;
 					while( true )
@@ -412,7 +411,7 @@ namespace PelvoRa.Components
 						imageCom2.Parameters.Clear();
 
 						imageCom2.Parameters.Add( new SqlParameter( "@ItemID", SqlDbType.Int ) ).Value = id;
-						imageCom2.Parameters.Add( new SqlParameter( "@LayerNum", SqlDbType.Int ) ).Value = backLayer + 10;
+						imageCom2.Parameters.Add( new SqlParameter( "@LayerNum", SqlDbType.Int ) ).Value = backLayer + 20;
 
 						if( oldBackImageFileName == string.Empty )		// old images not exist
 						{
