@@ -1581,3 +1581,503 @@ END //
 DELIMITER ;
 
 -- == issue 20: shop ==
+
+-- == issue 16: download board ==
+-- DownloadDB. CategoryAspDotNet: the first row (anID -1) is the root, shown as "전체" in the list and left out of the
+-- write/edit lists; a category's anID is its place in those lists, since DownloadWrite/DownloadEdit store and restore
+-- ddlistCategory.SelectedIndex as dnCategory and DownloadList filters on dnCategory=anID. dnLanguage 0..3 (C#.NET,
+-- VB.NET, Managed C++, Mixed), dnTarget 0..2 (초급자, 중급자, 고급자), dnRating 0..5 = the rounded average of the votes
+-- (dnRatingTotal / dnVoteCount). The files are in 044_PelvoRa/src/NewStudy/DownloadBoard/UploadFiles/<dnID>/.
+CREATE TABLE CategoryAspDotNet (
+	anID		INT NOT NULL PRIMARY KEY,
+	anCategory	VARCHAR(50) NOT NULL
+);
+
+CREATE TABLE DownloadBoard (
+	dnID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	dnWriterID	VARCHAR(12) NOT NULL,
+	dnWriterName	VARCHAR(20) NOT NULL,
+	dnSubject	VARCHAR(100) NOT NULL,
+	dnDescription	MEDIUMTEXT NOT NULL,
+	dnFileName	VARCHAR(100) NOT NULL,
+	dnRating	INT NOT NULL DEFAULT 0,
+	dnRatingTotal	INT NOT NULL DEFAULT 0,
+	dnVoteCount	INT NOT NULL DEFAULT 0,
+	dnCommentCount	INT NOT NULL DEFAULT 0,
+	dnRegDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	dnCategory	TINYINT UNSIGNED NOT NULL,
+	dnLanguage	TINYINT UNSIGNED NOT NULL,
+	dnTarget	TINYINT UNSIGNED NOT NULL,
+	dnDownloadCount	INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE DownloadBoardComment (
+	dcID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	dnID		INT NOT NULL,
+	dcWriterName	VARCHAR(20) NOT NULL,
+	dcComment	MEDIUMTEXT NOT NULL,
+	dcRegDate	DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (dnID)
+);
+
+INSERT INTO CategoryAspDotNet VALUES
+	(-1, '전체'),
+	(0, 'ASP.NET'),
+	(1, 'Windows Forms'),
+	(2, 'ADO.NET'),
+	(3, '웹 서비스');
+
+INSERT INTO DownloadBoard (dnID, dnWriterID, dnWriterName, dnSubject, dnDescription, dnFileName, dnRating, dnRatingTotal, dnVoteCount, dnCommentCount, dnRegDate, dnCategory, dnLanguage, dnTarget, dnDownloadCount) VALUES
+	(1, 'admin', '관리자', 'DataGrid 페이지 나누기', 'DataGrid의 사용자 지정 페이징 예제입니다.
+페이지에 붙여 쓰세요.', 'GridPaging.cs', 0, 0, 0, 1, '2004-03-02 10:00:00', 0, 0, 1, 3),
+	(2, 'member', '회원', '폼에 그림 그리기', 'OnPaint에서 그리는 예제', 'Drawing.vb', 0, 0, 0, 0, '2004-03-03 10:00:00', 1, 1, 0, 0),
+	(3, 'admin', '관리자', 'ADO.NET 트랜잭션', 'SqlTransaction으로 두 테이블을 함께 고칩니다.', 'Transaction.cs', 4, 8, 2, 0, '2004-03-04 10:00:00', 2, 0, 2, 5),
+	(4, 'member', '회원', '웹 서비스 부르기', '프록시 클래스로 웹 서비스를 부릅니다.', 'CallService.vb', 0, 0, 0, 0, '2004-03-05 10:00:00', 3, 1, 1, 1),
+	(5, 'admin', '관리자', 'DataSet 합치기', 'Merge로 두 DataSet을 합칩니다.', 'MergeDataSet.cs', 0, 0, 0, 0, '2004-03-06 10:00:00', 2, 0, 1, 0),
+	(6, 'member', '회원', 'Managed C++ 래퍼', '네이티브 클래스를 감싸는 예제', 'Wrapper.cpp', 0, 0, 0, 0, '2004-03-07 10:00:00', 1, 2, 2, 0);
+
+INSERT INTO DownloadBoardComment (dnID, dcWriterName, dcComment, dcRegDate) VALUES
+	(1, '회원', '잘 쓰겠습니다.', '2004-03-02 12:00:00');
+
+DELIMITER //
+
+CREATE PROCEDURE DownloadCategoryList()
+BEGIN
+	SELECT c.anID, c.anCategory FROM CategoryAspDotNet c ORDER BY c.anID;
+END //
+
+CREATE PROCEDURE DownloadGetRecentSubject(IN Count INT)
+BEGIN
+	SELECT d.dnSubject, d.dnWriterName FROM DownloadBoard d ORDER BY d.dnID DESC LIMIT Count;
+END //
+
+-- Two result sets: the uploads (newest first) and their comments.
+CREATE PROCEDURE DownloadGetAll()
+BEGIN
+	SELECT d.dnID, d.dnWriterID, d.dnWriterName, d.dnSubject, d.dnDescription, d.dnFileName, d.dnRating, d.dnVoteCount,
+		d.dnCommentCount, d.dnRegDate, d.dnCategory, d.dnLanguage, d.dnTarget, d.dnDownloadCount
+	FROM DownloadBoard d
+	ORDER BY d.dnID DESC;
+	SELECT c.dcID, c.dnID, c.dcWriterName, c.dcComment, c.dcRegDate
+	FROM DownloadBoardComment c
+	ORDER BY c.dcID;
+END //
+
+CREATE PROCEDURE DownloadAddNew(IN dnWriterID VARCHAR(12), IN dnWriterName VARCHAR(20), IN dnSubject VARCHAR(100),
+	IN dnDescription MEDIUMTEXT, IN dnFileName VARCHAR(100), IN dnCategory TINYINT UNSIGNED,
+	IN dnLanguage TINYINT UNSIGNED, IN dnTarget TINYINT UNSIGNED, OUT RETURN_VALUE INT)
+BEGIN
+	INSERT INTO DownloadBoard (dnWriterID, dnWriterName, dnSubject, dnDescription, dnFileName, dnCategory, dnLanguage, dnTarget)
+	VALUES (dnWriterID, dnWriterName, dnSubject, dnDescription, dnFileName, dnCategory, dnLanguage, dnTarget);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+-- dnFileName NULL keeps the file.
+CREATE PROCEDURE DownloadUpdate(IN dnID INT, IN dnSubject VARCHAR(100), IN dnDescription MEDIUMTEXT,
+	IN dnFileName VARCHAR(100), IN dnCategory TINYINT UNSIGNED, IN dnLanguage TINYINT UNSIGNED, IN dnTarget TINYINT UNSIGNED)
+BEGIN
+	UPDATE DownloadBoard d
+	SET d.dnSubject = dnSubject, d.dnDescription = dnDescription, d.dnFileName = IFNULL(dnFileName, d.dnFileName),
+		d.dnCategory = dnCategory, d.dnLanguage = dnLanguage, d.dnTarget = dnTarget
+	WHERE d.dnID = dnID;
+END //
+
+-- -1: the upload has comments and stays.
+CREATE PROCEDURE DownloadDelete(IN dnID INT, OUT RETURN_VALUE INT)
+BEGIN
+	IF EXISTS (SELECT 1 FROM DownloadBoardComment c WHERE c.dnID = dnID) THEN
+		SET RETURN_VALUE = -1;
+	ELSE
+		DELETE FROM DownloadBoard WHERE DownloadBoard.dnID = dnID;
+		SET RETURN_VALUE = 0;
+	END IF;
+END //
+
+CREATE PROCEDURE DownloadIncDownloadCount(IN dnID INT)
+BEGIN
+	UPDATE DownloadBoard d SET d.dnDownloadCount = d.dnDownloadCount + 1 WHERE d.dnID = dnID;
+END //
+
+CREATE PROCEDURE DownloadAddReview(IN dnID INT, IN dcComment MEDIUMTEXT, IN dcWriterName VARCHAR(20))
+BEGIN
+	INSERT INTO DownloadBoardComment (dnID, dcWriterName, dcComment) VALUES (dnID, dcWriterName, dcComment);
+	UPDATE DownloadBoard d SET d.dnCommentCount = d.dnCommentCount + 1 WHERE d.dnID = dnID;
+END //
+
+-- The assignments run left to right: the average takes the new total and count.
+CREATE PROCEDURE DownloadAddVote(IN dnID INT, IN Rating INT)
+BEGIN
+	UPDATE DownloadBoard d
+	SET d.dnRatingTotal = d.dnRatingTotal + Rating, d.dnVoteCount = d.dnVoteCount + 1,
+		d.dnRating = ROUND(d.dnRatingTotal / d.dnVoteCount)
+	WHERE d.dnID = dnID;
+END //
+
+DELIMITER ;
+-- ShopDB: categories (ShopCategoryTop with their sub-categories ShopCategoryIndex, whose products are listed),
+-- brands, products (prices in whole won; the *ImageGenerated/*ImageTail pairs record the composed badge images
+-- ProdImg{S|M}_NNNNN<kind><tail>.gif that ShopMethods writes; they are cleared when the product or that kind's
+-- badge settings change, so the badge is composed again), option types (ShopOptions) with their values
+-- (ShopOptionDefs, in SortOrder) and the option types each product offers, reviews, the cart (CartID = user
+-- name, or the Shop_CartID cookie's GUID for guests; ShopCartOptions holds the chosen option values) and the
+-- badge settings of kind S (sale), B (best), R (recommended). Best products: the most sold (SellCount).
+-- Product images: 044_PelvoRa/src/Shop/Images/Products/ProdImg{S,M,L}_NNNNN.jpg.
+CREATE TABLE ShopCategoryTop (
+	ID		INT NOT NULL PRIMARY KEY,
+	Name		VARCHAR(50) NOT NULL,
+	ImageNameMenu	VARCHAR(100) NOT NULL DEFAULT '',
+	SortOrder	INT NOT NULL
+);
+
+CREATE TABLE ShopCategoryIndex (
+	ID		INT NOT NULL PRIMARY KEY,
+	TopID		INT NOT NULL,
+	Name		VARCHAR(50) NOT NULL,
+	ImageNameMenu	VARCHAR(100) NOT NULL DEFAULT '',
+	SortOrder	INT NOT NULL
+);
+
+CREATE TABLE ShopBrands (
+	ID		INT NOT NULL PRIMARY KEY,
+	Name		VARCHAR(50) NOT NULL
+);
+
+CREATE TABLE ShopProducts (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	IndexID		INT NOT NULL,
+	Name		VARCHAR(40) NOT NULL,
+	Description	LONGTEXT NOT NULL,
+	Price		INT NOT NULL,
+	DiscountPercent	INT NOT NULL DEFAULT 0,
+	Absence		BOOLEAN NOT NULL DEFAULT 0,
+	Recommendation	TINYINT UNSIGNED NOT NULL DEFAULT 0,
+	BrandID		INT NOT NULL,
+	Weight		INT NOT NULL,
+	Stone		VARCHAR(50) NOT NULL,
+	SellCount	INT NOT NULL DEFAULT 0,
+	BestImageGenerated	BOOLEAN NOT NULL DEFAULT 0,
+	SaleImageGenerated	BOOLEAN NOT NULL DEFAULT 0,
+	RecomImageGenerated	BOOLEAN NOT NULL DEFAULT 0,
+	BestImageTail	CHAR(18) NOT NULL DEFAULT '',
+	SaleImageTail	CHAR(18) NOT NULL DEFAULT '',
+	RecomImageTail	CHAR(18) NOT NULL DEFAULT '',
+	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (IndexID)
+);
+
+CREATE TABLE ShopOptions (
+	ID		INT NOT NULL PRIMARY KEY,
+	Subject		VARCHAR(50) NOT NULL
+);
+
+CREATE TABLE ShopOptionDefs (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	OptionID	INT NOT NULL,
+	`Text`		VARCHAR(150) NOT NULL,
+	`Value`		VARCHAR(50) NOT NULL DEFAULT '',
+	SortOrder	INT NOT NULL,
+	KEY (OptionID)
+);
+
+CREATE TABLE ShopProductOptions (
+	ProductID	INT NOT NULL,
+	OptionID	INT NOT NULL,
+	PRIMARY KEY (ProductID, OptionID)
+);
+
+CREATE TABLE ShopReviews (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	ProductID	INT NOT NULL,
+	UserID		VARCHAR(12) NOT NULL,
+	UserName	VARCHAR(20) NOT NULL,
+	Comments	TEXT NOT NULL,
+	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (ProductID)
+);
+
+CREATE TABLE ShopCart (
+	ID		INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+	CartID		VARCHAR(50) NOT NULL,
+	Quantity	INT NOT NULL,
+	ProductID	INT NOT NULL,
+	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
+	KEY (CartID)
+);
+
+CREATE TABLE ShopCartOptions (
+	ShopCartID	INT NOT NULL,
+	OptionID	INT NOT NULL,
+	KEY (ShopCartID)
+);
+
+CREATE TABLE ShopDaltavanImageInfo (
+	Kind		CHAR(1) NOT NULL PRIMARY KEY,
+	appendString	VARCHAR(50) NOT NULL,
+	stringPlace	INT NOT NULL,
+	stringColor	VARCHAR(30) NOT NULL,
+	stringFont	VARCHAR(50) NOT NULL,
+	stringSize	INT NOT NULL,
+	overImage	VARCHAR(50) NOT NULL,
+	overCoordX	INT NOT NULL,
+	overCoordY	INT NOT NULL,
+	overRotate	INT NOT NULL,
+	overAlpha	INT NOT NULL,
+	overPercent	INT NOT NULL,
+	overStringPosX	INT NOT NULL,
+	overStringPosY	INT NOT NULL,
+	overStringHAuto	BOOLEAN NOT NULL,
+	overStringVAuto	BOOLEAN NOT NULL,
+	originalSize	INT NOT NULL
+);
+
+INSERT INTO ShopCategoryTop VALUES
+	(1, '주얼리', '', 1),
+	(2, '시계', '', 2);
+
+INSERT INTO ShopCategoryIndex VALUES
+	(1, 1, '반지', '', 1),
+	(2, 1, '목걸이', '', 2),
+	(3, 1, '귀걸이', '', 3),
+	(4, 2, '남성 시계', '', 1),
+	(5, 2, '여성 시계', '', 2);
+
+INSERT INTO ShopBrands VALUES
+	(1, '펠보라'),
+	(2, '루미에르');
+
+-- 1 and 5 are on sale, 2, 6 and 10 sell best, 3, 4 and 8 are recommended; 7 and 9 have no badge.
+INSERT INTO ShopProducts (ID, IndexID, Name, Description, Price, DiscountPercent, Recommendation, BrandID, Weight, Stone, SellCount) VALUES
+	(1, 1, '솔리테어 반지', '다이아몬드 하나를 올린 반지', 350000, 10, 0, 1, 3, '다이아몬드', 0),
+	(2, 1, '커플 반지', '둘이 나누어 끼는 반지', 120000, 0, 0, 2, 4, '큐빅', 50),
+	(3, 1, '진주 반지', '담수 진주 반지', 89000, 0, 3, 1, 3, '진주', 0),
+	(4, 1, '루비 반지', '루비 반지', 210000, 0, 2, 1, 3, '루비', 0),
+	(5, 1, '에메랄드 반지', '에메랄드 반지', 260000, 20, 0, 2, 3, '에메랄드', 0),
+	(6, 1, '실버 반지', '은 반지', 39000, 0, 0, 2, 5, '없음', 30),
+	(7, 1, '토파즈 반지', '토파즈 반지', 99000, 0, 0, 1, 3, '토파즈', 0),
+	(8, 1, '오팔 반지', '오팔 반지', 150000, 0, 1, 1, 3, '오팔', 0),
+	(9, 1, '사파이어 반지', '사파이어 반지', 310000, 0, 0, 2, 3, '사파이어', 0),
+	(10, 2, '하트 목걸이', '하트 모양 목걸이', 75000, 0, 0, 1, 6, '큐빅', 20);
+
+INSERT INTO ShopOptions VALUES
+	(1, '반지 호수'),
+	(2, '포장');
+
+INSERT INTO ShopOptionDefs (ID, OptionID, `Text`, `Value`, SortOrder) VALUES
+	(1, 1, '9호', '9', 1),
+	(2, 1, '11호', '11', 2),
+	(3, 1, '13호', '13', 3),
+	(4, 2, '기본 포장', '0', 1),
+	(5, 2, '선물 포장', '1', 2);
+
+INSERT INTO ShopProductOptions VALUES
+	(1, 1), (1, 2), (2, 1), (3, 1), (4, 1), (5, 1), (6, 1), (7, 1), (8, 1), (9, 1), (10, 2);
+
+INSERT INTO ShopReviews (ProductID, UserID, UserName, Comments) VALUES
+	(1, 'member', '회원', '반짝반짝 예뻐요.');
+
+-- Badges: overlays /Shop/Images/{Sale|Best|Recom}/Over1.gif at (190, 240) of the 300-pixel sample, the sale badge
+-- with the discount and '%' in NanumGothic.
+INSERT INTO ShopDaltavanImageInfo VALUES
+	('S', '%', 0, 'White', 'NanumGothic', 25, 'Over1.gif', 190, 240, 0, 90, 100, -1, -1, 1, 1, 300),
+	('B', '', -1, '', '', -1, 'Over1.gif', 190, 240, 0, 90, 100, -1, -1, 0, 0, 300),
+	('R', '', -1, '', '', -1, 'Over1.gif', 190, 240, 0, 90, 100, -1, -1, 0, 0, 300);
+
+DELIMITER //
+
+CREATE PROCEDURE Shop_GetCategoryTopList()
+BEGIN
+	SELECT t.ID, t.Name, t.ImageNameMenu FROM ShopCategoryTop t ORDER BY t.SortOrder;
+END //
+
+CREATE PROCEDURE Shop_GetCategoryIndexList(IN TopID INT)
+BEGIN
+	SELECT c.ID, c.Name, c.ImageNameMenu FROM ShopCategoryIndex c WHERE c.TopID = TopID ORDER BY c.SortOrder;
+END //
+
+CREATE PROCEDURE Shop_GetBrandList()
+BEGIN
+	SELECT b.ID, b.Name FROM ShopBrands b ORDER BY b.ID;
+END //
+
+-- The columns of a product in a list, with those ShopMethods needs for the badge image.
+CREATE PROCEDURE Shop_GetProductListByIndexId(IN IndexID INT)
+BEGIN
+	SELECT p.ID, p.Name, p.Price, p.DiscountPercent, p.Absence, p.Recommendation,
+		p.BestImageGenerated, p.SaleImageGenerated, p.RecomImageGenerated,
+		p.BestImageTail, p.SaleImageTail, p.RecomImageTail
+	FROM ShopProducts p
+	WHERE p.IndexID = IndexID
+	ORDER BY p.ID;
+END //
+
+CREATE PROCEDURE Shop_GetBestProdectList()
+BEGIN
+	SELECT p.ID, p.Name, p.Price, p.DiscountPercent, p.Absence, p.Recommendation,
+		p.BestImageGenerated, p.SaleImageGenerated, p.RecomImageGenerated,
+		p.BestImageTail, p.SaleImageTail, p.RecomImageTail
+	FROM ShopProducts p
+	WHERE p.SellCount > 0
+	ORDER BY p.SellCount DESC, p.ID
+	LIMIT 4;
+END //
+
+CREATE PROCEDURE Shop_GetRecommendationList(IN COUNT INT)
+BEGIN
+	SELECT p.ID, p.Name, p.Price, p.DiscountPercent, p.Absence, p.Recommendation,
+		p.BestImageGenerated, p.SaleImageGenerated, p.RecomImageGenerated,
+		p.BestImageTail, p.SaleImageTail, p.RecomImageTail
+	FROM ShopProducts p
+	WHERE p.Recommendation > 0
+	ORDER BY p.Recommendation DESC, p.ID
+	LIMIT COUNT;
+END //
+
+CREATE PROCEDURE Shop_GetProduct(IN ID INT)
+BEGIN
+	SELECT p.ID, p.IndexID, p.Name, p.Description, p.Price, p.DiscountPercent, p.Absence, p.Recommendation,
+		p.BrandID, b.Name AS BrandName, p.Weight, p.Stone,
+		p.BestImageGenerated, p.SaleImageGenerated, p.RecomImageGenerated,
+		p.BestImageTail, p.SaleImageTail, p.RecomImageTail
+	FROM ShopProducts p
+		LEFT JOIN ShopBrands b ON b.ID = p.BrandID
+	WHERE p.ID = ID;
+END //
+
+-- The new product's ID is the return value (the image files are named by it).
+CREATE PROCEDURE Shop_AddProduct(IN IndexID INT, IN Name VARCHAR(40), IN Description LONGTEXT, IN Price INT,
+	IN DiscountPercent INT, IN Absence BOOLEAN, IN BrandID INT, IN Weight INT, IN Stone VARCHAR(50),
+	OUT RETURN_VALUE INT)
+BEGIN
+	INSERT INTO ShopProducts (IndexID, Name, Description, Price, DiscountPercent, Absence, BrandID, Weight, Stone)
+	VALUES (IndexID, Name, Description, Price, DiscountPercent, Absence, BrandID, Weight, Stone);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+CREATE PROCEDURE Shop_UpdateProduct(IN ID INT, IN Name VARCHAR(40), IN Description LONGTEXT, IN Price INT,
+	IN DiscountPercent INT, IN Absence BOOLEAN, IN BrandID INT, IN Weight INT, IN Stone VARCHAR(50))
+BEGIN
+	UPDATE ShopProducts p
+	SET p.Name = Name, p.Description = Description, p.Price = Price, p.DiscountPercent = DiscountPercent,
+		p.Absence = Absence, p.BrandID = BrandID, p.Weight = Weight, p.Stone = Stone,
+		p.BestImageGenerated = 0, p.SaleImageGenerated = 0, p.RecomImageGenerated = 0
+	WHERE p.ID = ID;
+END //
+
+CREATE PROCEDURE Shop_DeleteProduct(IN ProductID INT)
+BEGIN
+	DELETE FROM ShopReviews WHERE ShopReviews.ProductID = ProductID;
+	DELETE FROM ShopProductOptions WHERE ShopProductOptions.ProductID = ProductID;
+	DELETE FROM ShopProducts WHERE ShopProducts.ID = ProductID;
+END //
+
+CREATE PROCEDURE Shop_GetReviewList(IN ProductID INT)
+BEGIN
+	SELECT r.ID, r.UserID, r.UserName, r.Comments, r.RegDate
+	FROM ShopReviews r
+	WHERE r.ProductID = ProductID
+	ORDER BY r.ID DESC;
+END //
+
+CREATE PROCEDURE Shop_AddReview(IN ProductID INT, IN UserID VARCHAR(12), IN UserName VARCHAR(20), IN Comments TEXT)
+BEGIN
+	INSERT INTO ShopReviews (ProductID, UserID, UserName, Comments) VALUES (ProductID, UserID, UserName, Comments);
+END //
+
+-- The option types a product offers (ShopProdDetail shows one list of values for each).
+CREATE PROCEDURE Shop_GetProductOptList(IN ProdID INT)
+BEGIN
+	SELECT po.OptionID AS OptionId, o.Subject
+	FROM ShopProductOptions po
+		JOIN ShopOptions o ON o.ID = po.OptionID
+	WHERE po.ProductID = ProdID
+	ORDER BY o.ID;
+END //
+
+CREATE PROCEDURE Shop_GetProductOptionList()
+BEGIN
+	SELECT o.ID, o.Subject FROM ShopOptions o ORDER BY o.ID;
+END //
+
+CREATE PROCEDURE Shop_GetProductOptionDefList(IN OptionID INT)
+BEGIN
+	SELECT d.ID, d.`Text`, d.`Value`
+	FROM ShopOptionDefs d
+	WHERE d.OptionID = OptionID
+	ORDER BY d.SortOrder, d.ID;
+END //
+
+-- A new value goes last.
+CREATE PROCEDURE Shop_AddProductOptDef(IN OptionID INT, IN Text VARCHAR(150))
+BEGIN
+	INSERT INTO ShopOptionDefs (OptionID, `Text`, SortOrder)
+	SELECT OptionID, Text, COALESCE(MAX(d.SortOrder), 0) + 1 FROM ShopOptionDefs d WHERE d.OptionID = OptionID;
+END //
+
+CREATE PROCEDURE Shop_UpdateProductOptDef(IN ID INT, IN Text VARCHAR(150))
+BEGIN
+	UPDATE ShopOptionDefs d SET d.`Text` = Text WHERE d.ID = ID;
+END //
+
+CREATE PROCEDURE Shop_UpdateProductOptDefOrder(IN ID INT, IN SortOrder INT)
+BEGIN
+	UPDATE ShopOptionDefs d SET d.SortOrder = SortOrder WHERE d.ID = ID;
+END //
+
+CREATE PROCEDURE Shop_DeleteProductOptDef(IN ID INT)
+BEGIN
+	DELETE FROM ShopOptionDefs WHERE ShopOptionDefs.ID = ID;
+END //
+
+-- The cart row's ID is the return value (its options are added to it).
+CREATE PROCEDURE Shop_AddShoppingCart(IN CartID VARCHAR(50), IN Quantity INT, IN ProductID INT, OUT RETURN_VALUE INT)
+BEGIN
+	INSERT INTO ShopCart (CartID, Quantity, ProductID) VALUES (CartID, Quantity, ProductID);
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+CREATE PROCEDURE Shop_AddShoppingCartOption(IN ShopCartID INT, IN OptionID INT)
+BEGIN
+	INSERT INTO ShopCartOptions (ShopCartID, OptionID) VALUES (ShopCartID, OptionID);
+END //
+
+CREATE PROCEDURE Shop_GetDaltavanImageInfo(IN Kind CHAR(1))
+BEGIN
+	SELECT d.appendString, d.stringPlace, d.stringColor, d.stringFont, d.stringSize, d.overImage,
+		d.overCoordX, d.overCoordY, d.overRotate, d.overAlpha, d.overPercent,
+		d.overStringPosX, d.overStringPosY, d.overStringHAuto, d.overStringVAuto, d.originalSize
+	FROM ShopDaltavanImageInfo d
+	WHERE d.Kind = Kind;
+END //
+
+-- New settings of a kind: every product's badge of that kind is composed again.
+CREATE PROCEDURE Shop_SaveDaltavanImageInfo(IN kind CHAR(1), IN appendString VARCHAR(50), IN stringPlace INT,
+	IN stringColor VARCHAR(30), IN stringFont VARCHAR(50), IN stringSize INT, IN overImage VARCHAR(50),
+	IN overCoordX INT, IN overCoordY INT, IN overRotate INT, IN overAlpha INT, IN overPercent INT,
+	IN overStringPosX INT, IN overStringPosY INT, IN overStringHAuto BOOLEAN, IN overStringVAuto BOOLEAN,
+	IN originalSize INT)
+BEGIN
+	REPLACE INTO ShopDaltavanImageInfo VALUES (kind, appendString, stringPlace, stringColor, stringFont, stringSize,
+		overImage, overCoordX, overCoordY, overRotate, overAlpha, overPercent, overStringPosX, overStringPosY,
+		overStringHAuto, overStringVAuto, originalSize);
+	IF kind = 'S' THEN
+		UPDATE ShopProducts p SET p.SaleImageGenerated = 0;
+	ELSEIF kind = 'B' THEN
+		UPDATE ShopProducts p SET p.BestImageGenerated = 0;
+	ELSE
+		UPDATE ShopProducts p SET p.RecomImageGenerated = 0;
+	END IF;
+END //
+
+CREATE PROCEDURE Shop_UpdateDaltavanGenerated(IN ID INT, IN Kind CHAR(1), IN ImageTail CHAR(18))
+BEGIN
+	UPDATE ShopProducts p
+	SET p.SaleImageGenerated = IF(Kind = 'S', 1, p.SaleImageGenerated),
+		p.SaleImageTail = IF(Kind = 'S', ImageTail, p.SaleImageTail),
+		p.BestImageGenerated = IF(Kind = 'B', 1, p.BestImageGenerated),
+		p.BestImageTail = IF(Kind = 'B', ImageTail, p.BestImageTail),
+		p.RecomImageGenerated = IF(Kind = 'R', 1, p.RecomImageGenerated),
+		p.RecomImageTail = IF(Kind = 'R', ImageTail, p.RecomImageTail)
+	WHERE p.ID = ID;
+END //
+
+DELIMITER ;

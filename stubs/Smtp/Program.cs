@@ -1,10 +1,13 @@
 // Stands in for the SMTP service of IIS and its mail root (C:\Inetpub\mailroot): an SMTP server on 127.0.0.1:25 and a
 // reader of the Pickup folder (where CDO's cdoSendUsingPickup puts mail). Each arriving message is written to Queue,
 // handed to the OnArrival event sinks registered in the settings file (the first argument, stubs/Smtp/sinks.txt), and
-// delivered to the Drop folder as an .eml file. The mail root is relative to the working directory, which start.sh
-// makes .run/web: the drop folder is .run/web/C:/Inetpub/mailroot/Drop.
+// delivered to the Drop folder as an .eml file; mail to a user of the PelvoRa portal is also stored in that user's inbox.
+// The mail root is relative to the working directory, which start.sh makes .run/web: the drop folder is
+// .run/web/C:/Inetpub/mailroot/Drop.
 using System;
 using System.Collections;
+using System.Configuration;
+using System.Data.SqlClient;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
@@ -13,6 +16,7 @@ using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using CdoInterop;
+using PelvoRa.Components;
 using SeoInterop;
 
 namespace Smtp
@@ -176,12 +180,48 @@ namespace Smtp
 			}
 		}
 
-		// Local delivery: the message goes to the drop folder.
-		// (Delivery to a mailbox of the PelvoRa portal, for a recipient who is a portal user, belongs here.)
+		// Local delivery: the message goes to the drop folder, and into the inbox of each recipient who is a user of the
+		// PelvoRa portal (user@DomainName).
 		static void Deliver(string name, string sender, ArrayList recipients)
 		{
+			foreach (CDO.IMessage message in new CDO.DropDirectoryClass().GetMessages(MailRoot + "Queue"))
+				DeliverToPortal(MailRoot + "Queue/" + name, message, recipients);
 			File.Move(MailRoot + "Queue/" + name, MailRoot + "Drop/" + name);
 			Console.WriteLine(name + ": from " + sender + " to " + string.Join(", ", (string[]) recipients.ToArray(typeof(string))));
+		}
+
+		// The portal's own store call (WebmailDB.AddMail, mail box 0 받은 편지함) keeps the message; the attachments, saved
+		// to a folder beside the queued file, are copied by it into the user's mail_file folder (the settings are in
+		// Smtp.exe.config: the portal's connectionString and DomainName, and its user folder).
+		static void DeliverToPortal(string file, CDO.IMessage message, ArrayList recipients)
+		{
+			string domain = "@" + ConfigurationManager.AppSettings["DomainName"];
+			string parts = file + ".files/", attached = "";
+			Directory.CreateDirectory(parts);
+			foreach (CDO.IBodyPart part in message.Attachments)
+			{
+				ADODB.Stream stream = part.GetStream();
+				stream.SaveToFile(parts + Path.GetFileName(part.FileName), ADODB.SaveOptionsEnum.adSaveCreateOverWrite);
+				attached += (attached.Length == 0 ? "" : ";") + Path.GetFileName(part.FileName) + "," + stream.Size;
+			}
+			foreach (string recipient in recipients)
+			{
+				if (!recipient.EndsWith(domain, StringComparison.OrdinalIgnoreCase))
+					continue;
+				string userId = recipient.Substring(0, recipient.Length - domain.Length), userDir = null;
+				using (SqlDataReader user = new PelvoRa.UsersDB().GetSingleUser(userId))
+					if (user.Read())
+						userDir = user["UserDirectory"].ToString();
+				if (userDir == null)
+					continue;
+				string mailDir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings["PortalUserDir"],
+					userDir, userId, "mail_file") + "/";
+				Directory.CreateDirectory(mailDir);
+				int stored = new WebmailDB().AddMail(userId, message.Subject, "", message.HTMLBody, message.To, message.From, "", "",
+					(int) new FileInfo(file).Length, DateTime.Now.ToString(), 0, attached, parts, mailDir);
+				Console.WriteLine(Path.GetFileName(file) + ": " + (stored == 1 ? "stored in the inbox of " : "not stored for ") + userId);
+			}
+			Directory.Delete(parts, true);
 		}
 
 		static object Sink(int i)

@@ -33,7 +33,9 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			return imageHead + "S_" + strTry + GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif") + ".gif";
+			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
+			string badge = GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif");
+			return imageHead + "S_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}
 		
 		/// <summary>
@@ -48,7 +50,9 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			return imageHead + "S_" + strTry + GetImageNameStrByDataRowView(drv, imageHead, strTry, "gif") + ".gif";
+			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
+			string badge = GetImageNameStrByDataRowView(drv, imageHead, strTry, "gif");
+			return imageHead + "S_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}
 		
 		/// <summary>
@@ -63,7 +67,9 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			return imageHead + "M_" + strTry + GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif") + ".gif";
+			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
+			string badge = GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif");
+			return imageHead + "M_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}
 
 		/// <summary>
@@ -288,7 +294,7 @@ namespace PelvoRa.Shop
 				foreach(string s in fileNames)
 				{
 					//아이템 이미지의 로딩
-					Bitmap objB1 = new Bitmap(ctx.Request.MapPath("/shop/Images/Products/" + s + ".jpg"));
+					Bitmap objB1 = new Bitmap(ctx.Request.MapPath("/Shop/Images/Products/" + s + ".jpg"));
 					Graphics objG1 = Graphics.FromImage(objB1);
 					
 					// 이미지의 크기가 변화되었을 경우
@@ -321,7 +327,7 @@ namespace PelvoRa.Shop
 					objIA1.SetColorKey(pixTrans1, pixTrans2);
 
 					//알류 이미지 로딩
-					Bitmap objB2 = new Bitmap(ctx.Request.MapPath("/shop/Images/Sale/" + strOverImage));
+					Bitmap objB2 = new Bitmap(ctx.Request.MapPath("/Shop/Images/Sale/" + strOverImage));
 
 					//알류 이미지 회전 및 삽입
 					objG1.RotateTransform(iOverRotate);
@@ -425,7 +431,7 @@ namespace PelvoRa.Shop
 				foreach(string s in fileNames)
 				{
 					//아이템 이미지의 로딩
-					Bitmap objB1 = new Bitmap(ctx.Request.MapPath("/shop/Images/Products/" + s + ".jpg"));
+					Bitmap objB1 = new Bitmap(ctx.Request.MapPath("/Shop/Images/Products/" + s + ".jpg"));
 					Graphics objG1 = Graphics.FromImage(objB1);
 					
 					// 이미지의 크기가 변화되었을 경우
@@ -459,8 +465,8 @@ namespace PelvoRa.Shop
 
 					//알류 이미지 로딩
 					Bitmap objB2;
-					if (kind == "B") objB2 = new Bitmap(ctx.Request.MapPath("/shop/Images/Best/" + strOverImage));
-					else objB2 = new Bitmap(ctx.Request.MapPath("/shop/Images/Recom/" + strOverImage));
+					if (kind == "B") objB2 = new Bitmap(ctx.Request.MapPath("/Shop/Images/Best/" + strOverImage));
+					else objB2 = new Bitmap(ctx.Request.MapPath("/Shop/Images/Recom/" + strOverImage));
 
 					//알류 이미지 회전 및 삽입
 					objG1.RotateTransform(iOverRotate);

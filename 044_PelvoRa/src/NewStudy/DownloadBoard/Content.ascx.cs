@@ -125,7 +125,7 @@ function _BelvoTro_DownloadDeleteConfirm(id)
 				if (! IsPostBack)
 					hyplnkEdit.NavigateUrl = GetLink("자료실글수정")+"&id="+_ID;
 				else
-					hyplnkEdit.NavigateUrl = GetLink("자료실글수정");
+					hyplnkEdit.NavigateUrl = GetLink("자료실글수정")+"&id="+_ID;
 
 
 				DownloadDeleteConfirmScript = string.Format(DownloadDeleteConfirmScript, Page.GetPostBackEventReference(this.lnkbtnDelete,""));

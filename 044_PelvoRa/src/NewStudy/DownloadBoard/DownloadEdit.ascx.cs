@@ -38,7 +38,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 					ds = DownloadDB.CategoryList();
 					SetObjectToCache("CategoryAspDotNetDS", ds, 30);
 				}
-				DataView myDataView =  ds.Tables["CategoryAspDotNet"].DefaultView;
+				DataView myDataView =  ds.Copy().Tables["CategoryAspDotNet"].DefaultView;
 				//카테고리에 보이지 않는, 3차원 구조체의 바탕인, 가 카테고리를 지운다.
 				myDataView.Delete(0);
 				ddlistCategory.DataSource = myDataView;

@@ -25,6 +25,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 		private void Page_Load( object sender , System.EventArgs e )
 		{
 			// Put user code to initialize the page here
+			if ( IsPostBack ) Page.Validate();
 			if ( !IsPostBack )
 			{
 				Form.Enctype = "multipart/form-data";
@@ -38,7 +39,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 					SetObjectToCache( "CategoryAspDotNetDS" , ds , 30 );
 				}
 
-				DataView dv = ds.Tables["CategoryAspDotNet"].DefaultView;
+				DataView dv = ds.Copy().Tables["CategoryAspDotNet"].DefaultView;
 				dv.Delete(0);
 				this.ddlistCategory.DataSource = dv;
 				this.ddlistCategory.DataTextField = "anCategory";

@@ -272,7 +272,8 @@ namespace PelvoRa.Shop.Admin
 
 		private void datgrdProdList_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e)
 		{
-			int prodId = (int)((DataRowView)e.Item.DataItem)["ID"];
+			// The row has no data item on the post-back command: its ID comes from the grid's keys.
+			int prodId = (int)datgrdProdList.DataKeys[e.Item.ItemIndex];
 	
 			ShopDB db = new ShopDB();
 			db.DeleteIProd(prodId);

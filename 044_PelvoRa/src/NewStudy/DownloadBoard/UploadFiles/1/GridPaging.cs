@@ -1,0 +1,2 @@
+// DataGrid 페이지 나누기
+Grid.AllowCustomPaging = true;

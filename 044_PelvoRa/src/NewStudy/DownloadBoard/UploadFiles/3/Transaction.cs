@@ -1,0 +1,2 @@
+// ADO.NET 트랜잭션
+SqlTransaction tx = cn.BeginTransaction();

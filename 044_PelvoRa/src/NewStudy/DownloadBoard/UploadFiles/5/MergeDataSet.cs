@@ -1,0 +1,2 @@
+// DataSet 합치기
+ds1.Merge(ds2);

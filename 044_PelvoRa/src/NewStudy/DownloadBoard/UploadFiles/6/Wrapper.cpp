@@ -1,0 +1,2 @@
+// Managed C++ 래퍼
+public __gc class Wrapper {};

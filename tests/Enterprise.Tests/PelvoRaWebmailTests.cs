@@ -1,0 +1,291 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using System.Net.Sockets;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Threading;
+using Xunit;
+
+namespace Enterprise.Tests
+{
+    /// <summary>PelvoRa webmail (issue 21): WebMail/* with the SMTP stand-in delivering to the portal's inboxes.</summary>
+    public class PelvoRaWebmailTests
+    {
+        const string Main = "/DesktopDefault.aspx?pageid=60", Read = "/DesktopDefault.aspx?pageid=61",
+            Write = "/DesktopDefault.aspx?pageid=62", Receipts = "/DesktopDefault.aspx?pageid=63", Book = "/DesktopDefault.aspx?pageid=64";
+        const string Domain = "127.0.0.1:8044";
+        static readonly string UserDir = Path.Combine(Mail.Root, "044_PelvoRa", "src", "User", "UserDir", "Users1");
+
+        /// <summary>A browser: keeps cookies, shows redirects, posts the form of the last page as a browser fills it.</summary>
+        sealed class Browser
+        {
+            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
+            public HttpResponseMessage Response;
+            public string Body;
+
+            public string Get(string path) => Send(new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/')));
+
+            public byte[] Bytes(string path) => http.GetByteArrayAsync(Web.PelvoRa + WebUtility.HtmlDecode(path).TrimStart('/')).Result;
+
+            /// <summary>Posts the form; a key of <paramref name="set"/> names the end of a field's name ("on" ticks a check box).</summary>
+            public string Post(Dictionary<string, string> set, string file = null, byte[] data = null)
+            {
+                var form = new Dictionary<string, string>();
+                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
+                {
+                    string tag = input.Value, name = Attr(tag, "name"), type = Attr(tag, "type");
+                    if (name == "" || Regex.IsMatch(type, "submit|button|file") || Regex.IsMatch(type, "checkbox|radio") && !tag.Contains("checked")) continue;
+                    form[name] = Attr(tag, "value");
+                }
+                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</textarea>", RegexOptions.Singleline))
+                    form[WebUtility.HtmlDecode(area.Groups[1].Value)] = WebUtility.HtmlDecode(area.Groups[2].Value);
+                foreach (Match select in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+                {
+                    Match chosen = Regex.Match(select.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                    if (chosen.Success) form[select.Groups[1].Value] = WebUtility.HtmlDecode(chosen.Groups[1].Value);
+                }
+                foreach (var pair in set)
+                    form[form.Keys.FirstOrDefault(k => k.EndsWith(pair.Key)) ?? Regex.Match(Body, "name=\"([^\"]*" + Regex.Escape(pair.Key) + ")\"").Groups[1].Value] = pair.Value;
+                var action = Web.PelvoRa + WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value).TrimStart('/');
+                HttpContent content = new FormUrlEncodedContent(form);
+                if (file != null)
+                {
+                    var multipart = new MultipartFormDataContent();
+                    foreach (var field in form) multipart.Add(new StringContent(field.Value, Encoding.UTF8), field.Key);
+                    multipart.Add(new ByteArrayContent(data), Regex.Match(Body, "name=\"([^\"]*fileAttach)\"").Groups[1].Value, file);
+                    content = multipart;
+                }
+                return Send(new HttpRequestMessage(HttpMethod.Post, action) { Content = content });
+            }
+
+            /// <summary>Clicks the postback link whose target ends with <paramref name="id"/> (the first one after <paramref name="after"/>).</summary>
+            public string PostBack(string id, string after = "", Dictionary<string, string> set = null)
+            {
+                string rest = Body.Substring(Body.IndexOf(after, StringComparison.Ordinal));
+                var all = new Dictionary<string, string>(set ?? new Dictionary<string, string>());
+                all["__EVENTTARGET"] = Regex.Match(rest, "__doPostBack\\((?:&#39;|')([^&']*" + Regex.Escape(id) + ")(?:&#39;|')").Groups[1].Value;
+                return Post(all);
+            }
+
+            /// <summary>The check box of the list row that shows <paramref name="text"/>.</summary>
+            public string Check(string text) =>
+                Regex.Match(Body, "name=\"([^\"]*chkboxCheck)\"(?:(?!chkboxCheck).)*?" + Regex.Escape(text), RegexOptions.Singleline).Groups[1].Value;
+
+            public string Alert => Regex.Match(Body, "alert\\('([^']*)'\\)").Groups[1].Value;
+
+            string Send(HttpRequestMessage request)
+            {
+                Response = http.SendAsync(request).Result;
+                return Body = Encoding.UTF8.GetString(Response.Content.ReadAsByteArrayAsync().Result);
+            }
+
+            static string Attr(string tag, string name) => WebUtility.HtmlDecode(Regex.Match(tag, "\\b" + name + "=\"([^\"]*)\"").Groups[1].Value);
+        }
+
+        static Browser SignedIn(string id, string password = null)
+        {
+            var browser = new Browser();
+            browser.Get("/DesktopDefault.aspx?pageid=2");
+            browser.Post(new Dictionary<string, string> { ["txtLoginID"] = id, ["txtLoginPassword"] = password ?? id, ["btnLogin"] = "로그인" });
+            Assert.Equal(HttpStatusCode.Found, browser.Response.StatusCode);
+            return browser;
+        }
+
+        /// <summary>A message handed to the SMTP stand-in as a mail server outside the portal would, once stored.</summary>
+        static void Deliver(string to, string subject, string attachment = null, byte[] data = null)
+        {
+            string log = Path.Combine(Mail.Root, ".run", "smtp.log"), before = File.ReadAllText(log);
+            var mime = new StringBuilder("From: Kim <kim@mail.example>\r\nTo: " + to + "\r\nSubject: " + subject + "\r\nMIME-Version: 1.0\r\n"
+                + "Content-Type: multipart/mixed; boundary=\"b\"\r\n\r\n--b\r\nContent-Type: text/html; charset=\"utf-8\"\r\n\r\n<p>" + subject + "</p>\r\n");
+            if (attachment != null)
+                mime.Append("--b\r\nContent-Type: application/octet-stream\r\nContent-Disposition: attachment; filename=\"" + attachment
+                    + "\"\r\nContent-Transfer-Encoding: base64\r\n\r\n" + Convert.ToBase64String(data, Base64FormattingOptions.InsertLineBreaks) + "\r\n");
+            using (var client = new TcpClient("127.0.0.1", 25))
+            {
+                var reader = new StreamReader(client.GetStream(), Encoding.ASCII);
+                var writer = new StreamWriter(client.GetStream(), Encoding.ASCII) { NewLine = "\r\n", AutoFlush = true };
+                reader.ReadLine();
+                foreach (string line in new[] { "HELO test", "MAIL FROM:<kim@mail.example>", "RCPT TO:<" + to + ">", "DATA", mime + "--b--\r\n.", "QUIT" })
+                {
+                    writer.WriteLine(line);
+                    Assert.Matches("^[23]", reader.ReadLine());
+                }
+            }
+            for (int i = 0; i < 40 && File.ReadAllText(log).Length == before.Length; i++) Thread.Sleep(250);
+        }
+
+        static int[] Counts(Browser browser)
+        {
+            browser.Get(Main);
+            return Regex.Matches(browser.Body, "<td id=\"\\w+\">(\\d+)</td><td>(\\d+)</td>").Cast<Match>()
+                .SelectMany(m => new[] { int.Parse(m.Groups[1].Value), int.Parse(m.Groups[2].Value) }).ToArray();
+        }
+
+        [Fact]
+        public void MailMain_CountsTheThreeBoxes_AndTheSpaceUsed()
+        {
+            var member = SignedIn("member");
+            int[] before = Counts(member);
+            Deliver("member@" + Domain, "count " + Guid.NewGuid().ToString("N"));
+            int[] after = Counts(member);
+            Assert.Equal(new[] { before[0] + 1, before[1] + 1, before[2], before[3], before[4], before[5] }, after);
+            Assert.Contains("<h4>회원(member)님의 메일</h4>", member.Body);
+            Match space = Regex.Match(member.Body, "전체 공간 (\\d+)KB<br />사용한 공간 (\\d+)KB<br />남은 공간 (\\d+)KB");
+            Assert.Equal(20480, int.Parse(space.Groups[1].Value));
+            Assert.Equal(20480, int.Parse(space.Groups[2].Value) + int.Parse(space.Groups[3].Value));
+        }
+
+        [Fact]
+        public void WriteMail_SendsWithCcBccAttachmentAndAvatar_KeepsASentCopy_AndTheMailArrivesInTheInbox()
+        {
+            string token = Guid.NewGuid().ToString("N");
+            var admin = SignedIn("admin");
+            admin.Get(Write);
+            admin.Post(new Dictionary<string, string> { ["btnFileDelete"] = "빼기" });
+            admin.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "note.txt", Encoding.ASCII.GetBytes("note " + token));
+            Assert.Contains("<option value=\"01" + (5 + token.Length) + "\">note.txt</option>", admin.Body);
+            admin.Post(new Dictionary<string, string> {
+                ["txtTo"] = "member@" + Domain, ["txtCC"] = "kim@mail.example", ["txtBcc"] = "lee@mail.example",
+                ["txtSubject"] = "편지 " + token, ["txtMessage"] = "안녕\n<b>", ["chkboxUseAvatar"] = "on", ["rdobtnlstAvatarExp"] = "2",
+                ["chkboxSaveSentBox"] = "on", ["btnSend"] = "보내기" });
+            Assert.Equal("메일을 전송하였습니다.", admin.Alert);
+            Assert.Contains("href='" + Main + "'", admin.Body);
+
+            string sent = Mail.WaitForDrop("Content-Disposition: attachment; filename=\"note.txt\"\r\nContent-Transfer-Encoding: Base64\r\n\r\n"
+                + Convert.ToBase64String(Encoding.ASCII.GetBytes("note " + token)));
+            Assert.Contains("Cc: <kim@mail.example>", sent);
+            Assert.Contains("안녕<br>&lt;b&gt;", sent);
+            Assert.Contains("/Avatar/ImageSource/Expression/exp1.gif", sent);
+            Assert.Matches("<img src=\"http://" + Domain + "/Webmail/SetReceptionCheck.ashx\\?id=\\d+\"", sent);
+
+            admin.Get(Read + "&mailboxtype=1");
+            Assert.Contains("<b>편지 " + token + "</b>", admin.Body);
+            var member = SignedIn("member");
+            member.Get(Read);
+            Assert.Contains("<b>편지 " + token + "</b>", member.Body);
+            member.PostBack("lnkbtnSubject", "편지 " + token);
+            Assert.Contains("안녕<br>&lt;b&gt;", member.Body);
+            Assert.Matches(">note.txt</a> \\(0KB\\)", member.Body);
+        }
+
+        [Fact]
+        public void MailToAPortalUser_ArrivesInTheirInbox_WithItsAttachmentInTheirMailFolder_OtherMailDoesNot()
+        {
+            string token = Guid.NewGuid().ToString("N");
+            Deliver("member@" + Domain, "in " + token, "in.csv", Encoding.ASCII.GetBytes("a,b " + token));
+            Deliver("nobody@" + Domain, "in " + token + " nobody");
+            Deliver("member@127.0.0.1", "in " + token + " elsewhere");
+            var member = SignedIn("member");
+            member.Get(Read);
+            Assert.Contains("<b>in " + token + "</b>", member.Body);
+            Assert.DoesNotContain(token + " ", member.Body);
+            Assert.Contains(Directory.GetFiles(Path.Combine(UserDir, "member", "mail_file")), f => File.ReadAllText(f) == "a,b " + token);
+        }
+
+        [Fact]
+        public void ReadMail_PagesViewsDownloadsReplies_MovesToTrashAndBack_AndDeletes()
+        {
+            string token = Guid.NewGuid().ToString("N").Substring(0, 8);
+            for (int i = 0; i < 11; i++)
+                Deliver("member@" + Domain, "page" + i + " " + token, i == 0 ? "p.txt" : null, Encoding.ASCII.GetBytes("p " + token));
+            var member = SignedIn("member");
+            member.Get(Read);
+            Assert.Equal(10, Regex.Matches(member.Body, "lnkbtnSubject").Count);
+            Assert.DoesNotContain("page0 " + token, member.Body);
+            member.PostBack("datgrdMailList$ctl13$ctl01");
+            Assert.Contains("<b>page0 " + token + "</b>", member.Body);
+
+            member.PostBack("lnkbtnSubject", "page0 " + token);
+            Assert.Contains("lblSubject\">page0 " + token + "</span>", member.Body);
+            Assert.Contains("&lt;kim@mail.example&gt;</a>", member.Body);
+            string link = Regex.Match(member.Body, "href=\"(/WebMail/DownloadMailAttach.ashx[^\"]*)\">p.txt</a>").Groups[1].Value;
+            string saved = Regex.Match(link, "savedFile=([^&]*)").Groups[1].Value;
+            Assert.Equal("p " + token, Encoding.ASCII.GetString(member.Bytes(link)));
+            member.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$btnReplyMail" });
+            Assert.Matches("&mode=reply&to=Kim\\+.*&subject=page0\\+" + token, member.Response.Headers.Location.OriginalString);
+            member.Get(member.Response.Headers.Location.OriginalString);
+            Assert.Contains("value=\"Kim &lt;kim@mail.example>\"", member.Body);
+            Assert.Contains("value=\"[Re]page0 " + token + "\"", member.Body);
+
+            member.Get(Read);
+            member.Post(new Dictionary<string, string> { [member.Check("page10 " + token)] = "on", [member.Check("page9 " + token)] = "on", ["btnToWastebasket"] = "휴지통으로" });
+            Assert.DoesNotContain("page10 " + token, member.Body);
+            member.Get(Read + "&mailboxtype=2");
+            Assert.Contains("value=\"받은 편지함으로\"", member.Body);
+            member.Post(new Dictionary<string, string> { [member.Check("page9 " + token)] = "on", ["btnToWastebasket"] = "받은 편지함으로" });
+            Assert.DoesNotContain("page9 " + token, member.Body);
+            member.Post(new Dictionary<string, string> { ["btnDeleteWastebasket"] = "휴지통 비우기" });
+            Assert.DoesNotContain("lnkbtnSubject", member.Body);
+            member.Get(Read);
+            Assert.Contains("page9 " + token, member.Body);
+            Assert.DoesNotContain("page10 " + token, member.Body);
+            member.Post(new Dictionary<string, string> { [member.Check("page9 " + token)] = "on", ["btnDeleteAll"] = "삭제" });
+            Assert.DoesNotContain("page9 " + token, member.Body);
+
+            member.PostBack("datgrdMailList$ctl12$ctl01");
+            member.PostBack("lnkbtnSubject", "page0 " + token);
+            member.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$btnDeleteMail" });
+            Assert.DoesNotContain("page0 " + token, member.Body);
+            Assert.False(File.Exists(Path.Combine(UserDir, "member", "mail_file", saved)));
+        }
+
+        [Fact]
+        public void ReadReceipt_IsRecordedWhenTheReceiptImageIsFetched_AndTheListDeletes()
+        {
+            string token = Guid.NewGuid().ToString("N");
+            var admin = SignedIn("admin");
+            admin.Get(Write);
+            admin.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "receipt " + token, ["txtMessage"] = "m", ["btnSend"] = "보내기" });
+            string image = Regex.Match(Mail.WaitForDrop("receipt " + token) ?? Mail.WaitForDrop(token) ?? "", "src=\"http://" + Domain + "(/Webmail/SetReceptionCheck.ashx\\?id=\\d+)\"").Groups[1].Value;
+            Assert.NotEqual("", image);
+            string row = "receipt " + token + "</td><td>kim@mail.example</td><td>[^<]+</td><td>";
+            admin.Get(Receipts);
+            Assert.Matches(row + "&nbsp;</td>", admin.Body);
+            Assert.Empty(new Browser().Bytes(image));
+            admin.Get(Receipts);
+            Assert.Matches(row + "\\d{4}-\\d\\d-\\d\\d \\d\\d:\\d\\d</td>", admin.Body);
+            admin.Post(new Dictionary<string, string> { [admin.Check("receipt " + token)] = "on", ["btnDelete"] = "삭제" });
+            Assert.DoesNotContain("receipt " + token, admin.Body);
+        }
+
+        [Fact]
+        public void AddressBook_AddsSortsEditsDeletes_AndFillsTheRecipients()
+        {
+            string id = "k" + Guid.NewGuid().ToString("N").Substring(0, 8), mail = id + "@mail.example";
+            var admin = SignedIn("admin");
+            admin.Get(Book + "&name=" + Uri.EscapeDataString("가가") + "&email=" + Uri.EscapeDataString("<" + mail + ">"));
+            Assert.Contains("value=\"" + mail + "\"", admin.Body);
+            admin.Post(new Dictionary<string, string> { ["txtPhone"] = "010-1111-2222", ["txtFriendUserID"] = id, ["btnAddAddress"] = "추가" });
+            Assert.Matches("<td>가가</td><td>" + id + "</td><td><a href=\"[^\"]*pageid=62&amp;mode=send&amp;to=[^\"]*\">" + mail + "</a></td><td>010-1111-2222</td>", admin.Body);
+            Assert.True(admin.Body.IndexOf(">가가<") < admin.Body.IndexOf(">회원<"));
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$drpdnlstSortMethod", ["drpdnlstSortMethod"] = "FriendUserID" });
+            Assert.True(admin.Body.IndexOf(">" + id + "<") < admin.Body.IndexOf(">member<"));
+
+            admin.PostBack("$ctl00", "<td>&nbsp;</td>");
+            admin.PostBack("$ctl00", "<td>&nbsp;</td>");
+            admin.PostBack("$ctl00", ">선택</a>".Length > 0 ? "" : "");
+            admin.Get(Book);
+            admin.PostBack("$ctl00", "", null);
+            admin.Get(Book);
+            string select = Regex.Match(admin.Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">선택</a></td><td>가가<").Groups[1].Value;
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = select });
+            Assert.Contains("value=\"010-1111-2222\"", admin.Body);
+            admin.PostBack("lnkbtnUpdate", "", new Dictionary<string, string> { ["txtSelPhone"] = "010-3333-4444" });
+            Assert.Contains("<td>010-3333-4444</td>", admin.Body);
+
+            admin.Get(Write);
+            Assert.Contains("<option value=\"" + mail + "\">가가</option>", admin.Body);
+            Assert.Contains("document.getElementById(&#39;ctl00_ctl01_txtTo&#39;).value = document.getElementById(&#39;ctl00_ctl01_drpdnlstAddrBookTo&#39;)", admin.Body);
+
+            admin.Get(Book);
+            select = Regex.Match(admin.Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">선택</a></td><td>가가<").Groups[1].Value;
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = select, ["rdobtnlstSelectAction"] = "1" });
+            Assert.DoesNotContain(mail, admin.Body);
+            Assert.Contains(">회원<", admin.Body);
+        }
+    }
+}
