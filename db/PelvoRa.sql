@@ -1899,7 +1899,7 @@ BEGIN
 	SELECT b.ID, b.Name FROM ShopBrands b ORDER BY b.ID;
 END //
 
--- The columns of a product in a list, with those ShopMethods needs for the badge image.
+-- The columns of a product in a list (newest first), with those ShopMethods needs for the badge image.
 CREATE PROCEDURE Shop_GetProductListByIndexId(IN IndexID INT)
 BEGIN
 	SELECT p.ID, p.Name, p.Price, p.DiscountPercent, p.Absence, p.Recommendation,
@@ -1907,7 +1907,7 @@ BEGIN
 		p.BestImageTail, p.SaleImageTail, p.RecomImageTail
 	FROM ShopProducts p
 	WHERE p.IndexID = IndexID
-	ORDER BY p.ID;
+	ORDER BY p.ID DESC;
 END //
 
 CREATE PROCEDURE Shop_GetBestProdectList()
@@ -2078,6 +2078,184 @@ BEGIN
 		p.RecomImageGenerated = IF(Kind = 'R', 1, p.RecomImageGenerated),
 		p.RecomImageTail = IF(Kind = 'R', ImageTail, p.RecomImageTail)
 	WHERE p.ID = ID;
+END //
+
+DELIMITER ;
+
+-- == issue 18: club boards ==
+-- BoardClubDB's procedures (Clubs/Board/*) over a club board's post table and its `<TableName>Files` (their shape is
+-- in issue 17's section). The table name comes from ClubsBoardInfo. A new post starts a thread (MID = its own PID)
+-- at the top of the list (the highest LinkID + 1); a reply takes its parent's MID, its place (LinkID: the parent and
+-- the rows above it move up one, so the reply is just under its parent) and its depth + 1 (TreeID).
+DELIMITER //
+
+CREATE PROCEDURE SP_Club_GET_BOARD_INFO(IN BoardID INT)
+BEGIN
+	SELECT b.ID, b.Subject, b.TableName, b.Html, b.DisplayType, b.Image, b.ImageHeadName, b.CssClassHead, b.Type,
+		b.PageNameContent, b.PageNameEdit, b.PageNameList, b.PageNameReply, b.PageNameWrite
+	FROM ClubsBoardInfo b WHERE b.ID = BoardID;
+END //
+
+CREATE PROCEDURE SP_CLUB_UpdateBoardInfo(OUT RETURN_VALUE INT, IN BoardID INT, IN BBSSubject VARCHAR(50),
+	IN BBSTable VARCHAR(50), IN BBSHtml MEDIUMTEXT, IN BBSDisplayType TINYINT UNSIGNED, IN BBSImage VARCHAR(80),
+	IN BBSImageHeadName VARCHAR(40), IN BBSCssClassHead VARCHAR(20), IN BBSType TINYINT UNSIGNED,
+	IN BBSPageNameContent VARCHAR(50), IN BBSPageNameEdit VARCHAR(50), IN BBSPageNameList VARCHAR(50),
+	IN BBSPageNameReply VARCHAR(50), IN BBSPageNameWrite VARCHAR(50))
+BEGIN
+	UPDATE ClubsBoardInfo b SET b.Subject = BBSSubject, b.TableName = BBSTable, b.Html = BBSHtml,
+		b.DisplayType = BBSDisplayType, b.Image = BBSImage, b.ImageHeadName = BBSImageHeadName,
+		b.CssClassHead = BBSCssClassHead, b.Type = BBSType, b.PageNameContent = BBSPageNameContent,
+		b.PageNameEdit = BBSPageNameEdit, b.PageNameList = BBSPageNameList, b.PageNameReply = BBSPageNameReply,
+		b.PageNameWrite = BBSPageNameWrite
+	WHERE b.ID = BoardID;
+	SET RETURN_VALUE = BoardID;
+END //
+
+-- Paging in two steps (BoardClubDB.GetList): the count gives RecCount, PageCount and ASC_Count, the number of posts
+-- from the first of page PAGE to the end of the list; the list takes those ASC_Count last posts and shows the first
+-- ROW_COUNT of them. WhereClause: the caller's " where <column> Like '%x%' and ... " or ''.
+CREATE PROCEDURE ClubBoardListCount(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN PAGE INT,
+	INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT, OUT PageCount INT)
+BEGIN
+	SET @club_board_sql = CONCAT('SELECT COUNT(*) INTO @club_board_count FROM `', REPLACE(TableName, '`', '``'), '` ',
+		IFNULL(WhereClause, ''));
+	PREPARE s FROM @club_board_sql; EXECUTE s; DEALLOCATE PREPARE s;
+	SET RecCount = @club_board_count;
+	SET PageCount = CEILING(RecCount / ROW_COUNT);
+	SET ASC_Count = GREATEST(RecCount - (PAGE - 1) * ROW_COUNT, 0);
+END //
+
+CREATE PROCEDURE ClubBoardListPage(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN ASC_COUNT INT,
+	IN ROW_COUNT INT)
+BEGIN
+	SET @club_board_sql = CONCAT('SELECT PID, Subject, Writer, Visited, RegDate, Email, TreeID, MID, FileCount ',
+		'FROM (SELECT * FROM `', REPLACE(TableName, '`', '``'), '` ', IFNULL(WhereClause, ''),
+		' ORDER BY LinkID LIMIT ', GREATEST(ASC_COUNT, 0), ') p ORDER BY LinkID DESC LIMIT ', GREATEST(ROW_COUNT, 0));
+	PREPARE s FROM @club_board_sql; EXECUTE s; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_Club_BOARD_LIST_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT,
+	OUT PageCount INT, IN TableName VARCHAR(50))
+BEGIN
+	CALL ClubBoardListCount(TableName, '', PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+END //
+
+CREATE PROCEDURE SP_Club_BOARD_LIST(IN ASC_COUNT INT, IN ROW_COUNT INT, IN TableName VARCHAR(50))
+BEGIN
+	CALL ClubBoardListPage(TableName, '', ASC_COUNT, ROW_COUNT);
+END //
+
+CREATE PROCEDURE SP_Club_BOARD_LIST_WITH_WHERE_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT,
+	OUT RecCount INT, OUT PageCount INT, IN `Where` VARCHAR(200), IN TableName VARCHAR(50))
+BEGIN
+	CALL ClubBoardListCount(TableName, `Where`, PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+END //
+
+CREATE PROCEDURE SP_Club_BOARD_LIST_WITH_WHERE(IN ASC_COUNT INT, IN ROW_COUNT INT, IN WHERE_CLAUSE VARCHAR(200),
+	IN TableName VARCHAR(50))
+BEGIN
+	CALL ClubBoardListPage(TableName, WHERE_CLAUSE, ASC_COUNT, ROW_COUNT);
+END //
+
+-- The posts of one thread, in list order.
+CREATE PROCEDURE SP_Club_BOARD_LIST_BY_MID(IN MID INT, IN TableName VARCHAR(50))
+BEGIN
+	SET @club_board_sql = CONCAT('SELECT PID, Subject, Writer, Visited, RegDate, Email, TreeID FROM `',
+		REPLACE(TableName, '`', '``'), '` WHERE MID = ? ORDER BY LinkID DESC');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING MID; DEALLOCATE PREPARE s;
+END //
+
+-- One post: 0 Writer, 1 Subject, 2 RegDate, 3 Content, 4 Visited, 5 Email, 6 Format, 7 UserIP, 8 FileCount,
+-- 9 UserID, 10 UseAvatar, 11 AvatarExpression.
+CREATE PROCEDURE SP_Club_GET_CONTENT(IN PID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @club_board_sql = CONCAT('SELECT Writer, Subject, RegDate, Content, Visited, Email, Format, UserIP, FileCount, ',
+		'UserID, UseAvatar, AvatarExpression FROM `', REPLACE(TableName, '`', '``'), '` WHERE PID = ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_Club_GET_FILEINFO(IN PID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @club_board_sql = CONCAT('SELECT blfFileName, blfSize FROM `', REPLACE(CONCAT(TableName, 'Files'), '`', '``'),
+		'` WHERE blfPID = ? ORDER BY blfID');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
+END //
+
+-- A new thread at the top of the list; returns the post's PID.
+CREATE PROCEDURE SP_Club_ADD_ROW(OUT RETURN_VALUE INT, IN SUBJECT VARCHAR(100), IN WRITER VARCHAR(20),
+	IN UserID VARCHAR(20), IN EMAIL VARCHAR(40), IN CONTENT LONGTEXT, IN PASSWORD VARCHAR(12), IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	DECLARE t VARCHAR(110) DEFAULT CONCAT('`', REPLACE(TableName, '`', '``'), '`');
+	SET @club_board_sql = CONCAT('INSERT INTO ', t, ' (MID, LinkID, TreeID, Subject, Writer, UserID, Email, Content, ',
+		'Password, UserIP, Format, FileCount, UseAvatar, AvatarExpression) ',
+		'SELECT 0, IFNULL(MAX(LinkID), 0) + 1, 0, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ? FROM ', t);
+	PREPARE s FROM @club_board_sql;
+	EXECUTE s USING SUBJECT, WRITER, UserID, EMAIL, CONTENT, IFNULL(PASSWORD, ''), USERIP, FORMAT, FILECOUNT,
+		UseAvatar, AvatarExpression;
+	DEALLOCATE PREPARE s;
+	SET RETURN_VALUE = LAST_INSERT_ID();
+	SET @club_board_sql = CONCAT('UPDATE ', t, ' SET MID = PID WHERE PID = ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING RETURN_VALUE; DEALLOCATE PREPARE s;
+END //
+
+CREATE PROCEDURE SP_Club_MODIFY_ROW(IN PID BIGINT, IN SUBJECT VARCHAR(100), IN CONTENT LONGTEXT, IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	SET @club_board_sql = CONCAT('UPDATE `', REPLACE(TableName, '`', '``'), '` SET Subject = ?, Content = ?, ',
+		'UserIP = ?, Format = ?, UseAvatar = ?, AvatarExpression = ?, FileCount = ? WHERE PID = ?');
+	PREPARE s FROM @club_board_sql;
+	EXECUTE s USING SUBJECT, CONTENT, USERIP, FORMAT, UseAvatar, AvatarExpression, FILECOUNT, PID;
+	DEALLOCATE PREPARE s;
+END //
+
+-- A reply to post PID, just under it; returns the reply's PID.
+CREATE PROCEDURE SP_Club_INSERT_REPLY_ROW(OUT RETURN_VALUE INT, IN PID BIGINT, IN SUBJECT VARCHAR(100),
+	IN WRITER VARCHAR(20), IN EMAIL VARCHAR(40), IN CONTENT LONGTEXT, IN UserID VARCHAR(20), IN USERIP VARCHAR(20),
+	IN FORMAT TINYINT UNSIGNED, IN UseAvatar BOOLEAN, IN AvatarExpression TINYINT UNSIGNED, IN TableName VARCHAR(50),
+	IN FILECOUNT TINYINT UNSIGNED)
+BEGIN
+	DECLARE t VARCHAR(110) DEFAULT CONCAT('`', REPLACE(TableName, '`', '``'), '`');
+	SET @club_board_sql = CONCAT('SELECT MID, LinkID, TreeID INTO @club_board_mid, @club_board_link, @club_board_tree ',
+		'FROM ', t, ' WHERE PID = ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
+	SET @club_board_sql = CONCAT('UPDATE ', t, ' SET LinkID = LinkID + 1 WHERE LinkID >= ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING @club_board_link; DEALLOCATE PREPARE s;
+	SET @club_board_sql = CONCAT('INSERT INTO ', t, ' (MID, LinkID, TreeID, Subject, Writer, UserID, Email, Content, ',
+		'UserIP, Format, FileCount, UseAvatar, AvatarExpression) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)');
+	PREPARE s FROM @club_board_sql;
+	EXECUTE s USING @club_board_mid, @club_board_link, @club_board_tree + 1, SUBJECT, WRITER, UserID, EMAIL, CONTENT,
+		USERIP, FORMAT, FILECOUNT, UseAvatar, AvatarExpression;
+	DEALLOCATE PREPARE s;
+	SET RETURN_VALUE = LAST_INSERT_ID();
+END //
+
+-- Deletes post FeedPID of thread FeedMID unless it has replies (the post under it is deeper): then returns -1.
+CREATE PROCEDURE SP_Club_BOARD_DELETE_ONE(OUT RETURN_VALUE INT, IN FeedPID INT, IN FeedMID INT, IN TableName VARCHAR(50))
+BEGIN
+	DECLARE t VARCHAR(110) DEFAULT CONCAT('`', REPLACE(TableName, '`', '``'), '`');
+	SET @club_board_link = NULL, @club_board_tree = NULL, @club_board_next = NULL;
+	SET @club_board_sql = CONCAT('SELECT LinkID, TreeID INTO @club_board_link, @club_board_tree FROM ', t,
+		' WHERE PID = ? AND MID = ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING FeedPID, FeedMID; DEALLOCATE PREPARE s;
+	SET @club_board_sql = CONCAT('SELECT TreeID INTO @club_board_next FROM ', t,
+		' WHERE LinkID < ? ORDER BY LinkID DESC LIMIT 1');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING @club_board_link; DEALLOCATE PREPARE s;
+	IF @club_board_next > @club_board_tree THEN
+		SET RETURN_VALUE = -1;
+	ELSE
+		SET @club_board_sql = CONCAT('DELETE FROM ', t, ' WHERE PID = ?');
+		PREPARE s FROM @club_board_sql; EXECUTE s USING FeedPID; DEALLOCATE PREPARE s;
+		SET RETURN_VALUE = 1;
+	END IF;
+END //
+
+CREATE PROCEDURE SP_Club_INCREASE_VISTED(IN PID BIGINT, IN TableName VARCHAR(50))
+BEGIN
+	SET @club_board_sql = CONCAT('UPDATE `', REPLACE(TableName, '`', '``'), '` SET Visited = Visited + 1 WHERE PID = ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
 END //
 
 DELIMITER ;

@@ -105,12 +105,12 @@ namespace Enterprise.Tests
         {
             string tag = Tag();
             var member = new Client().SignIn("member");
-            int[] ids = Enumerable.Range(1, 6).Select(i => member.Upload("w" + tag + " " + i, category: "3")).Reverse().ToArray();
+            int[] ids = Enumerable.Range(1, 6).Select(i => member.Upload("w" + tag + " " + i, category: "3")).ToArray();
 
             var guest = new Client();
             guest.Get(List);
-            Func<string, string, string> search = (category, word) => guest.Post(new Dictionary<string, string>
-                { [guest.Name("drpdnlstCategory")] = category, [guest.Name("txtSearchWord")] = word, [guest.Name("btnSearch")] = "찾기" });
+            Func<string, string, string> search = (category, word) => guest.Post(new Dictionary<string, string> { [guest.Name("drpdnlstCategory")] = category,
+                [guest.Name("txtSearchWord")] = word, [guest.Name("drpdnlstSort")] = "dnSubject", [guest.Name("btnSearch")] = "찾기" });
             search("3", "w" + tag);
             Assert.Equal(ids.Take(5), guest.Ids());
             Assert.Contains(">6</span>개", guest.Body);
@@ -125,11 +125,11 @@ namespace Enterprise.Tests
             search("2", "");
             Assert.Contains(3, guest.Ids());
             Assert.DoesNotContain(ids[0], guest.Ids());
-            search("-1", "");
-            Assert.Contains(ids[0], guest.Ids());
+            search("-1", "w" + tag);
+            Assert.Equal(ids.Take(5), guest.Ids());
 
             member.Get(List);
-            foreach (int id in ids) member.Delete(id);
+            foreach (int id in ids.Reverse()) member.Delete(id);
             Assert.Empty(member.Ids().Intersect(ids));
         }
 
@@ -138,7 +138,7 @@ namespace Enterprise.Tests
         {
             string tag = Tag();
             var member = new Client().SignIn("member");
-            int id = member.Upload("u" + tag, "첫 줄\n<b>둘째</b>", "2", "소스 " + tag + ".cs", Encoding.UTF8.GetBytes("class A {}"));
+            int id = member.Upload("u" + tag, "첫 줄\n<b>둘째</b>", "2", "src " + tag + ".cs", Encoding.UTF8.GetBytes("class A {}"));
             var guest = new Client();
             guest.Get(List);
             string item = guest.Item(id);
@@ -151,9 +151,11 @@ namespace Enterprise.Tests
             string link = WebUtility.HtmlDecode(Regex.Match(item, "href=\"(NewStudy/DownloadBoard/GetDownloadFile.ashx[^\"]*)\"").Groups[1].Value);
             for (int i = 0; i < 2; i++) guest.Get(link);
             Assert.Equal("class A {}", Encoding.UTF8.GetString(guest.Bytes));
-            Assert.StartsWith("attachment;filename=", guest.Response.Content.Headers.GetValues("Content-Disposition").First());
+            Assert.Equal("attachment", guest.Response.Content.Headers.ContentDisposition.DispositionType);
             guest.Get(List);
             Assert.Contains("내려받기 2", guest.Item(id));
+            member.Get(List);
+            member.Delete(id);
 
             // The write page checks its fields (no subject).
             member.Get("/DesktopDefault.aspx?pageid=21");

@@ -29,7 +29,7 @@ namespace Enterprise.Tests
 
             /// <summary>Posts the form of the current page: its fields (disabled ones left out), the values given (a key
             /// matches the end of a field's name; null drops the field) and the button, an image button when it ends in ".x".</summary>
-            public string Post(string button, Dictionary<string, string> values = null, HttpContent file = null)
+            public string Post(string button, Dictionary<string, string> values = null, byte[] file = null, string fileName = null)
             {
                 var form = new Dictionary<string, string>();
                 foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
@@ -61,7 +61,7 @@ namespace Enterprise.Tests
                 {
                     var multipart = new MultipartFormDataContent();
                     foreach (var field in form) multipart.Add(new StringContent(field.Value, Encoding.UTF8), field.Key);
-                    multipart.Add(file, Regex.Match(Body, "<input[^>]*type=\"file\"[^>]*name=\"([^\"]*)\"|<input[^>]*name=\"([^\"]*)\"[^>]*type=\"file\"").Groups[1].Value);
+                    multipart.Add(new ByteArrayContent(file), Attr(Regex.Match(Body, "<input[^>]*type=\"file\"[^>]*>").Value, "name"), fileName);
                     content = multipart;
                 }
                 return Send(new HttpRequestMessage(HttpMethod.Post, action) { Content = content });
@@ -279,6 +279,43 @@ namespace Enterprise.Tests
             Assert.Contains("<iframe src=\"/NewStudy/Lacture/GetLactureHTMLContent.aspx?ID=3&Table=Lacture01&bypass=true\"",
                 Web.Get(Web.PelvoRa + "Home/FragBoardChaild.aspx?bypass=true&TableName=Lacture01&id=3"));
             Assert.Contains("<td id=\"tdSubject\" height=\"20\"></td>", Web.Get(Web.PelvoRa + "Home/FragBoardChaild.aspx?bypass=true&TableName=Users&id=1"));
+        }
+
+        [Fact]
+        public void UserInfoView_ShowsTheAvatarAndNewMailOfTheSignedInUser()
+        {
+            Assert.Contains("로그인하시면 아바타와 새 메일을 볼 수 있습니다.", new Browser().Get(Home));
+            string home = SignedIn("member", "member").Get(Home);
+            Assert.Contains("AvatarPlugIn1_tableOuter\" cellpadding=\"0\" bgcolor=\"\" cellspacing=\"0\" onclick=\"window.location.href=&#39;/DesktopDefault.aspx?pageid=72&#39;\"", home);
+            Assert.Matches("새 메일 \\d+통<br>\\s*새 메세지 \\d+개", home);
+            Assert.DoesNotContain("로그인하시면", home);
+        }
+
+        [Fact]
+        public void ShopOverImageManager_ListsAndUploadsOverlayImages_GifOrJpgOnly()
+        {
+            string name = "t" + new Random().Next(1000000, 9999999) + ".gif";
+            var browser = new Browser();
+            browser.Get("/Chapter20/ShopOverImageManager.aspx?kind=S");
+            Assert.Contains("<img src='/Shop/Images/Sale/Over1.gif'><br>Over1.gif", browser.Body);
+            try
+            {
+                // The name as Internet Explorer sends it: the whole path on the client.
+                byte[] gif = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACwAAAAAAQABAAACAkQBADs=");
+                browser.Post("btnImageUpload", null, gif, "C:\\My Pictures\\" + name.ToUpper());
+                Assert.Contains("<img src='/Shop/Images/Sale/" + name + "'><br>" + name, browser.Body);
+                Assert.True(IsGif(new HttpClient().GetByteArrayAsync(Web.PelvoRa + "Shop/Images/Sale/" + name).Result));
+            }
+            finally
+            {
+                string dir = AppDomain.CurrentDomain.BaseDirectory;
+                while (!System.IO.Directory.Exists(System.IO.Path.Combine(dir, "044_PelvoRa"))) dir = System.IO.Path.GetDirectoryName(dir);
+                System.IO.File.Delete(System.IO.Path.Combine(dir, "044_PelvoRa/src/Shop/Images/Sale/" + name));
+            }
+
+            browser.Get("/Chapter20/ShopOverImageManager.aspx?kind=B");
+            browser.Post("btnImageUpload", null, Encoding.ASCII.GetBytes("text"), "note.txt");
+            Assert.Contains("alert('Jpeg나 Gif 형식의 파일만 업로드 가능합니다.')", browser.Body);
         }
 
         [Fact]

@@ -107,6 +107,8 @@ namespace Enterprise.Tests
                 bool open = m.Groups[3].Value == "All Users;";
                 // Signed-in users' club pages fill the "my clubs" list with issue 17's Club_GetUserClubs.
                 if (!open && m.Groups[2].Value == "3") continue;
+                // Issue 20's product page needs ?prodId=, its badge page ?kind=, and its cart page only alerts.
+                if (m.Groups[1].Value == "52" || m.Groups[1].Value == "53" || m.Groups[1].Value == "82") continue;
                 string body = (open ? guest : admin).Get("/DesktopDefault.aspx?pageid=" + m.Groups[1].Value);
                 Assert.True(HttpStatusCode.OK == (open ? guest : admin).Status, "page " + m.Groups[1].Value);
                 Assert.Contains("class=\"" + templates[m.Groups[2].Value] + "\"", body);

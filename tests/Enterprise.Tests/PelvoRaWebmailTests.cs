@@ -51,23 +51,28 @@ namespace Enterprise.Tests
                 foreach (var pair in set)
                     form[form.Keys.FirstOrDefault(k => k.EndsWith(pair.Key)) ?? Regex.Match(Body, "name=\"([^\"]*" + Regex.Escape(pair.Key) + ")\"").Groups[1].Value] = pair.Value;
                 var action = Web.PelvoRa + WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value).TrimStart('/');
-                HttpContent content = new FormUrlEncodedContent(form);
+                HttpContent content = new StringContent(string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value))),
+                    Encoding.UTF8, "application/x-www-form-urlencoded");
                 if (file != null)
                 {
                     var multipart = new MultipartFormDataContent();
                     foreach (var field in form) multipart.Add(new StringContent(field.Value, Encoding.UTF8), field.Key);
-                    multipart.Add(new ByteArrayContent(data), Regex.Match(Body, "name=\"([^\"]*fileAttach)\"").Groups[1].Value, file);
+                    var part = new ByteArrayContent(data);
+                    part.Headers.TryAddWithoutValidation("Content-Disposition", "form-data; name=\"" + Regex.Match(Body, "name=\"([^\"]*fileAttach)\"").Groups[1].Value + "\"; filename=\"" + file + "\"");
+                    multipart.Add(part);
                     content = multipart;
                 }
                 return Send(new HttpRequestMessage(HttpMethod.Post, action) { Content = content });
             }
 
-            /// <summary>Clicks the postback link whose target ends with <paramref name="id"/> (the first one after <paramref name="after"/>).</summary>
-            public string PostBack(string id, string after = "", Dictionary<string, string> set = null)
+            /// <summary>Clicks the postback link whose target holds <paramref name="id"/>: the last one before the text
+            /// <paramref name="before"/>, or the first one.</summary>
+            public string PostBack(string id, string before = null, Dictionary<string, string> set = null)
             {
-                string rest = Body.Substring(Body.IndexOf(after, StringComparison.Ordinal));
+                string head = before == null ? Body : Body.Substring(0, Body.IndexOf(before, StringComparison.Ordinal));
+                var links = Regex.Matches(head, "__doPostBack\\((?:&#39;|')([^&']*" + Regex.Escape(id) + "[^&']*)(?:&#39;|')");
                 var all = new Dictionary<string, string>(set ?? new Dictionary<string, string>());
-                all["__EVENTTARGET"] = Regex.Match(rest, "__doPostBack\\((?:&#39;|')([^&']*" + Regex.Escape(id) + ")(?:&#39;|')").Groups[1].Value;
+                all["__EVENTTARGET"] = links[before == null ? 0 : links.Count - 1].Groups[1].Value;
                 return Post(all);
             }
 
@@ -98,7 +103,8 @@ namespace Enterprise.Tests
         /// <summary>A message handed to the SMTP stand-in as a mail server outside the portal would, once stored.</summary>
         static void Deliver(string to, string subject, string attachment = null, byte[] data = null)
         {
-            string log = Path.Combine(Mail.Root, ".run", "smtp.log"), before = File.ReadAllText(log);
+            string log = Path.Combine(Mail.Root, ".run", "smtp.log"), done = "from kim@mail.example to " + to + "\n";
+            int before = Regex.Matches(File.ReadAllText(log), Regex.Escape(done)).Count;
             var mime = new StringBuilder("From: Kim <kim@mail.example>\r\nTo: " + to + "\r\nSubject: " + subject + "\r\nMIME-Version: 1.0\r\n"
                 + "Content-Type: multipart/mixed; boundary=\"b\"\r\n\r\n--b\r\nContent-Type: text/html; charset=\"utf-8\"\r\n\r\n<p>" + subject + "</p>\r\n");
             if (attachment != null)
@@ -115,7 +121,7 @@ namespace Enterprise.Tests
                     Assert.Matches("^[23]", reader.ReadLine());
                 }
             }
-            for (int i = 0; i < 40 && File.ReadAllText(log).Length == before.Length; i++) Thread.Sleep(250);
+            for (int i = 0; i < 40 && Regex.Matches(File.ReadAllText(log), Regex.Escape(done)).Count == before; i++) Thread.Sleep(250);
         }
 
         static int[] Counts(Browser browser)
@@ -145,7 +151,6 @@ namespace Enterprise.Tests
             string token = Guid.NewGuid().ToString("N");
             var admin = SignedIn("admin");
             admin.Get(Write);
-            admin.Post(new Dictionary<string, string> { ["btnFileDelete"] = "빼기" });
             admin.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "note.txt", Encoding.ASCII.GetBytes("note " + token));
             Assert.Contains("<option value=\"01" + (5 + token.Length) + "\">note.txt</option>", admin.Body);
             admin.Post(new Dictionary<string, string> {
@@ -194,9 +199,9 @@ namespace Enterprise.Tests
                 Deliver("member@" + Domain, "page" + i + " " + token, i == 0 ? "p.txt" : null, Encoding.ASCII.GetBytes("p " + token));
             var member = SignedIn("member");
             member.Get(Read);
-            Assert.Equal(10, Regex.Matches(member.Body, "lnkbtnSubject").Count);
+            Assert.Equal(10, Regex.Matches(member.Body, "lnkbtnSubject&#39;").Count);
             Assert.DoesNotContain("page0 " + token, member.Body);
-            member.PostBack("datgrdMailList$ctl13$ctl01");
+            member.PostBack("datgrdMailList", ">2</a>");
             Assert.Contains("<b>page0 " + token + "</b>", member.Body);
 
             member.PostBack("lnkbtnSubject", "page0 " + token);
@@ -205,7 +210,7 @@ namespace Enterprise.Tests
             string link = Regex.Match(member.Body, "href=\"(/WebMail/DownloadMailAttach.ashx[^\"]*)\">p.txt</a>").Groups[1].Value;
             string saved = Regex.Match(link, "savedFile=([^&]*)").Groups[1].Value;
             Assert.Equal("p " + token, Encoding.ASCII.GetString(member.Bytes(link)));
-            member.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$btnReplyMail" });
+            member.PostBack("btnReplyMail");
             Assert.Matches("&mode=reply&to=Kim\\+.*&subject=page0\\+" + token, member.Response.Headers.Location.OriginalString);
             member.Get(member.Response.Headers.Location.OriginalString);
             Assert.Contains("value=\"Kim &lt;kim@mail.example>\"", member.Body);
@@ -226,9 +231,8 @@ namespace Enterprise.Tests
             member.Post(new Dictionary<string, string> { [member.Check("page9 " + token)] = "on", ["btnDeleteAll"] = "삭제" });
             Assert.DoesNotContain("page9 " + token, member.Body);
 
-            member.PostBack("datgrdMailList$ctl12$ctl01");
             member.PostBack("lnkbtnSubject", "page0 " + token);
-            member.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$btnDeleteMail" });
+            member.PostBack("btnDeleteMail");
             Assert.DoesNotContain("page0 " + token, member.Body);
             Assert.False(File.Exists(Path.Combine(UserDir, "member", "mail_file", saved)));
         }
@@ -240,7 +244,7 @@ namespace Enterprise.Tests
             var admin = SignedIn("admin");
             admin.Get(Write);
             admin.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "receipt " + token, ["txtMessage"] = "m", ["btnSend"] = "보내기" });
-            string image = Regex.Match(Mail.WaitForDrop("receipt " + token) ?? Mail.WaitForDrop(token) ?? "", "src=\"http://" + Domain + "(/Webmail/SetReceptionCheck.ashx\\?id=\\d+)\"").Groups[1].Value;
+            string image = Regex.Match(Mail.WaitForDrop(token), "src=\"http://" + Domain + "(/Webmail/SetReceptionCheck.ashx\\?id=\\d+)\"").Groups[1].Value;
             Assert.NotEqual("", image);
             string row = "receipt " + token + "</td><td>kim@mail.example</td><td>[^<]+</td><td>";
             admin.Get(Receipts);
@@ -265,16 +269,9 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$drpdnlstSortMethod", ["drpdnlstSortMethod"] = "FriendUserID" });
             Assert.True(admin.Body.IndexOf(">" + id + "<") < admin.Body.IndexOf(">member<"));
 
-            admin.PostBack("$ctl00", "<td>&nbsp;</td>");
-            admin.PostBack("$ctl00", "<td>&nbsp;</td>");
-            admin.PostBack("$ctl00", ">선택</a>".Length > 0 ? "" : "");
-            admin.Get(Book);
-            admin.PostBack("$ctl00", "", null);
-            admin.Get(Book);
-            string select = Regex.Match(admin.Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">선택</a></td><td>가가<").Groups[1].Value;
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = select });
+            admin.PostBack("datgrdAddressBook", "</a></td><td>가가<");
             Assert.Contains("value=\"010-1111-2222\"", admin.Body);
-            admin.PostBack("lnkbtnUpdate", "", new Dictionary<string, string> { ["txtSelPhone"] = "010-3333-4444" });
+            admin.PostBack("lnkbtnUpdate", null, new Dictionary<string, string> { ["txtSelPhone"] = "010-3333-4444" });
             Assert.Contains("<td>010-3333-4444</td>", admin.Body);
 
             admin.Get(Write);
@@ -282,10 +279,47 @@ namespace Enterprise.Tests
             Assert.Contains("document.getElementById(&#39;ctl00_ctl01_txtTo&#39;).value = document.getElementById(&#39;ctl00_ctl01_drpdnlstAddrBookTo&#39;)", admin.Body);
 
             admin.Get(Book);
-            select = Regex.Match(admin.Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">선택</a></td><td>가가<").Groups[1].Value;
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = select, ["rdobtnlstSelectAction"] = "1" });
+            admin.PostBack("datgrdAddressBook", "</a></td><td>가가<", new Dictionary<string, string> { ["rdobtnlstSelectAction"] = "1" });
             Assert.DoesNotContain(mail, admin.Body);
             Assert.Contains(">회원<", admin.Body);
+        }
+        [Fact]
+        public void OverTheQuota_AttachingIsRefused_AndTheSentCopyIsNotKept_ButTheMailGoes()
+        {
+            // A user of their own, joined through the site, whose inbox a 14.5 MB attachment (19.8 MB as mail) fills to 300 KB
+            // short of MailLimitSize (20 MB).
+            var random = new Random();
+            string id = "w" + random.Next(1000000, 9999999);
+            string digits = string.Format("{0:00}{1:00}{2:00}1{3:00000}", random.Next(50, 100), random.Next(1, 13), random.Next(1, 29), random.Next(100000));
+            int check = (11 - digits.Select((c, i) => (c - '0') * new[] { 2, 3, 4, 5, 6, 7, 8, 9, 2, 3, 4, 5 }[i]).Sum() % 11) % 10;
+            var user = new Browser();
+            user.Get("/DesktopDefault.aspx?pageid=3");
+            user.Post(new Dictionary<string, string> { ["txtUserID"] = id, ["txtName"] = "메일", ["txtPassword"] = id, ["txtPasswordConfirm"] = id,
+                ["txtEmail"] = id + "@mail.example", ["txtJoomin1"] = digits.Substring(0, 6), ["txtJoomin2"] = digits.Substring(6) + check,
+                ["drpdnlstYear"] = "1980", ["drpdnlstMonth"] = "5", ["drpdnlstDay"] = "6", ["txtPhone"] = "02-111-2222", ["txtZip1"] = "135",
+                ["txtZip2"] = "080", ["txtAddress1"] = "서울시", ["txtAddress2"] = "1번지", ["btnSubmit"] = "1" });
+            Deliver(id + "@" + Domain, "big", "big.bin", new byte[29 * 512 * 1024]);
+            user = SignedIn(id);
+            user.Get(Main);
+            Assert.Matches("사용한 공간 20\\d\\d\\dKB<br />남은 공간 1\\d\\dKB", user.Body);
+
+            user.Get(Write);
+            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "", new byte[0]);
+            Assert.Equal("업로드할 파일을 선택하세요.", user.Alert);
+            user.Get(Write);
+            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "a.bin", new byte[300 * 1024]);
+            Assert.Equal("할당된 사용량을 초과하였습니다.", user.Alert);
+            user.Get(Write);
+            user.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "quota " + id, ["txtMessage"] = new string('m', 300 * 1024),
+                ["chkboxSaveSentBox"] = "on", ["btnSend"] = "보내기" });
+            Assert.StartsWith("메일을 전송하였습니다. \\\\n\\\\n그러나 메일 할당량을 초과하여", user.Alert);
+            Assert.Equal(new[] { 1, 1, 0, 0, 0, 0 }, Counts(user));
+
+            user.Get(Read);
+            user.Post(new Dictionary<string, string> { [user.Check("big")] = "on", ["btnDeleteAll"] = "삭제" });
+            Assert.Empty(Directory.GetFiles(Path.Combine(UserDir, id, "mail_file")));
+            foreach (Match big in Regex.Matches(File.ReadAllText(Path.Combine(Mail.Root, ".run", "smtp.log")), "(\\S+): stored in the inbox of " + id))
+                File.Delete(Path.Combine(Mail.Drop, big.Groups[1].Value));
         }
     }
 }

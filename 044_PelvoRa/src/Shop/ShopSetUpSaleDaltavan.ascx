@@ -1,6 +1,5 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="PelvoRa.Shop.ShopSetUpSaleDaltavan" %>
 <script language="javascript">
-<!--
 // 오버 이미지 관리 창(Chapter20/ShopOverImageManager.aspx)에서 고른 이미지로 다시 합성한다.
 function OpenOverManagerWin()
 {
@@ -11,7 +10,6 @@ function SetOverImage(fileName)
 	document.getElementById('<%= hiddenOverImage.ClientID %>').value = fileName;
 	__doPostBack('<%= lnkbtnChangeOverImage.UniqueID %>', '');
 }
-//-->
 </script>
 <table border="0" cellpadding="3">
 <tr><td>문자열</td><td><asp:TextBox id="txtAppendString" runat="server" Columns="10" />

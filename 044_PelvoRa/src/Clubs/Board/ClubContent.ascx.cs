@@ -88,7 +88,7 @@ namespace PelvoRa.Clubs.Board
 				Avatarplugin1.Visible=false;
 
 			//조회수 증가
-			Object en = Session["LactureForVistedIncrease"];
+			Object en = Session["ClubForVistedIncrease"];
 			if (en==null) en=string.Empty;
 			string rawUrl = (string)en;
 			if (rawUrl != Request.RawUrl)
@@ -140,7 +140,7 @@ namespace PelvoRa.Clubs.Board
 			{
 				HyperLink hypFile = new HyperLink();
 				
-				hypFile.NavigateUrl = "GetClubImage.ashx?bypass=true&mode=download"
+				hypFile.NavigateUrl = "/Clubs/Board/GetClubImage.ashx?bypass=true&mode=download"
 					+ "&PID="+PID
 					+ "&Table="+_blInfo.BBSTable
 					+ "&FileName=" + reader.GetString(0);

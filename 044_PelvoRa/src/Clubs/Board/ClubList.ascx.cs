@@ -383,6 +383,8 @@ namespace PelvoRa.Clubs.Board
 		private void InitializeComponent()
 		{    
 			this.ClubGrid.ItemDataBound += new DataGridItemEventHandler(this.ClubGrid_ItemDataBound);
+			this.ClubGrid.PageIndexChanged += new DataGridPageChangedEventHandler(this.ClubGrid_PageIndexChanged);
+			this.ClubGrid.PreRender += new System.EventHandler(this.ClubGrid_PreRender);
 			this.btnSearch.Click += new System.EventHandler(this.btnSearch_Click);
 			this.btnPrevSearch.Click += new System.EventHandler(this.btnPrevSearch_Click);
 			this.Load += new System.EventHandler(this.Page_Load);

@@ -104,6 +104,7 @@ namespace PelvoRa.Clubs.Board
 			//수정내용을 저장한다.
 			BoardClubDB bDB = new BoardClubDB();
 			int result = bDB.UpdateBBSInfo(bInfo);
+			CommonMethods.RemoveObjectCache("BoardClubTableInfo" + tableId);
 
 			//리스트로 되돌아간다.
 			Response.Redirect(hyplnkCancel.NavigateUrl);

@@ -121,7 +121,6 @@ function _BelvoTro_DownloadDeleteConfirm(id)
 			if (this.Page.User.Identity.Name == _WriterID.Trim())
 			{
 				// 버튼을 눌렀을 때 리턴되기 전에 미리 링크를 만듦.
-				//POST BACK이 된다음에 동작하는 LinkButton과 달리 a TAG는 Data를 스트립함
 				if (! IsPostBack)
 					hyplnkEdit.NavigateUrl = GetLink("자료실글수정")+"&id="+_ID;
 				else

@@ -120,7 +120,6 @@ namespace PelvoRa.Shop.Admin
 			if (drpdnlstSelectOption.Items[0].Value == "0")
 			{
 				drpdnlstSelectOption.Items.RemoveAt (0);
-				drpdnlstSelectOption.SelectedIndex--;
 
 				btnAddOption.Enabled = true;
 				btnDown.Enabled = true;

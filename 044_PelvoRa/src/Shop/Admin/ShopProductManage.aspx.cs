@@ -137,12 +137,11 @@ namespace PelvoRa.Shop.Admin
 
 		private void drpdnlstTopCategory_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
-			// The placeholder "0" item is removed on the first real choice; the selected index is
-			// decremented so it keeps pointing at the same item after the shift.
+			// The placeholder "0" item is removed on the first real choice; the chosen item stays
+			// selected after the shift.
 			if (this.drpdnlstTopCategory.Items[0].Value == "0")
 			{
 				this.drpdnlstTopCategory.Items.RemoveAt(0);
-				--this.drpdnlstTopCategory.SelectedIndex;
 			}
 
 			// 선택된 top카테고리의 하위 index카테고리 얻어오기
@@ -163,12 +162,10 @@ namespace PelvoRa.Shop.Admin
 
 		private void drpdnlstIndexCategory_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
-			// Same placeholder removal as in the top list; SelectedIndex is moved back by one to
-			// match the removal.
+			// Same placeholder removal as in the top list.
 			if (this.drpdnlstIndexCategory.Items[0].Value == "0")
 			{
 				this.drpdnlstIndexCategory.Items.RemoveAt(0);
-				--this.drpdnlstIndexCategory.SelectedIndex;
 			}
 
 			// 바인딩된 Index카테고리 값을 다음번 새로운 제품 등록에 사용하기 위해 ViewState에 저장

@@ -1,0 +1,1 @@
+<%@ WebHandler Language="C#" Class="PelvoRa.Clubs.Board.GetClubImage" %>
