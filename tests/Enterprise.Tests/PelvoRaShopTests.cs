@@ -267,8 +267,10 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("수정") });
             Assert.Contains("value=\"" + name + "\"", admin.Body);
             Assert.Contains("가넷", admin.Body);
+            string edit = admin.Body;
             admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "오만원", ["__EVENTTARGET"] = admin.Link("저장") });
             Assert.Contains("alert('입력하신 가격정보가 올바르지 안습니다.');", admin.Body);
+            admin.Body = edit;   // history.back()
             admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "45000", [admin.Name("txtDCPercent")] = "20", ["__EVENTTARGET"] = admin.Link("저장") });
             Assert.Contains(name + " 45000원 (할인 20%)", admin.Body);
             // On sale now: the shop shows it with the sale badge.

@@ -1,0 +1,356 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using System.Text;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Enterprise.Tests
+{
+    /// <summary>PelvoRa club boards (issue 18): Clubs/Board on the 클럽보드_* pages, in a club the tests make and remove.</summary>
+    public class PelvoRaClubBoardTests : IClassFixture<PelvoRaClubBoardTests.Club>
+    {
+        /// <summary>A browser that keeps cookies, shows redirects, and posts the form of the last page it got.</summary>
+        public sealed class Client
+        {
+            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
+            public HttpStatusCode Status;
+            public string Location, Body, Path;
+            public byte[] Bytes;
+            public HttpResponseMessage Response;
+
+            public string Get(string path, string referer = null)
+            {
+                var request = new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/'));
+                if (referer != null) request.Headers.Referrer = new Uri(Web.PelvoRa + referer.TrimStart('/'));
+                Path = path;
+                return Send(request);
+            }
+
+            string Send(HttpRequestMessage request)
+            {
+                Response = http.SendAsync(request).Result;
+                Status = Response.StatusCode;
+                Location = Response.Headers.Location?.OriginalString;
+                Bytes = Response.Content.ReadAsByteArrayAsync().Result;
+                return Body = Encoding.UTF8.GetString(Bytes);
+            }
+
+            /// <summary>The name of the form field whose name ends with <paramref name="id"/> (the n-th of them).</summary>
+            public string Name(string id, int n = 0) => Regex.Matches(Body, "name=\"([^\"]*\\$" + id + ")\"")[n].Groups[1].Value;
+
+            /// <summary>Posts the page's form with its inputs as a browser fills them, changed by <paramref name="set"/>.</summary>
+            public string Post(Dictionary<string, string> set, Dictionary<string, (string, byte[])> files = null)
+            {
+                var form = new Dictionary<string, string>();
+                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
+                {
+                    string tag = input.Value, name = Regex.Match(tag, "name=\"([^\"]*)\"").Groups[1].Value;
+                    string type = Regex.Match(tag, "type=\"([^\"]*)\"").Groups[1].Value;
+                    if (name == "" || type == "submit" || type == "button" || type == "file") continue;
+                    if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
+                    form[name] = WebUtility.HtmlDecode(Regex.Match(tag, "value=\"([^\"]*)\"").Groups[1].Value);
+                }
+                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
+                    form[area.Groups[1].Value] = WebUtility.HtmlDecode(area.Groups[2].Value);
+                foreach (var pair in set)
+                    if (pair.Value == null) form.Remove(pair.Key); else form[pair.Key] = pair.Value;
+                var content = new MultipartFormDataContent();
+                foreach (var pair in form) content.Add(new StringContent(pair.Value), pair.Key);
+                foreach (var file in files ?? new Dictionary<string, (string, byte[])>())
+                    content.Add(new ByteArrayContent(file.Value.Item2), Name(file.Key), file.Value.Item1);
+                string action = WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value);
+                if (!action.StartsWith("/")) action = Path.Substring(0, Path.Split('?')[0].LastIndexOf('/') + 1) + action;
+                return Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + action.TrimStart('/')) { Content = content });
+            }
+
+            public Client SignIn(string id)
+            {
+                Get("/DesktopDefault.aspx?pageid=2");
+                Post(new Dictionary<string, string> { [Name("txtLoginID")] = id, [Name("txtLoginPassword")] = id, [Name("btnLogin")] = "로그인" });
+                Assert.Equal(HttpStatusCode.Found, Status);
+                return this;
+            }
+
+            /// <summary>Presses a button of the n-th post shown on the content page.</summary>
+            public void Press(string button, int n = 0) => Post(new Dictionary<string, string> { [Name(button, n)] = "x" });
+
+            /// <summary>Deletes the n-th post shown, as the confirmed delete button does (a postback of lnkbtnDelete).</summary>
+            public void Delete(int n = 0) =>
+                Post(new Dictionary<string, string> { ["__EVENTTARGET"] = Regex.Matches(Body, "_BelvoTro_ClubDeleteConfirm\\(&#39;([^&]*)&#39;\\)")[n].Groups[1].Value });
+        }
+
+        /// <summary>A club of the administrator (its sysop), made with ClubCreate and removed with ClubMangement.</summary>
+        public sealed class Club : IDisposable
+        {
+            public readonly Client Admin = new Client().SignIn("admin");
+            public readonly int Id;
+            public readonly string[] Boards;
+
+            public Club()
+            {
+                string name = "게시판시험-" + Guid.NewGuid().ToString("N").Substring(0, 8);
+                Admin.Get("/DesktopDefault.aspx?pageid=32");
+                Admin.Post(new Dictionary<string, string> { [Admin.Name("txtClubName")] = name, [Admin.Name("drpdnlstClass")] = "1",
+                    [Admin.Name("rdobtnlstPublicType")] = "0", [Admin.Name("txtIntro")] = "게시판 시험", [Admin.Name("btnSubmit")] = "만들기" });
+                Id = int.Parse(Regex.Match(Admin.Get("/DesktopDefault.aspx?pageid=30"), "<option value=\"(\\d+)\">" + name + "</option>").Groups[1].Value);
+                Boards = Regex.Matches(Admin.Get("/DesktopDefault.aspx?pageid=33&clubId=" + Id), "<option value=\"(\\d+)\">게시판\\d</option>")
+                    .Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
+                Assert.Equal(5, Boards.Length);
+            }
+
+            public string List(int board) => "/DesktopDefault.aspx?pageid=36&TableId=" + Boards[board] + "&clubId=" + Id;
+            public string Content(int board) => "/DesktopDefault.aspx?pageid=37&TableId=" + Boards[board] + "&clubId=" + Id + "&page=0";
+
+            /// <summary>Writes a post as the sysop and returns its PID and thread (MID) from the board list.</summary>
+            public (string Pid, string Mid) Write(int board, string subject, string content, string format = "0",
+                Dictionary<string, (string, byte[])> files = null, string expression = "1")
+            {
+                Admin.Get("/DesktopDefault.aspx?pageid=38&TableId=" + Boards[board] + "&clubId=" + Id);
+                Admin.Post(new Dictionary<string, string> { [Admin.Name("txtSubject")] = subject, [Admin.Name("txtContent")] = content,
+                    [Admin.Name("rdobtnFormat")] = format, [Admin.Name("chkboxUseAvatar")] = "on", [Admin.Name("rdobtnlstAvatarExp")] = expression,
+                    [Admin.Name("btnWrite")] = "x" }, files);
+                Assert.Equal(List(board), Admin.Location);
+                Match m = Regex.Match(Admin.Get(List(board)), "group0=(\\d+):(\\d+)'>" + Regex.Escape(subject) + "<");
+                Assert.True(m.Success, subject);
+                return (m.Groups[2].Value, m.Groups[1].Value);
+            }
+
+            public void Dispose()
+            {
+                Admin.Get("/DesktopDefault.aspx?pageid=34&clubId=" + Id);
+                Admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = Regex.Match(Admin.Body, "__doPostBack\\(&#39;([^&]*lnkbtnRemoveClub)&#39;").Groups[1].Value });
+            }
+        }
+
+        readonly Club club;
+        public PelvoRaClubBoardTests(Club club) { this.club = club; }
+
+        static string Tag() => Guid.NewGuid().ToString("N").Substring(0, 8);
+
+        static string[] Rows(string body) =>
+            Regex.Matches(body, "group0=\\d+:\\d+'>([^<]*)</a>").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
+
+        [Fact]
+        public void List_PagesAndStacksSearchConditions()
+        {
+            string tag = Tag();
+            for (int i = 1; i <= 11; i++) club.Write(0, "p" + tag + " " + i, "글 " + i + (i == 7 ? " seven" : ""));
+
+            var member = new Client().SignIn("member");
+            Assert.Equal(Enumerable.Range(2, 10).Reverse().Select(i => "p" + tag + " " + i), Rows(member.Get(club.List(0))));
+            // The pager's page 2, and the page kept for the content links (ClubParams).
+            Match page2 = Regex.Match(member.Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">2<");
+            member.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = page2.Groups[1].Value });
+            Assert.Equal(new[] { "p" + tag + " 1" }, Rows(member.Body));
+            Assert.Contains("value=\"page=1\"", member.Body);
+
+            Func<string, string, string> search = (type, word) => member.Post(new Dictionary<string, string>
+                { [member.Name("rdobtnlstSearchType")] = type, [member.Name("txtSearch")] = word, [member.Name("btnSearch")] = "검색" });
+            member.Get(club.List(0));
+            search("Subject", " 1");
+            Assert.Equal(new[] { "p" + tag + " 11", "p" + tag + " 10", "p" + tag + " 1" }, Rows(member.Body));
+            search("Content", "seven");
+            Assert.Empty(Rows(member.Body));
+            Assert.Contains("Subject= 1, Content=seven", member.Body);
+            Action prev = () => member.Post(new Dictionary<string, string> { [member.Name("btnPrevSearch")] = "이전 검색" });
+            prev();
+            prev();
+            Assert.Equal(10, Rows(member.Body).Length);
+            Assert.DoesNotContain("btnPrevSearch", member.Body);
+            search("Content", "seven");
+            Assert.Equal(new[] { "p" + tag + " 7" }, Rows(member.Body));
+            search("Writer", "O'Neil");
+            Assert.Empty(Rows(member.Body));
+        }
+
+        [Fact]
+        public void Content_ShowsTheSelectedPostsWithTheirThreads()
+        {
+            string tag = Tag();
+            var first = club.Write(1, "a" + tag, "첫째 줄\n<둘째>");
+            var other = club.Write(1, "b" + tag, "다른 글");
+            // MakeClubContentParam: one content page for several threads (group0, group1, ...).
+            string body = new Client().SignIn("member").Get(club.Content(1) + "&group0=" + first.Mid + ":" + first.Pid + "&group1=" + other.Mid + ":" + other.Pid + "&");
+            Assert.Contains(">a" + tag + "</span>", body);
+            Assert.Contains(">b" + tag + "</span>", body);
+            Assert.Contains("첫째 줄<br>&lt;둘째&gt;", body);
+            Assert.Contains("group1=" + other.Mid + ":" + other.Pid + "&'>b" + tag + "</a>", body);
+            // A member on a board of the sysop's: no reply, no edit.
+            Assert.DoesNotContain("value=\"답변\"", body);
+            Assert.Contains("value=\"수정\" disabled=\"disabled\"", body);
+        }
+
+        [Fact]
+        public void Write_StoresAttachmentsAndAnHtmlBody_ServedBack()
+        {
+            byte[] gif = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==");
+            string subject = "h" + Tag(), table = "Club" + club.Id + "_02";
+            var post = club.Write(1, subject, "<p>그림 <img src=\"$$pic.gif$$\"></p>", "1", new Dictionary<string, (string, byte[])>
+                { ["File1"] = ("pic.gif", gif), ["File2"] = ("notes.txt", Encoding.UTF8.GetBytes("안녕")) });
+            Assert.Contains("alt=\"file\"", club.Admin.Body);
+
+            var member = new Client().SignIn("member");
+            string body = member.Get(club.Content(1) + "&group0=" + post.Mid + ":" + post.Pid);
+            Assert.Contains("<iframe src=\"/Clubs/Board/GetClubHTMLContent.aspx?PID=" + post.Pid + "&Table=" + table + "&bypass=true\"", body);
+            Assert.Contains(">pic.gif(43)</a>", body);
+            string download = WebUtility.HtmlDecode(Regex.Match(body, "href=\"([^\"]*)\">notes.txt\\(6\\)</a>").Groups[1].Value);
+            Assert.StartsWith("/Clubs/Board/GetClubImage.ashx?bypass=true&mode=download&PID=" + post.Pid, download);
+
+            Assert.Contains("<img src=\"GetClubImage.ashx?PID=" + post.Pid + "&Table=" + table + "&FileName=pic.gif&bypass=true\">",
+                member.Get("/Clubs/Board/GetClubHTMLContent.aspx?PID=" + post.Pid + "&Table=" + table + "&bypass=true"));
+            member.Get("/Clubs/Board/GetClubImage.ashx?PID=" + post.Pid + "&Table=" + table + "&FileName=pic.gif&bypass=true");
+            Assert.Equal(gif, member.Bytes);
+            member.Get(download);
+            Assert.Equal("안녕", member.Body);
+            Assert.Equal("attachment", member.Response.Content.Headers.ContentDisposition.DispositionType);
+            Assert.Equal("notes.txt", member.Response.Content.Headers.ContentDisposition.FileName);
+        }
+
+        [Fact]
+        public void Write_WithoutSubjectOrByAMemberOnTheSysopsBoard_StoresNothing()
+        {
+            string tag = Tag();
+            club.Admin.Get("/DesktopDefault.aspx?pageid=38&TableId=" + club.Boards[0] + "&clubId=" + club.Id);
+            club.Admin.Post(new Dictionary<string, string> { [club.Admin.Name("txtContent")] = "n" + tag, [club.Admin.Name("btnWrite")] = "x" });
+            Assert.Equal(HttpStatusCode.OK, club.Admin.Status);
+            Assert.DoesNotContain("n" + tag, club.Admin.Get(club.List(0)));
+
+            var member = new Client().SignIn("member");
+            member.Get("/DesktopDefault.aspx?pageid=38&TableId=" + club.Boards[0] + "&clubId=" + club.Id);
+            Assert.Contains("alert('클럽 관리자만 사용할 수 있습니다.');", member.Body);
+            Assert.DoesNotContain("btnWriteNew", member.Get(club.List(0)));
+        }
+
+        [Fact]
+        public void Reply_GoesUnderItsPost()
+        {
+            string tag = Tag();
+            var post = club.Write(2, "r" + tag, "질문");
+            club.Write(2, "s" + tag, "다음 글");
+            var admin = club.Admin;
+            admin.Get(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid);
+            admin.Press("btnReply");
+            Assert.StartsWith("/DesktopDefault.aspx?pageid=40&pid=" + post.Pid + "&page=0&&clubId=" + club.Id + "&TableId=" + club.Boards[2] + "&before=", admin.Location);
+            admin.Get(admin.Location);
+            Assert.Contains("value=\"[Re]r" + tag + "\"", admin.Body);
+            admin.Post(new Dictionary<string, string> { [admin.Name("txtContent")] = "답", [admin.Name("btnWriteAndBefore")] = "x" });
+            Assert.Equal(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid, admin.Location);
+
+            var rows = Rows(admin.Get(club.List(2))).ToList();
+            Assert.True(rows.IndexOf("s" + tag) < rows.IndexOf("r" + tag));
+            Assert.Equal("[Re]r" + tag, rows[rows.IndexOf("r" + tag) + 1]);
+            Assert.Contains(">[Re]r" + tag + "</a>", admin.Get(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid));
+        }
+
+        [Fact]
+        public void Edit_KeepsOrReplacesTheFiles_AndTheAvatarExpression()
+        {
+            string subject = "e" + Tag();
+            var post = club.Write(3, subject, "처음", "0", new Dictionary<string, (string, byte[])> { ["File1"] = ("a.txt", new byte[] { 97 }) }, "3");
+            var admin = club.Admin;
+            Func<bool, string, string> edit = (keep, file) =>
+            {
+                admin.Get(club.Content(3) + "&group0=" + post.Mid + ":" + post.Pid);
+                admin.Press("btnEdit");
+                admin.Get(admin.Location);
+                Assert.Contains("value=\"3\" checked=\"checked\"", admin.Body);
+                admin.Post(new Dictionary<string, string> { [admin.Name("txtSubject")] = subject + "!", [admin.Name("chkBox")] = keep ? "on" : null,
+                    [admin.Name("btnWriteAndBefore")] = "x" }, new Dictionary<string, (string, byte[])> { ["File1"] = (file, new byte[] { 98 }) });
+                Assert.Equal(club.Content(3) + "&group0=" + post.Mid + ":" + post.Pid, admin.Location);
+                return admin.Get(admin.Location);
+            };
+            string kept = edit(true, "b.txt");
+            Assert.Contains(">" + subject + "!</span>", kept);
+            Assert.Contains(">a.txt(1)</a>", kept);
+            Assert.Contains(">b.txt(1)</a>", kept);
+            string replaced = edit(false, "c.txt");
+            Assert.DoesNotContain("a.txt", replaced);
+            Assert.DoesNotContain("b.txt", replaced);
+            Assert.Contains(">c.txt(1)</a>", replaced);
+        }
+
+        [Fact]
+        public void Delete_RemovesAPostWithoutReplies()
+        {
+            string tag = Tag();
+            var post = club.Write(2, "d" + tag, "지울 글");
+            var admin = club.Admin;
+            admin.Get(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid);
+            admin.Press("btnReply");
+            admin.Get(admin.Location);
+            admin.Post(new Dictionary<string, string> { [admin.Name("txtContent")] = "답", [admin.Name("btnWriteAndList")] = "x" });
+            string reply = Regex.Match(admin.Get(club.List(2)), "group0=" + post.Mid + ":(\\d+)'>\\[Re\\]d" + tag).Groups[1].Value;
+
+            string both = club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid + "," + reply;
+            admin.Get(both);
+            admin.Delete(0);
+            Assert.Contains("alert('딸린글이 있어서 지울수가 없습니다.');", admin.Body);
+            admin.Get(both);
+            admin.Delete(1);
+            Assert.Equal(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid + "&", admin.Location);
+            admin.Get(admin.Location);
+            admin.Delete(0);
+            Assert.Equal("/DesktopDefault.aspx?pageid=36&page=0&clubId=" + club.Id + "&TableId=" + club.Boards[2], admin.Location);
+            Assert.DoesNotContain("d" + tag, admin.Get(club.List(2)));
+        }
+
+        [Fact]
+        public void VisitCount_GoesUpOnceForEachVisitFromTheList()
+        {
+            var post = club.Write(1, "v" + Tag(), "조회");
+            var member = new Client().SignIn("member");
+            Func<string> viewed = () => Regex.Match(member.Get(club.Content(1) + "&group0=" + post.Mid + ":" + post.Pid), "lblViewed_0\">(\\d+)<").Groups[1].Value;
+            member.Get(club.List(1));
+            Assert.Equal("0", viewed());
+            Assert.Equal("1", viewed());
+            Assert.Equal("1", viewed());
+            member.Get(club.List(1));
+            Assert.Equal("1", viewed());
+            Assert.Equal("2", viewed());
+        }
+
+        [Fact]
+        public void BoardSettings_AreEditedByTheAdministrator()
+        {
+            var admin = club.Admin;
+            string link = WebUtility.HtmlDecode(Regex.Match(admin.Get(club.List(4)), "hyplnkEdit\" href=\"([^\"]*)\">모듈수정<").Groups[1].Value);
+            Assert.Equal("/Clubs/Board/EditModules/ClubListEdit.aspx?moduleId=361&clubId=" + club.Id + "&TableId=" + club.Boards[4], link);
+            Assert.DoesNotContain("모듈수정", new Client().SignIn("member").Get(club.List(4)));
+
+            admin.Get(link, club.List(4));
+            Assert.Contains("value=\"Club" + club.Id + "_05\"", admin.Body);
+            admin.Post(new Dictionary<string, string> { ["rdobtnlstSubjectDiepMethod"] = "2", ["txtHtml"] = "<i>바뀐 머리</i>", ["rdobtnlstType"] = "1",
+                ["__EVENTTARGET"] = "lnkbtnUpdate" });
+            Assert.Equal(Web.PelvoRa + club.List(4).TrimStart('/'), admin.Location);
+            Assert.Contains("<i>바뀐 머리</i>", admin.Get(club.List(4)));
+            // Type 1 (공지사항): every member may write there.
+            Assert.Contains("btnWriteNew", new Client().SignIn("member").Get(club.List(4)));
+        }
+
+        [Fact]
+        public void MainFragment_ShowsTheSevenNewestSubjects()
+        {
+            string tag = Tag();
+            for (int i = 1; i <= 8; i++) club.Write(3, "f" + tag + " " + i, "조각");
+            // The fragment is a control its host gives a BoardID; this page of the test's own is its host.
+            string host = Path.Combine(Mail.Root, "044_PelvoRa", "src", "Clubs", "Board", "MainFragmentTestHost.aspx");
+            File.WriteAllText(host, "<%@ Page Language=\"C#\" %>\n<%@ Register TagPrefix=\"club\" TagName=\"Fragment\" Src=\"ClubMainFragment.ascx\" %>\n"
+                + "<html><body><club:Fragment runat=\"server\" BoardID=\"" + club.Boards[3] + "\" /></body></html>\n");
+            try
+            {
+                string body = new Client().Get("/Clubs/Board/MainFragmentTestHost.aspx");
+                Assert.Contains("<a href='/DesktopDefault.aspx?pageid=36'>", body);
+                var shown = Regex.Matches(body, "f" + tag + " (\\d) - 관리자").Cast<Match>().Select(m => m.Groups[1].Value);
+                Assert.Equal(new[] { "8", "7", "6", "5", "4", "3", "2" }, shown);
+            }
+            finally
+            {
+                File.Delete(host);
+            }
+        }
+    }
+}
