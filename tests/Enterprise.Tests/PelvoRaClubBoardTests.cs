@@ -336,13 +336,14 @@ namespace Enterprise.Tests
         {
             string tag = Tag();
             for (int i = 1; i <= 8; i++) club.Write(3, "f" + tag + " " + i, "조각");
-            // The fragment is a control its host gives a BoardID; this page of the test's own is its host.
-            string host = Path.Combine(Mail.Root, "044_PelvoRa", "src", "Clubs", "Board", "MainFragmentTestHost.aspx");
+            // The fragment is a control its host gives a BoardID; a page of the test's own is its host (a new name each
+            // time: a page compiled again under the same name counts towards the application's restart).
+            string name = "FragmentHost" + tag + ".aspx", host = Path.Combine(Mail.Root, "044_PelvoRa", "src", "Clubs", "Board", name);
             File.WriteAllText(host, "<%@ Page Language=\"C#\" %>\n<%@ Register TagPrefix=\"club\" TagName=\"Fragment\" Src=\"ClubMainFragment.ascx\" %>\n"
                 + "<html><body><club:Fragment runat=\"server\" BoardID=\"" + club.Boards[3] + "\" /></body></html>\n");
             try
             {
-                string body = new Client().Get("/Clubs/Board/MainFragmentTestHost.aspx");
+                string body = new Client().Get("/Clubs/Board/" + name);
                 Assert.Contains("<a href='/DesktopDefault.aspx?pageid=36'>", body);
                 var shown = Regex.Matches(body, "f" + tag + " (\\d) - 관리자").Cast<Match>().Select(m => m.Groups[1].Value);
                 Assert.Equal(new[] { "8", "7", "6", "5", "4", "3", "2" }, shown);

@@ -12,7 +12,7 @@ function OpenReviewWrite(prodName)
 <table border="0" cellpadding="3">
 <tr><td rowspan="6" valign="top"><asp:Image id="imgProduct" runat="server" /></td><td colspan="2"><b><asp:Label id="lblName" runat="server" /></b></td></tr>
 <tr><td>가격</td><td><asp:Label id="lblPrice" runat="server" />원</td></tr>
-<tr><td>무게</td><td><asp:Label id="lblWeight" runat="server" />g</td></tr>
+<tr><td>무게</td><td><asp:Label id="lblWeight" runat="server" /></td></tr>
 <tr><td>보석</td><td><asp:Label id="lblStone" runat="server" /></td></tr>
 <tr><td>옵션</td><td><asp:Repeater id="reptOptions" runat="server"><ItemTemplate><%# DataBinder.Eval(Container.DataItem, "Subject") %> <asp:DropDownList id="drpdnOptionDefList" runat="server" /><br></ItemTemplate></asp:Repeater></td></tr>
 <tr><td>수량</td><td><asp:DropDownList id="drpdnlstQuantity" runat="server" /> <asp:ImageButton id="imgbtnAddShoppingCart" runat="server" AlternateText="장바구니에 담기" /></td></tr>
