@@ -42,7 +42,7 @@ start_mariadb() {
     if [ ! -f "$RUN/loaded-$db" ] || [ "$sql" -nt "$RUN/loaded-$db" ]; then
       mariadb --socket="$RUN/mysqld.sock" -uroot -e "DROP DATABASE IF EXISTS \`$db\`; CREATE DATABASE \`$db\`"
       mariadb --socket="$RUN/mysqld.sock" -uroot --default-character-set=utf8mb4 "$db" < "$sql"
-      touch "$RUN/loaded-$db"
+      touch "$RUN/loaded-$db"; RELOADED=1
     fi
   done
 }
@@ -74,6 +74,11 @@ start_web() {
     apps="$apps${apps:+,}/$part:$ROOT/$part/src"; WEB_PARTS="$WEB_PARTS $part"
   done
   mkdir -p "$RUN/web/C:" "$RUN/nginx"
+  # A database loaded anew makes what the running applications cache stale: they start again.
+  if [ -n "$RELOADED" ]; then
+    stop_pid fastcgi; stop_pid fastcgi-pelvora
+    while up 9080 || up 9044; do sleep 0.5; done
+  fi
   if ! up 9080; then
     (cd "$RUN/web" && exec setsid fastcgi-mono-server4 --applications="$apps" --socket=tcp:127.0.0.1:9080 \
       --logfile="$RUN/fastcgi.log" --loglevels=Standard > "$RUN/fastcgi.out" 2>&1) & echo $! > "$RUN/fastcgi.pid"
@@ -134,9 +139,9 @@ case "${1:-}" in
 esac
 
 flock "$RUN/build.lock" dotnet build "$ROOT/Enterprise.sln" -v q -nologo > "$RUN/build.log" 2>&1 || { tail -n 30 "$RUN/build.log"; exit 1; }
+RELOADED=""; WEB_PARTS=""
 start_mariadb
 start_stubs
-WEB_PARTS=""
 start_web
 # The first request of an application compiles its pages: make it here, once.
 for part in $WEB_PARTS; do

@@ -176,10 +176,9 @@ INSERT INTO Modules VALUES
 	(11, 1, 1, 'LeftPane', '로그인', '/Home/LoginBox.ascx', 0, 'Administrators;'),
 	(12, 1, 2, 'LeftPane', '사용자 정보', '/Home/UserInfoView.ascx', 0, 'Administrators;'),
 	(13, 1, 3, 'ContentPane', '홈', '/Home/Home01.ascx', 0, 'Administrators;'),
-	(14, 1, 4, 'RightPane', '새 글', '/Home/FragBoard1.ascx', 60, 'Administrators;'),
+	(14, 1, 4, 'RightPane', '새 글', '/Home/FragBoard1.ascx', 0, 'Administrators;'),
 	(21, 2, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
 	(22, 2, 2, 'ContentPane', '로그인', '/Home/Login.ascx', 0, 'Administrators;'),
-	(23, 2, 3, 'ContentPane', '로그인', '/Admin/SignIn.ascx', 0, 'Administrators;'),	-- stand-in until issue 14: delete this row and Admin/SignIn.ascx
 	(31, 3, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
 	(32, 3, 2, 'ContentPane', '회원가입', '/Home/Joining.ascx', 0, 'Administrators;'),
 	(41, 4, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
@@ -621,11 +620,8 @@ INSERT INTO ClubMainAnnouncement01 (ID, GroupID, `Order`, TreeID, Subject, Write
 
 -- == issue 14: home, sign-in, joining, users, admin settings, announcements, contacts, documents ==
 -- Users/Roles/GlobalSettings/ModuleSettings are the framework's tables; these procedures read and write them.
--- The sign-in page (로그인) keeps module 22 (Home/Login.ascx); the framework's stand-in module 23 goes. The home
--- page's board fragment (module 14) is not output-cached: its popup links call a script the module registers
+-- The home page's board fragment (module 14) is not output-cached: its popup links call a script the module registers
 -- on the page, which a cached copy of the module would lack. It shows board 1 with popup links.
-DELETE FROM Modules WHERE ModuleID = 23;
-UPDATE Modules SET CacheTime = 0 WHERE ModuleID = 14;
 INSERT INTO FragBoardSettings (ModuleID, bbsId, fragBoardType, openWindowAtStart) VALUES (14, 1, 0, 0);
 
 -- Addresses the joining page finds by the name of their dong (WebServices/Joining.asmx GetZipAddrs).
@@ -1284,7 +1280,9 @@ INSERT INTO UserAvatar VALUES
 	('admin', 6),
 	('admin', 9);
 
+-- ID 0 is 없음 (the code skips it); IDs equal the radio lists' positions.
 INSERT INTO AvatarExpression VALUES
+	(0, '없음', 0, ''),
 	(1, '웃음', 35, '/Avatar/ImageSource/Expression/exp1.gif'),
 	(2, '슬픔', 35, '/Avatar/ImageSource/Expression/exp2.gif'),
 	(3, '화남', 35, '/Avatar/ImageSource/Expression/exp3.gif');
@@ -1580,8 +1578,6 @@ END //
 
 DELIMITER ;
 
--- == issue 20: shop ==
-
 -- == issue 16: download board ==
 -- DownloadDB. CategoryAspDotNet: the first row (anID -1) is the root, shown as "전체" in the list and left out of the
 -- write/edit lists; a category's anID is its place in those lists, since DownloadWrite/DownloadEdit store and restore
@@ -1714,6 +1710,8 @@ BEGIN
 END //
 
 DELIMITER ;
+
+-- == issue 20: shop ==
 -- ShopDB: categories (ShopCategoryTop with their sub-categories ShopCategoryIndex, whose products are listed),
 -- brands, products (prices in whole won; the *ImageGenerated/*ImageTail pairs record the composed badge images
 -- ProdImg{S|M}_NNNNN<kind><tail>.gif that ShopMethods writes; they are cleared when the product or that kind's

@@ -10,38 +10,13 @@ namespace Enterprise.Tests
     {
         const string Part = Web.Samples + "006_Chapter04/";
 
-        /// <summary>Opens a page in the given browser.</summary>
-        internal static string Open(HttpClient browser, string url)
-        {
-            return browser.GetStringAsync(url).Result;
-        }
-
-        /// <summary>The hidden fields (__VIEWSTATE, __EVENTVALIDATION, ...) of a page's form.</summary>
-        internal static Dictionary<string, string> Hidden(string page)
-        {
-            var form = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(page, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"\\w+\" value=\"([^\"]*)\""))
-                form[m.Groups[1].Value] = m.Groups[2].Value;
-            return form;
-        }
-
-        /// <summary>Posts the page's form back as a browser does: its hidden fields plus the given ones.</summary>
-        internal static string PostBack(HttpClient browser, string url, string page, IDictionary<string, string> fields)
-        {
-            Dictionary<string, string> form = Hidden(page);
-            foreach (var field in fields)
-                form[field.Key] = field.Value;
-            HttpResponseMessage response = browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;
-            return Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
-        }
-
         static string Check(string page, string pattern, string text)
         {
             using (var browser = Web.Browser())
             {
                 string url = Part + page;
-                string form = Open(browser, url);
-                return PostBack(browser, url, form,
+                string form = Web.Open(browser, url);
+                return Web.PostBack(browser, url, form,
                     new Dictionary<string, string> { { "txtExpr", pattern }, { "txtString", text }, { "Button1", "검사" } });
             }
         }
@@ -118,12 +93,12 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex07/Chap04_Ex07.aspx";
-                string page = Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Matches(@"스킨 파일로 꾸민 화면 \(\d{4}년 \d\d월 \d\d일\)", page);
                 Assert.DoesNotContain("{{", page);
                 string text = Regex.Match(page, "<input type=\"text\" name=\"(\\w+)\"").Groups[1].Value;
                 string button = Regex.Match(page, "<input type=\"submit\" name=\"(\\w+)\"").Groups[1].Value;
-                page = PostBack(browser, url, page,
+                page = Web.PostBack(browser, url, page,
                     new Dictionary<string, string> { { text, "<안녕>" }, { button, "텍스트박스 내용을 Label로 옮김" } });
                 Assert.Contains("<span style=\"color:DeepPink;\">&lt;안녕&gt;</span>", page);
             }

@@ -16,7 +16,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + page;
-                return Chapter04Tests.PostBack(browser, url, Chapter04Tests.Open(browser, url),
+                return Web.PostBack(browser, url, Web.Open(browser, url),
                     new Dictionary<string, string> { { "ImageButton1.x", x }, { "ImageButton1.y", y } });
             }
         }
@@ -37,7 +37,7 @@ namespace Enterprise.Tests
             {
                 string url = Part + "Ex05/Chap08_Ex05.aspx";
                 var form = new MultipartFormDataContent();
-                foreach (var field in Chapter04Tests.Hidden(Chapter04Tests.Open(browser, url)))
+                foreach (var field in Web.Hidden(Web.Open(browser, url)))
                     form.Add(new StringContent(field.Value), field.Key);
                 for (int i = 0; i < names.Length; i++)
                 {
@@ -68,7 +68,7 @@ namespace Enterprise.Tests
             {
                 browser.DefaultRequestHeaders.Add("User-Agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.1)");
                 browser.DefaultRequestHeaders.Add("Accept-Language", "ko-KR");
-                string page = Chapter04Tests.Open(browser, Part + "Ex02/Chap08_Ex02.aspx");
+                string page = Web.Open(browser, Part + "Ex02/Chap08_Ex02.aspx");
                 Assert.Contains("Name = IE<br>", page);
                 Assert.Contains("Major Version = 6<br>", page);
                 Assert.Contains("Supports Cookies = True<br>", page);
@@ -83,7 +83,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex03/Chap08_Ex03.aspx?q=1";
-                string page = Chapter04Tests.PostBack(browser, url, Chapter04Tests.Open(browser, url),
+                string page = Web.PostBack(browser, url, Web.Open(browser, url),
                     new Dictionary<string, string> { { "TextBox1", "입력값" }, { "Button1", "Button" } });
                 string indent = "&nbsp;&nbsp;&nbsp;&nbsp;";
                 Assert.Contains("QueryString :<br>" + indent + "q : 1<br>", page);
@@ -105,7 +105,7 @@ namespace Enterprise.Tests
                 string url = Part + "Ex03/Chap08_Ex03.aspx";
                 HttpResponseMessage first = Send(browser, url);
                 Assert.Contains(first.Headers.GetValues("Set-Cookie"), c => c.StartsWith("TestCookie1=TestCookie1Value"));
-                HttpResponseMessage postBack = Send(browser, url, new FormUrlEncodedContent(Chapter04Tests.Hidden(Text(first))));
+                HttpResponseMessage postBack = Send(browser, url, new FormUrlEncodedContent(Web.Hidden(Text(first))));
                 IEnumerable<string> cookies;
                 Assert.False(postBack.Headers.TryGetValues("Set-Cookie", out cookies) && string.Join(";", cookies).Contains("TestCookie1"));
             }
@@ -117,7 +117,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex04/Chap08_Ex04.aspx";
-                string page = Chapter04Tests.PostBack(browser, url, Chapter04Tests.Open(browser, url),
+                string page = Web.PostBack(browser, url, Web.Open(browser, url),
                     new Dictionary<string, string> { { "TextBox1", "본문" }, { "Button1", "Button" } });
                 Assert.Contains("ContentType : application/x-www-form-urlencoded<br>", page);
                 Assert.Contains("HttpMethod : POST<br>", page);

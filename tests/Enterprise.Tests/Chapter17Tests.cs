@@ -34,7 +34,7 @@ namespace Enterprise.Tests
             {
                 string url = Part + "Chapter17/BLOB/ImageUpload.aspx";
                 var form = new MultipartFormDataContent();
-                foreach (var field in Chapter04Tests.Hidden(Chapter04Tests.Open(browser, url)))
+                foreach (var field in Web.Hidden(Web.Open(browser, url)))
                     form.Add(new StringContent(field.Value), field.Key);
                 var file = new ByteArrayContent(image);
                 file.Headers.ContentType = new MediaTypeHeaderValue("image/png");

@@ -18,7 +18,7 @@ namespace Enterprise.Tests
             var form = new Dictionary<string, string>(fields ?? new Dictionary<string, string>());
             form["__EVENTTARGET"] = target;
             form["__EVENTARGUMENT"] = "";
-            return Chapter04Tests.PostBack(browser, url, page, form);
+            return Web.PostBack(browser, url, page, form);
         }
 
         /// <summary>Clicks the Select link of the row of the given grid whose first data cell is id.</summary>
@@ -40,7 +40,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex01/Chap18_Ex01.aspx";
-                string grid = Grid(Chapter04Tests.PostBack(browser, url, Chapter04Tests.Open(browser, url),
+                string grid = Grid(Web.PostBack(browser, url, Web.Open(browser, url),
                     new Dictionary<string, string> { { button, text } }), "DataGrid1");
                 Assert.Contains("<td>id</td><td>stringValue</td><td>dateTimeValue</td>", grid);
                 Assert.Matches("<td>1</td><td>부모 1</td>.*<td>2</td><td>부모 2</td>.*<td>3</td><td>부모 3</td>", grid.Replace("\n", ""));
@@ -53,13 +53,13 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex02/Chap18_Ex02.aspx";
-                string form = Chapter04Tests.Open(browser, url);
-                string with = Chapter04Tests.PostBack(browser, url, form, new Dictionary<string, string> { { "btnWithSchema", "x" } });
+                string form = Web.Open(browser, url);
+                string with = Web.PostBack(browser, url, form, new Dictionary<string, string> { { "btnWithSchema", "x" } });
                 Assert.Contains("PrimaryKey = id<br>", with);
                 Assert.Contains("ColumnName = id<br>DataType = System.Int32<br>MaxLength = -1<br>AutoIncrement = True<br>AutoIncrementStep = 1<br>AllowDBNull = False<br>Unique = True<br>", with);
                 Assert.Contains("ColumnName = stringValue<br>DataType = System.String<br>MaxLength = 50<br>", with);
 
-                string non = Chapter04Tests.PostBack(browser, url, form, new Dictionary<string, string> { { "btnNonSchema", "x" } });
+                string non = Web.PostBack(browser, url, form, new Dictionary<string, string> { { "btnNonSchema", "x" } });
                 string before = non.Substring(0, non.IndexOf("<hr>")), after = non.Substring(non.IndexOf("<hr>"));
                 Assert.DoesNotContain("PrimaryKey", before);
                 Assert.Contains("ColumnName = id<br>DataType = System.Int32<br>MaxLength = -1<br>AutoIncrement = False<br>AutoIncrementStep = 1<br>AllowDBNull = True<br>Unique = False<br>", before);
@@ -76,7 +76,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + ex + "/Chap18_" + ex + ".aspx";
-                string page = Select(browser, url, Chapter04Tests.Open(browser, url), "DataGrid1", parent);
+                string page = Select(browser, url, Web.Open(browser, url), "DataGrid1", parent);
                 string children = Grid(page, "DataGrid3");
                 Assert.Contains(child1, children);
                 Assert.Contains(child2, children);
@@ -92,7 +92,7 @@ namespace Enterprise.Tests
         static string ChildrenOfParent2(string url)
         {
             using (var browser = Web.Browser())
-                return Grid(Select(browser, url, Chapter04Tests.Open(browser, url), "DataGrid1", 2), "DataGrid2");
+                return Grid(Select(browser, url, Web.Open(browser, url), "DataGrid1", 2), "DataGrid2");
         }
 
         [Theory]
@@ -105,8 +105,8 @@ namespace Enterprise.Tests
             string text = ex + " " + Guid.NewGuid().ToString("N").Substring(0, 8), changed = text + " 고침";
             using (var browser = Web.Browser())
             {
-                string page = Select(browser, url, Chapter04Tests.Open(browser, url), "DataGrid1", 2);
-                page = Chapter04Tests.PostBack(browser, url, page,
+                string page = Select(browser, url, Web.Open(browser, url), "DataGrid1", 2);
+                page = Web.PostBack(browser, url, page,
                     new Dictionary<string, string> { { "txtNewValue", text }, { "btnInsert", "추가" } });
                 Assert.Matches("<td>2</td><td>" + text + "</td>", Grid(page, "DataGrid2"));
                 Assert.Contains("<td>2</td><td>" + text + "</td>", ChildrenOfParent2(url));
@@ -137,7 +137,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex05/Chap18_Ex05.aspx";
-                var form = Chapter04Tests.Hidden(Chapter04Tests.Open(browser, url));
+                var form = Web.Hidden(Web.Open(browser, url));
                 form["txtNewValue"] = text;
                 form["btnInsert"] = "추가";
                 HttpResponseMessage response = browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;

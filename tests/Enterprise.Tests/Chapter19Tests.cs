@@ -35,13 +35,13 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex01/Chap19_Ex01.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Contains("<span id=\"Label1\"></span>", page);
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string> { { "TextBox1", "" }, { "Button1", "DataBind" } });
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string> { { "TextBox1", "" }, { "Button1", "DataBind" } });
                 Assert.Contains("value=\"Public 변수 값\"", page);
                 Assert.Contains("<span id=\"Label1\">Public 속성 값</span>", page);
                 Assert.Contains("<span id=\"Label2\">GetString()의 반환 값</span>", page);
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string> { { "TextBox1", "바꾼 값" }, { "Button2", "PostBack" } });
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string> { { "TextBox1", "바꾼 값" }, { "Button2", "PostBack" } });
                 Assert.Contains("value=\"바꾼 값\"", page);
                 Assert.Contains("<span id=\"Label2\">GetString()의 반환 값</span>", page);
             }
@@ -65,7 +65,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex03/Chap19_Ex03.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Matches("<option value=\"0\">\\*+ 목록의 처음으로 삽입 \\*+</option>\\s*<option value=\"1\">노트", page);
                 Assert.Matches("<option value=\"노트\">노트</option>", page);
                 Assert.Matches("<option value=\"2\">연필</option>\\s*<option value=\"30\">", page);
@@ -73,12 +73,12 @@ namespace Enterprise.Tests
                 Assert.Equal(4, Regex.Matches(page, "<option value=\"5\">공책</option>").Count); // reader, DataView, DataSet + DataMember, DataTable
 
                 var select = new Dictionary<string, string> { { "__EVENTTARGET", "DropDownList1" }, { "DropDownList1", "3" } };
-                page = Chapter04Tests.PostBack(browser, url, page, select);
+                page = Web.PostBack(browser, url, page, select);
                 Assert.StartsWith("선택된 아이템 : 지우개<br>선택된 아이템의 값 : 3<br>", page);
                 Assert.Contains("value=\"3\">[SELECTED] 지우개</option>", page);
 
                 select["DropDownList1"] = "2";
-                page = Chapter04Tests.PostBack(browser, url, page, select);
+                page = Web.PostBack(browser, url, page, select);
                 Assert.StartsWith("선택된 아이템 : 연필<br>", page);
                 Assert.Single(Regex.Matches(page, @"\[SELECTED\]"));
                 Assert.Contains("<option value=\"30\">***** 목록의 새번째로 삽입 *****</option>", page);
@@ -91,8 +91,8 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "Ex04/Chap19_Ex04.aspx";
-                string page = Chapter04Tests.Open(browser, url);
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string>
+                string page = Web.Open(browser, url);
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string>
                     { { "ListBox1", "4" }, { "CheckBoxList1$1", "2" }, { "CheckBoxList1$4", "5" }, { "Button1", "저장" } });
                 Assert.StartsWith("ListBox1의 선택된 아이템 :<br>Text=볼펜, Value=4<br><br>CheckBoxList1의 선택된 아이템 :<br>" +
                     "Text=연필, Value=2<br>Text=공책, Value=5<br>", page);

@@ -49,7 +49,7 @@ namespace Enterprise.Tests
             var form = new Dictionary<string, string>(Overlay);
             for (int i = 0; i < fields.Length; i += 2)
                 form[fields[i]] = fields[i + 1];
-            return Chapter04Tests.PostBack(browser, Part + "WebForm2.aspx", page, form);
+            return Web.PostBack(browser, Part + "WebForm2.aspx", page, form);
         }
 
         /// <summary>The composed image n (0: base, 1, 2: the smaller samples) the page shows.</summary>
@@ -67,7 +67,7 @@ namespace Enterprise.Tests
         {
             using (HttpClient browser = Web.Browser())
             {
-                string page = Chapter04Tests.Open(browser, Part + "WebForm2.aspx");
+                string page = Web.Open(browser, Part + "WebForm2.aspx");
                 Assert.Contains("<option value=\"NanumGothic\">NanumGothic</option>", page);
                 Assert.Matches("name=\"btnSubmit\"[^>]*disabled", page);
 
@@ -107,7 +107,7 @@ namespace Enterprise.Tests
         {
             using (HttpClient browser = Web.Browser())
             {
-                string page = Chapter04Tests.Open(browser, Part + "WebForm2.aspx");
+                string page = Web.Open(browser, Part + "WebForm2.aspx");
                 page = Post(browser, page, "ImageButton1.x", "50", "ImageButton1.y", "60");
                 page = Post(browser, page, "txtOverRotate", "abc", "btnSubmit", "적용");
                 Assert.Contains("회전 각도는 -360에서 360 사이입니다.</span>", page);
@@ -120,7 +120,7 @@ namespace Enterprise.Tests
         {
             string url = Part + "OverImageManager.aspx";
             var form = new MultipartFormDataContent();
-            foreach (var field in Chapter04Tests.Hidden(Chapter04Tests.Open(browser, url)))
+            foreach (var field in Web.Hidden(Web.Open(browser, url)))
                 form.Add(new StringContent(field.Value), field.Key);
             var file = new ByteArrayContent(content);
             file.Headers.ContentType = new MediaTypeHeaderValue("application/octet-stream");
@@ -148,7 +148,7 @@ namespace Enterprise.Tests
                 Assert.Contains("value='Over1.gif'", list);
                 Assert.DoesNotContain("chapter20tests.txt", Upload(browser, "Chapter20Tests.txt", green.ToArray()));
 
-                string page = Chapter04Tests.Open(browser, Part + "WebForm2.aspx");
+                string page = Web.Open(browser, Part + "WebForm2.aspx");
                 page = Post(browser, page, "ImageButton1.x", "50", "ImageButton1.y", "60");
                 page = Post(browser, page, "__EVENTTARGET", "lnkbtnChangeOverImage", "__EVENTARGUMENT", "", "hiddenOverImage", "chapter20tests.gif");
                 Assert.Contains("src=\"./Image/Sale/chapter20tests.gif\"", page);
@@ -172,10 +172,10 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex02/Chap20_Ex02.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 string edit = Link(page, "시험용 책", "편집");
                 string item = Regex.Match(edit, @"^DataGrid1\$ctl\d+\$").Value;
-                page = Chapter04Tests.PostBack(browser, url, page, Event(edit));
+                page = Web.PostBack(browser, url, page, Event(edit));
                 Assert.Matches("^\\d+번째 항목의 '편집' 버튼 선택!<br>", page);
                 Assert.Contains("value=\"시험\" name=\"" + item + "txtAuthor\"", page);
 
@@ -186,26 +186,26 @@ namespace Enterprise.Tests
                     { item + "txtPage", "20" }, { item + "txtDescription", "새 설명" },
                 };
                 var day = new Dictionary<string, string>(fields) { { "__EVENTTARGET", item + "calPublishDate" }, { "__EVENTARGUMENT", "871" } };
-                page = Chapter04Tests.PostBack(browser, url, page, day);
+                page = Web.PostBack(browser, url, page, day);
                 var update = new Dictionary<string, string>(fields) { { "__EVENTTARGET", item + "ctl00" }, { "__EVENTARGUMENT", "" } };
-                page = Chapter04Tests.PostBack(browser, url, page, update);
+                page = Web.PostBack(browser, url, page, update);
                 Assert.Matches("^\\d+번째 항목의 '저장' 버튼 선택!<br>", page);
                 Assert.Contains("<td>고친 책</td><td>고친이, 2500원, 20쪽, 2002-05-21<br>새 설명</td>", page);
                 Assert.DoesNotContain("txtAuthor", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, Event(Link(page, "고친 책", "선택")));
+                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "선택")));
                 Assert.Matches("^\\d+번째 항목의 '선택' 버튼 선택!<br>", page);
                 Assert.Matches("<tr style=\"background-color:CadetBlue;\">(?:(?!</tr>).)*고친 책", page.Replace("\n", " "));
 
-                page = Chapter04Tests.PostBack(browser, url, page, Event(Link(page, "고친 책", "Any")));
+                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "Any")));
                 Assert.Matches("^\\d+번째 항목의 'Any' 버튼 선택!<br>", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, Event(Link(page, "고친 책", "편집")));
-                page = Chapter04Tests.PostBack(browser, url, page, Event(item + "ctl01"));
+                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "편집")));
+                page = Web.PostBack(browser, url, page, Event(item + "ctl01"));
                 Assert.Matches("^\\d+번째 항목의 '취소' 버튼 선택!<br>", page);
                 Assert.DoesNotContain("txtAuthor", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, Event(Link(page, "고친 책", "삭제")));
+                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "삭제")));
                 Assert.Matches("^\\d+번째 항목의 '삭제' 버튼 선택!<br>", page);
                 Assert.DoesNotContain("고친 책", page);
                 Assert.Contains("<td>ASP.NET 입문</td>", page);
@@ -218,18 +218,18 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex03/Chap20_Ex03.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Equal(10, Ids(page).Count);
                 var toPage3 = new Dictionary<string, string>(Event(Link(page, "<span>1</span>", "3"))) { { "RadioButtonList1", "1" } };
-                page = Chapter04Tests.PostBack(browser, url, page, toPage3);
+                page = Web.PostBack(browser, url, page, toPage3);
                 Assert.StartsWith("CommandName : Page<br>CommandArgument : 3", page);
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
 
                 var nextPrev = new Dictionary<string, string>(Event("RadioButtonList1_1")) { { "RadioButtonList1", "2" } };
-                page = Chapter04Tests.PostBack(browser, url, page, nextPrev);
+                page = Web.PostBack(browser, url, page, nextPrev);
                 Assert.Contains("<span>&gt;</span>", page);
                 var prev = new Dictionary<string, string>(Event(Link(page, "<span>&gt;</span>", "&lt;"))) { { "RadioButtonList1", "2" } };
-                page = Chapter04Tests.PostBack(browser, url, page, prev);
+                page = Web.PostBack(browser, url, page, prev);
                 Assert.StartsWith("CommandName : Page<br>CommandArgument : Prev", page);
                 Assert.Equal("11", Ids(page)[0]);
                 Assert.Equal(10, Ids(page).Count);
@@ -242,18 +242,18 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex04/Chap20_Ex04.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Equal(new[] { "1", "2", "3", "4", "5" }, Ids(page));
                 Assert.Contains(">5</a></td>", page); // 23 rows: 5 pages
                 var toPage5 = new Dictionary<string, string>(Event(Link(page, "<span>1</span>", "5"))) { { "RadioButtonList1", "1" } };
-                page = Chapter04Tests.PostBack(browser, url, page, toPage5);
+                page = Web.PostBack(browser, url, page, toPage5);
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
 
                 var nextPrev = new Dictionary<string, string>(Event("RadioButtonList1_1")) { { "RadioButtonList1", "2" } };
-                page = Chapter04Tests.PostBack(browser, url, page, nextPrev);
+                page = Web.PostBack(browser, url, page, nextPrev);
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
                 var prev = new Dictionary<string, string>(Event(Link(page, "<span>&gt;</span>", "&lt;"))) { { "RadioButtonList1", "2" } };
-                page = Chapter04Tests.PostBack(browser, url, page, prev);
+                page = Web.PostBack(browser, url, page, prev);
                 Assert.Equal(new[] { "16", "17", "18", "19", "20" }, Ids(page));
             }
         }
@@ -264,16 +264,16 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex05/Chap20_Ex05.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 string price = Link(page, ">id<", "price"), title = Link(page, ">id<", "title");
                 string Order(string p) => string.Join(",", Regex.Matches(p, @"<tr>\s*<td>(\d+)</td>").Cast<Match>().Select(m => m.Groups[1].Value));
 
-                page = Chapter04Tests.PostBack(browser, url, page, Event(price));
+                page = Web.PostBack(browser, url, page, Event(price));
                 Assert.Contains("SortField=\"price\" priceDirection=\"asc\"", page);
                 Assert.Equal("5,3,1,2,4", Order(page));
-                page = Chapter04Tests.PostBack(browser, url, page, Event(price));
+                page = Web.PostBack(browser, url, page, Event(price));
                 Assert.Equal("4,2,1,3,5", Order(page));
-                page = Chapter04Tests.PostBack(browser, url, page, Event(title));
+                page = Web.PostBack(browser, url, page, Event(title));
                 Assert.Contains("titleDirection=\"asc\"", page);
                 Assert.Equal("2,1,3,4,5", Order(page));
             }
@@ -285,13 +285,13 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex06/Chap20_Ex06.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 string button = Regex.Match(page, "name=\"(DataGrid1\\$ctl\\d+\\$btnCheckSelected)\"").Groups[1].Value;
-                string result = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string>
+                string result = Web.PostBack(browser, url, page, new Dictionary<string, string>
                     { { "DataGrid1$ctl01$chkboxSelect", "on" }, { "DataGrid1$ctl03$chkboxSelect", "on" }, { button, "선택 행 보기" } });
                 Assert.StartsWith("<h3>선택된 행 정보</h3><b>ID:</b>1<br><b>제목:</b>ASP.NET 입문<br>김철수<br>" +
                     "<b>ID:</b>3<br><b>제목:</b>C# 프로그래밍<br>박민수<br><html>", result);
-                result = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string> { { button, "선택 행 보기" } });
+                result = Web.PostBack(browser, url, page, new Dictionary<string, string> { { button, "선택 행 보기" } });
                 Assert.StartsWith("<h3>선택된 행 정보</h3><html>", result);
             }
         }
@@ -302,17 +302,17 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex10/Chap20_Ex10.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.StartsWith("1번째 ItemCreated - ((DbDataRecord)DataItem)[\"id\"] : 1<br>1번째 ItemCreated - Cells[1] : (Empty)<br>" +
                     "1번째 ItemDataBound - ((DbDataRecord)DataItem)[\"id\"] : 1<br>1번째 ItemDataBound - Cells[1] : ASP.NET 입문<br>", page);
                 Assert.Contains("<br>ItemDataBound 5번 발생!<br>ItemCreated 5번 발생!<br><html>", page);
 
                 // Rebuilt from view state: created again, without data.
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string> { { "Button1", "PostBack" } });
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string> { { "Button1", "PostBack" } });
                 Assert.StartsWith("1번째 ItemCreated - ((DbDataRecord)DataItem) : null<br>", page);
                 Assert.Contains("<br><br>ItemCreated 5번 발생!<br><html>", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string> { { "Button2", "DataBind" } });
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string> { { "Button2", "DataBind" } });
                 Assert.Contains("6번째 ItemCreated - ((DbDataRecord)DataItem)[\"id\"] : 1<br>", page);
                 Assert.Contains("<br>ItemDataBound 5번 발생!<br>ItemCreated 10번 발생!<br><html>", page);
             }
@@ -324,11 +324,11 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex11/Chap19_Ex11.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Contains("<td>8</td><td>5</td><td>2002년04월08일</td>", page);
                 string select = Link(page, "<td>8</td><td>5</td>", "선택");
                 Assert.StartsWith("datgrdParent$ctl03$datgrdChild$", select);
-                page = Chapter04Tests.PostBack(browser, url, page, Event(select));
+                page = Web.PostBack(browser, url, page, Event(select));
                 Assert.StartsWith("선택정보 : datgrdParent의 ID=3, datgrdChild의 인덱스=1, datgrdChild의 ID=8<br>", page);
             }
         }
@@ -339,15 +339,15 @@ namespace Enterprise.Tests
             using (HttpClient browser = Web.Browser())
             {
                 string url = Part + "Ex12/Chap19_Ex12.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Matches("<td width=\"80\">김철수</td>\\s*<td width=\"80\">25000</td>\\s*<td width=\"80\">520</td>\\s*<td width=\"80\">2002-03-15</td>", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string>
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string>
                     { { "RadioButtonList1", "2" }, { "DropDownList1", "4" }, { "Button1", "적용" } });
                 Assert.Contains("<table><tr><td>저자</td></tr><tr><td>가격</td></tr>", page);
                 Assert.Matches("<tr><td>김철수</td></tr>\\s*<tr><td>25000</td></tr>", page);
 
-                page = Chapter04Tests.PostBack(browser, url, page, new Dictionary<string, string>
+                page = Web.PostBack(browser, url, page, new Dictionary<string, string>
                     { { "RadioButtonList1", "3" }, { "DropDownList1", "2" }, { "Button1", "적용" } });
                 Assert.Contains("<td>제목</td><td>저자 | 가격</td>", page);
                 Assert.Contains("<td>ASP.NET 입문</td><td>김철수 | 25000.0000</td>", page);

@@ -31,7 +31,7 @@ namespace Enterprise.Tests
             var form = fields ?? new Dictionary<string, string>();
             form["__EVENTTARGET"] = target;
             form["__EVENTARGUMENT"] = argument;
-            return Chapter04Tests.PostBack(browser, url, page, form);
+            return Web.PostBack(browser, url, page, form);
         }
 
         /// <summary>Edits book 1-930001-04-8: picks a day of its calendar, then posts the fields with Update.</summary>
@@ -40,7 +40,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "EditableDataGrid.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 string row = Regex.Match(page, "(BookDataGrid\\$ctl\\d+)\\$ctl00&#39;,&#39;&#39;\\)\">Edit</a></td><td>1-930001-04-8<").Groups[1].Value;
                 page = Click(browser, url, page, row + "$ctl00");
                 page = Click(browser, url, page, row + "$ReleaseDate", (day - new DateTime(2000, 1, 1)).Days.ToString());
@@ -79,7 +79,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "EditableDataGrid.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 string row = Regex.Match(page, "(BookDataGrid\\$ctl\\d+)\\$ctl00&#39;,&#39;&#39;\\)\">Edit</a></td><td>1-930001-03-X<").Groups[1].Value;
                 string edit = Click(browser, url, page, row + "$ctl00");
                 Assert.Contains("value=\"Stored Procedures for Busy People\"", edit);
@@ -127,7 +127,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + "PagingDataGrid1.aspx";
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 Assert.Equal("01-3 02-1", Isbns(page));
                 Assert.Equal("03-X 04-8", Isbns(Click(browser, url, page, Link(page, "2"))));
 
@@ -150,7 +150,7 @@ namespace Enterprise.Tests
             using (var browser = Web.Browser())
             {
                 string url = Part + grid;
-                string page = Chapter04Tests.Open(browser, url);
+                string page = Web.Open(browser, url);
                 page = Click(browser, url, page, Link(page, "Price"));
                 Assert.Equal("03-X 04-8 01-3 02-1 05-6", Isbns(page));
                 Assert.Equal(secondClick, Isbns(Click(browser, url, page, Link(page, "Price"))));

@@ -39,13 +39,9 @@ namespace Enterprise.Tests
             }
         }
 
-        static Dictionary<string, string> HiddenFields(string page) =>
-            Regex.Matches(page, "name=\"(__\\w+)\" id=\"\\w+\" value=\"([^\"]*)\"").Cast<Match>()
-                .ToDictionary(m => m.Groups[1].Value, m => m.Groups[2].Value);
-
         static HttpResponseMessage Post(HttpClient browser, string url, string page, params string[] fields)
         {
-            var form = HiddenFields(page);
+            var form = Web.Hidden(page);
             for (int i = 0; i < fields.Length; i += 2) form[fields[i]] = fields[i + 1];
             return browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;
         }

@@ -1,88 +1,17 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
     /// <summary>PelvoRa club boards (issue 18): Clubs/Board on the 클럽보드_* pages, in a club the tests make and remove.</summary>
     public class PelvoRaClubBoardTests : IClassFixture<PelvoRaClubBoardTests.Club>
     {
-        /// <summary>A browser that keeps cookies, shows redirects, and posts the form of the last page it got.</summary>
-        public sealed class Client
-        {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public HttpStatusCode Status;
-            public string Location, Body, Path;
-            public byte[] Bytes;
-            public HttpResponseMessage Response;
-
-            public string Get(string path, string referer = null)
-            {
-                var request = new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/'));
-                if (referer != null) request.Headers.Referrer = new Uri(Web.PelvoRa + referer.TrimStart('/'));
-                Path = path;
-                return Send(request);
-            }
-
-            string Send(HttpRequestMessage request)
-            {
-                Response = http.SendAsync(request).Result;
-                Status = Response.StatusCode;
-                Location = Response.Headers.Location?.OriginalString;
-                Bytes = Response.Content.ReadAsByteArrayAsync().Result;
-                return Body = Encoding.UTF8.GetString(Bytes);
-            }
-
-            /// <summary>The name of the form field whose name ends with <paramref name="id"/> (the n-th of them).</summary>
-            public string Name(string id, int n = 0) => Regex.Matches(Body, "name=\"([^\"]*\\$" + id + ")\"")[n].Groups[1].Value;
-
-            /// <summary>Posts the page's form with its inputs as a browser fills them, changed by <paramref name="set"/>.</summary>
-            public string Post(Dictionary<string, string> set, Dictionary<string, (string, byte[])> files = null)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Regex.Match(tag, "name=\"([^\"]*)\"").Groups[1].Value;
-                    string type = Regex.Match(tag, "type=\"([^\"]*)\"").Groups[1].Value;
-                    if (name == "" || type == "submit" || type == "button" || type == "file") continue;
-                    if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
-                    form[name] = WebUtility.HtmlDecode(Regex.Match(tag, "value=\"([^\"]*)\"").Groups[1].Value);
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[area.Groups[1].Value] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (var pair in set)
-                    if (pair.Value == null) form.Remove(pair.Key); else form[pair.Key] = pair.Value;
-                var content = new MultipartFormDataContent();
-                foreach (var pair in form) content.Add(new StringContent(pair.Value), pair.Key);
-                foreach (var file in files ?? new Dictionary<string, (string, byte[])>())
-                    content.Add(new ByteArrayContent(file.Value.Item2), Name(file.Key), file.Value.Item1);
-                string action = WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value);
-                if (!action.StartsWith("/")) action = Path.Substring(0, Path.Split('?')[0].LastIndexOf('/') + 1) + action;
-                return Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + action.TrimStart('/')) { Content = content });
-            }
-
-            public Client SignIn(string id)
-            {
-                Get("/DesktopDefault.aspx?pageid=2");
-                Post(new Dictionary<string, string> { [Name("txtLoginID")] = id, [Name("txtLoginPassword")] = id, [Name("btnLogin")] = "로그인" });
-                Assert.Equal(HttpStatusCode.Found, Status);
-                return this;
-            }
-
-            /// <summary>Presses a button of the n-th post shown on the content page.</summary>
-            public void Press(string button, int n = 0) => Post(new Dictionary<string, string> { [Name(button, n)] = "x" });
-
-            /// <summary>Deletes the n-th post shown, as the confirmed delete button does (a postback of lnkbtnDelete).</summary>
-            public void Delete(int n = 0) =>
-                Post(new Dictionary<string, string> { ["__EVENTTARGET"] = Regex.Matches(Body, "_BelvoTro_ClubDeleteConfirm\\(&#39;([^&]*)&#39;\\)")[n].Groups[1].Value });
-        }
-
         /// <summary>A club of the administrator (its sysop), made with ClubCreate and removed with ClubMangement.</summary>
         public sealed class Club : IDisposable
         {
@@ -92,11 +21,7 @@ namespace Enterprise.Tests
 
             public Club()
             {
-                string name = "게시판시험-" + Guid.NewGuid().ToString("N").Substring(0, 8);
-                Admin.Get("/DesktopDefault.aspx?pageid=32");
-                Admin.Post(new Dictionary<string, string> { [Admin.Name("txtClubName")] = name, [Admin.Name("drpdnlstClass")] = "1",
-                    [Admin.Name("rdobtnlstPublicType")] = "0", [Admin.Name("txtIntro")] = "게시판 시험", [Admin.Name("btnSubmit")] = "만들기" });
-                Id = int.Parse(Regex.Match(Admin.Get("/DesktopDefault.aspx?pageid=30"), "<option value=\"(\\d+)\">" + name + "</option>").Groups[1].Value);
+                Id = CreateClub(Admin, "0", out string name);
                 Boards = Regex.Matches(Admin.Get("/DesktopDefault.aspx?pageid=33&clubId=" + Id), "<option value=\"(\\d+)\">게시판\\d</option>")
                     .Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
                 Assert.Equal(5, Boards.Length);
@@ -119,20 +44,15 @@ namespace Enterprise.Tests
                 return (m.Groups[2].Value, m.Groups[1].Value);
             }
 
-            public void Dispose()
-            {
-                Admin.Get("/DesktopDefault.aspx?pageid=34&clubId=" + Id);
-                Admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = Regex.Match(Admin.Body, "__doPostBack\\(&#39;([^&]*lnkbtnRemoveClub)&#39;").Groups[1].Value });
-            }
+            public void Dispose() => RemoveClub(Admin, Id);
         }
 
         readonly Club club;
         public PelvoRaClubBoardTests(Club club) { this.club = club; }
 
-        static string Tag() => Guid.NewGuid().ToString("N").Substring(0, 8);
-
-        static string[] Rows(string body) =>
-            Regex.Matches(body, "group0=\\d+:\\d+'>([^<]*)</a>").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
+        /// <summary>Deletes the n-th post shown, as the confirmed delete button does (a postback of lnkbtnDelete).</summary>
+        static void Delete(Client client, int n = 0) =>
+            client.PostBack(Regex.Matches(client.Body, "_BelvoTro_ClubDeleteConfirm\\(&#39;([^&]*)&#39;\\)")[n].Groups[1].Value);
 
         [Fact]
         public void List_PagesAndStacksSearchConditions()
@@ -287,13 +207,13 @@ namespace Enterprise.Tests
 
             string both = club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid + "," + reply;
             admin.Get(both);
-            admin.Delete(0);
+            Delete(admin, 0);
             Assert.Contains("alert('딸린글이 있어서 지울수가 없습니다.');", admin.Body);
             admin.Get(both);
-            admin.Delete(1);
+            Delete(admin, 1);
             Assert.Equal(club.Content(2) + "&group0=" + post.Mid + ":" + post.Pid + "&", admin.Location);
             admin.Get(admin.Location);
-            admin.Delete(0);
+            Delete(admin, 0);
             Assert.Equal("/DesktopDefault.aspx?pageid=36&page=0&clubId=" + club.Id + "&TableId=" + club.Boards[2], admin.Location);
             Assert.DoesNotContain("d" + tag, admin.Get(club.List(2)));
         }
@@ -336,22 +256,11 @@ namespace Enterprise.Tests
         {
             string tag = Tag();
             for (int i = 1; i <= 8; i++) club.Write(3, "f" + tag + " " + i, "조각");
-            // The fragment is a control its host gives a BoardID; a page of the test's own is its host (a new name each
-            // time: a page compiled again under the same name counts towards the application's restart).
-            string name = "FragmentHost" + tag + ".aspx", host = Path.Combine(Mail.Root, "044_PelvoRa", "src", "Clubs", "Board", name);
-            File.WriteAllText(host, "<%@ Page Language=\"C#\" %>\n<%@ Register TagPrefix=\"club\" TagName=\"Fragment\" Src=\"ClubMainFragment.ascx\" %>\n"
-                + "<html><body><club:Fragment runat=\"server\" BoardID=\"" + club.Boards[3] + "\" /></body></html>\n");
-            try
-            {
-                string body = new Client().Get("/Clubs/Board/" + name);
-                Assert.Contains("<a href='/DesktopDefault.aspx?pageid=36'>", body);
-                var shown = Regex.Matches(body, "f" + tag + " (\\d) - 관리자").Cast<Match>().Select(m => m.Groups[1].Value);
-                Assert.Equal(new[] { "8", "7", "6", "5", "4", "3", "2" }, shown);
-            }
-            finally
-            {
-                File.Delete(host);
-            }
+            // The fragment is a control its host gives a BoardID; no page of the portal hosts it.
+            string body = Host("/Clubs/Board/ClubMainFragment.ascx", "BoardID=\"" + club.Boards[3] + "\"");
+            Assert.Contains("<a href='/DesktopDefault.aspx?pageid=36'>", body);
+            var shown = Regex.Matches(body, "f" + tag + " (\\d) - 관리자").Cast<Match>().Select(m => m.Groups[1].Value);
+            Assert.Equal(new[] { "8", "7", "6", "5", "4", "3", "2" }, shown);
         }
     }
 }

@@ -2,10 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Net;
-using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -13,99 +13,14 @@ namespace Enterprise.Tests
     public class PelvoRaClubsTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=30";
-        static readonly string ClubsDir = Path.Combine(Mail.Root, "044_PelvoRa", "src", "Clubs", "ClubsDir");
+        static readonly string ClubsDir = Src("Clubs/ClubsDir");
 
-        /// <summary>A browser that keeps cookies, shows redirects and posts a page's own form back.</summary>
-        sealed class Client
+        /// <summary>The fields of a post: control ids (or names) and values, in pairs.</summary>
+        static Dictionary<string, string> Form(params string[] idValues)
         {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public HttpStatusCode Status;
-            public string Location, Body, Path;
-
-            public string Get(string path) => Send(path, new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/')));
-
-            /// <summary>Posts the current page's form with the given controls (by id) set; a button is one of them.</summary>
-            public string Post(params string[] idValues) => PostFile(null, null, idValues);
-
-            public string PostFile(string fileId, string fileName, params string[] idValues)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match m in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string name = Attr(m.Value, "name"), type = Attr(m.Value, "type");
-                    if (name != "" && type != "submit" && type != "file" && (!(type == "radio" || type == "checkbox") || m.Value.Contains("checked")))
-                        form[name] = Attr(m.Value, "value");
-                }
-                foreach (Match m in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-                {
-                    Match option = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                    if (option.Success) form[m.Groups[1].Value] = WebUtility.HtmlDecode(option.Groups[1].Value);
-                }
-                foreach (Match m in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\\r?\\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[m.Groups[1].Value] = WebUtility.HtmlDecode(m.Groups[2].Value);
-                for (int i = 0; i < idValues.Length; i += 2)
-                {
-                    string name = idValues[i] == "__EVENTTARGET" ? idValues[i] : Name(idValues[i]);
-                    if (idValues[i + 1] == null) form.Remove(name); else form[name] = idValues[i + 1];
-                }
-                var request = new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + Path.TrimStart('/'));
-                if (fileId == null)
-                    request.Content = new FormUrlEncodedContent(form);
-                else
-                {
-                    var multipart = new MultipartFormDataContent();
-                    foreach (var field in form) multipart.Add(new StringContent(field.Value), field.Key);
-                    multipart.Add(new ByteArrayContent(Encoding.UTF8.GetBytes("club file")), Name(fileId), fileName);
-                    request.Content = multipart;
-                }
-                return Send(Path, request);
-            }
-
-            /// <summary>The posted name of the control with this id (also of a link button's postback).</summary>
-            public string Name(string id)
-            {
-                Match m = Regex.Match(Body, "name=\"([^\"]*\\b" + Regex.Escape(id) + ")\"");
-                return m.Success ? m.Groups[1].Value : Regex.Match(Body, "__doPostBack\\(&#39;([^&]*\\b" + id + ")&#39;").Groups[1].Value;
-            }
-
-            static string Attr(string tag, string name) =>
-                WebUtility.HtmlDecode(Regex.Match(tag, name + "=\"([^\"]*)\"").Groups[1].Value);
-
-            string Send(string path, HttpRequestMessage request)
-            {
-                HttpResponseMessage response = http.SendAsync(request).Result;
-                Status = response.StatusCode;
-                Location = response.Headers.Location?.OriginalString;
-                Body = Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
-                Path = path;
-                return Body;
-            }
-        }
-
-        static Client SignedIn(string id)
-        {
-            var client = new Client();
-            client.Get("/DesktopDefault.aspx?pageid=2");
-            client.Post("txtLoginID", id, "txtLoginPassword", id, "btnLogin", "로그인");
-            Assert.Equal(HttpStatusCode.Found, client.Status);
-            return client;
-        }
-
-        /// <summary>Creates a club of a new name with ClubCreate; its id is read from the creator's "my clubs" list.</summary>
-        static int CreateClub(Client sysop, string publicType, out string name)
-        {
-            name = "시험클럽-" + Guid.NewGuid().ToString("N").Substring(0, 8);
-            sysop.Get("/DesktopDefault.aspx?pageid=32");
-            sysop.Post("txtClubName", name, "drpdnlstClass", "1", "rdobtnlstPublicType", publicType, "txtIntro", "시험용 클럽", "btnSubmit", "만들기");
-            Assert.Contains("클럽을 만들었습니다.", sysop.Body);
-            return int.Parse(Regex.Match(sysop.Get(Main), "<option value=\"(\\d+)\">" + name + "</option>").Groups[1].Value);
-        }
-
-        static void RemoveClub(Client sysop, int clubId)
-        {
-            sysop.Get("/DesktopDefault.aspx?pageid=34&clubId=" + clubId);
-            sysop.Post("__EVENTTARGET", sysop.Name("lnkbtnRemoveClub"));
-            Assert.Contains("alert('클럽을 삭제하였습니다.')", sysop.Body);
+            var form = new Dictionary<string, string>();
+            for (int i = 0; i < idValues.Length; i += 2) form[idValues[i]] = idValues[i + 1];
+            return form;
         }
 
         static void Join(Client user, int clubId, params string[] openInfo)
@@ -114,7 +29,7 @@ namespace Enterprise.Tests
             var fields = new List<string> { "txtSelfIntroduction", "안녕하세요", "btnJoin", "가입" };
             foreach (string label in openInfo)
                 fields.AddRange(new[] { Regex.Match(user.Body, "name=\"([^\"]*)\" value=\"" + label + "\"").Groups[1].Value, label });
-            user.Post(fields.ToArray());
+            user.Post(Form(fields.ToArray()));
         }
 
         [Fact]
@@ -125,7 +40,7 @@ namespace Enterprise.Tests
             Assert.Contains("href=\"javascript:NotYetLogined()\"", guest);
             Assert.DoesNotContain("pageid=33", guest);
 
-            string member = SignedIn("member").Get(Main);
+            string member = new Client().SignIn("member").Get(Main);
             Assert.Contains("href=\"/DesktopDefault.aspx?pageid=33&amp;clubId=1\">닷넷 개발자 모임</a>", member);
             Assert.Contains("href=\"/DesktopDefault.aspx?pageid=32\">클럽 만들기</a>", member);
         }
@@ -133,11 +48,11 @@ namespace Enterprise.Tests
         [Fact]
         public void ClubMain_SearchesByNameIntroductionOrSysop()
         {
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             Func<string, string, string> search = (method, text) =>
             {
                 member.Get(Main);
-                member.Post("rdobtnlstSearchMethod", method, "txtSearch", text, "btnSearch", "찾기");
+                member.Post(Form("rdobtnlstSearchMethod", method, "txtSearch", text, "btnSearch", "찾기"));
                 return Regex.Match(member.Body, "찾은 클럽:(.*?)</table>", RegexOptions.Singleline).Groups[1].Value;
             };
             string byName = search("0", "산행");
@@ -177,7 +92,7 @@ namespace Enterprise.Tests
         [Fact]
         public void CreateClub_MakesFiveBoardsAndTheFolder_AndRefusesATakenName()
         {
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             string name;
             int clubId = CreateClub(admin, "1", out name);
             Assert.True(Directory.Exists(Path.Combine(ClubsDir, "clubId_" + clubId)));
@@ -186,7 +101,7 @@ namespace Enterprise.Tests
             Assert.Equal(5, Regex.Matches(home, "<option value=\"\\d+\">게시판\\d</option>").Count);
 
             admin.Get("/DesktopDefault.aspx?pageid=32");
-            admin.Post("txtClubName", name, "drpdnlstClass", "2", "rdobtnlstPublicType", "0", "txtIntro", "같은 이름", "btnSubmit", "만들기");
+            admin.Post(Form("txtClubName", name, "drpdnlstClass", "2", "rdobtnlstPublicType", "0", "txtIntro", "같은 이름", "btnSubmit", "만들기"));
             Assert.Contains("alert('동일한 이름의 클럽이 이미 존제합니다.')", admin.Body);
             RemoveClub(admin, clubId);
         }
@@ -194,8 +109,8 @@ namespace Enterprise.Tests
         [Fact]
         public void JoinChangeJoinDetailsAndWithdraw_TheSysopMayNotWithdraw()
         {
-            var admin = SignedIn("admin");
-            var member = SignedIn("member");
+            var admin = new Client().SignIn("admin");
+            var member = new Client().SignIn("member");
             string name;
             int clubId = CreateClub(admin, "1", out name);
             Join(member, clubId, "이메일");
@@ -206,7 +121,7 @@ namespace Enterprise.Tests
 
             member.Get("/Clubs/UserJoinInfoModify.aspx?clubId=" + clubId + "&openerUri=/DesktopDefault.aspx?pageid^30");
             Assert.Matches("checked=\"checked\" value=\"이메일\"", member.Body);
-            member.Post("chkboxlstOpenInfo$0", null, "chkboxlstOpenInfo$1", "생일", "txtSelfIntroduction", "바뀐 소개", "btnModify", "수정");
+            member.Post(Form("chkboxlstOpenInfo$0", null, "chkboxlstOpenInfo$1", "생일", "txtSelfIntroduction", "바뀐 소개", "btnModify", "수정"));
             Assert.Contains("opener.document.location.href='/DesktopDefault.aspx?pageid=30'", member.Body);
             string detail = admin.Get("/Clubs/ClubUserDetail.aspx?clubId=" + clubId + "&userId=member");
             Assert.Contains("이메일: 공개안함", detail);
@@ -225,7 +140,7 @@ namespace Enterprise.Tests
         [Fact]
         public void ClubHome_IsDrawnFromItsSkin_WithBoardFragmentsAndMenus()
         {
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             string home = member.Get("/DesktopDefault.aspx?pageid=33&clubId=1");
             Assert.Contains("<b>닷넷 개발자 모임</b>", home);
             Assert.Contains("개설: 2004년 03월 05일", home);
@@ -236,18 +151,18 @@ namespace Enterprise.Tests
 
             // The board picked on the home page stays picked in the side menu of the board list.
             string board2 = Regex.Match(home, "<option value=\"(\\d+)\">게시판2</option>").Groups[1].Value;
-            member.Post("__EVENTTARGET", member.Name("drpdnlstMenuList"), "drpdnlstMenuList", board2);
+            member.Post(Form("__EVENTTARGET", member.Name("drpdnlstMenuList"), "drpdnlstMenuList", board2));
             Assert.Equal("/DesktopDefault.aspx?pageid=36&clubId=1&TableId=" + board2 + "&dlIdx2=2", member.Location);
             member.Get(member.Location);
             Assert.Contains("<option selected=\"selected\" value=\"" + board2 + "\">게시판2</option>", member.Body);
-            member.Post("__EVENTTARGET", member.Name("drpdnlstMenuList"), "drpdnlstMenuList", "0");
+            member.Post(Form("__EVENTTARGET", member.Name("drpdnlstMenuList"), "drpdnlstMenuList", "0"));
             Assert.Equal("/DesktopDefault.aspx?pageid=33&clubId=1", member.Location);
         }
 
         [Fact]
         public void MemberList_AndMemberDetail_ShowOnlyOpenInformation()
         {
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             string list = member.Get("/DesktopDefault.aspx?pageid=35&clubId=1");
             Assert.Contains("<td>admin</td><td>관리자</td><td>2004-03-05</td>", list);
             Assert.Contains("javascript:OpenClubPage(\"ClubUserDetail.aspx\", 1, \"admin\")", list);
@@ -260,18 +175,18 @@ namespace Enterprise.Tests
         [Fact]
         public void ExpelAMember_TheSysopCannotBeExpelled()
         {
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             string name;
             int clubId = CreateClub(admin, "0", out name);
-            Join(SignedIn("member"), clubId);
+            Join(new Client().SignIn("member"), clubId);
             string page = "/Clubs/GoAwayMember.aspx?clubId=" + clubId + "&userId=";
             Assert.Contains(">회원</span>", admin.Get(page + "member"));
-            admin.Post("btnGoAway", "강제 탈퇴");
+            admin.Post(Form("btnGoAway", "강제 탈퇴"));
             Assert.Contains("alert('강제 탈퇴처리 되었습니다.')", admin.Body);
             admin.Get(page + "member");
             Assert.Contains("alert('클럽회원이 아닙니다.')", admin.Body);
             admin.Get(page + "admin");
-            admin.Post("btnGoAway", "강제 탈퇴");
+            admin.Post(Form("btnGoAway", "강제 탈퇴"));
             Assert.Contains("alert('시삽은 강제탈퇴가 안됩니다.')", admin.Body);
             RemoveClub(admin, clubId);
         }
@@ -279,8 +194,8 @@ namespace Enterprise.Tests
         [Fact]
         public void WaitingMembers_OfAClosedClub_AreApprovedByTheSysop()
         {
-            var admin = SignedIn("admin");
-            var member = SignedIn("member");
+            var admin = new Client().SignIn("admin");
+            var member = new Client().SignIn("member");
             string name;
             int clubId = CreateClub(admin, "2", out name);
             Join(member, clubId);
@@ -292,7 +207,7 @@ namespace Enterprise.Tests
 
             admin.Get("/Clubs/waitinguserlist.aspx?clubId=" + clubId);
             Assert.Contains("<td>member</td><td>회원</td>", admin.Body);
-            admin.Post("__EVENTTARGET", admin.Name("lnkbtnAgree"));
+            admin.PostBack(admin.Link("lnkbtnAgree"));
             Assert.DoesNotContain("<td>member</td>", admin.Body);
             member.Get("/DesktopDefault.aspx?pageid=33&clubId=" + clubId);
             Assert.Contains("<b>" + name + "</b>", member.Body);
@@ -302,8 +217,8 @@ namespace Enterprise.Tests
         [Fact]
         public void MailToAllMembers_GoesThroughTheSmtpStandIn_WithItsAttachment()
         {
-            var admin = SignedIn("admin");
-            var member = SignedIn("member");
+            var admin = new Client().SignIn("admin");
+            var member = new Client().SignIn("member");
             string name;
             int clubId = CreateClub(admin, "0", out name);
             Join(member, clubId);
@@ -312,15 +227,15 @@ namespace Enterprise.Tests
             Assert.Contains("alert('시삽만 이용할 수있는 페이지 입니다.')", member.Body);
 
             admin.Get(page);
-            admin.PostFile("fileAttach", "club-note.txt", "btnFileAttach", "첨부");
+            admin.Post(Form("btnFileAttach", "첨부"), new Dictionary<string, (string, byte[])> { ["fileAttach"] = ("club-note.txt", Encoding.UTF8.GetBytes("club file")) });
             Assert.Contains(">club-note.txt</option>", admin.Body);
             string token = Guid.NewGuid().ToString("N");
-            admin.Post("txtSubject", "모임 안내", "txtMessage", "금요일에 만나요 " + token, "btnSend", "보내기");
+            admin.Post(Form("txtSubject", "모임 안내", "txtMessage", "금요일에 만나요 " + token, "btnSend", "보내기"));
             string mail = Mail.WaitForDrop(token);
             Assert.NotNull(mail);
             Assert.Contains("<member@127.0.0.1>", mail);
             Assert.Contains("filename=\"club-note.txt\"", mail);
-            admin.Post("lstboxAttached", Regex.Match(admin.Body, "<option value=\"(\\d+)\">club-note.txt").Groups[1].Value, "btnFileDelete", "빼기");
+            admin.Post(Form("lstboxAttached", Regex.Match(admin.Body, "<option value=\"(\\d+)\">club-note.txt").Groups[1].Value, "btnFileDelete", "빼기"));
             Assert.DoesNotContain("club-note.txt", admin.Body);
             RemoveClub(admin, clubId);
         }
@@ -328,12 +243,12 @@ namespace Enterprise.Tests
         [Fact]
         public void ClubManagement_SavesSettingsAndBoards_KeepsFiles_AndRemovesTheClub()
         {
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             string name;
             int clubId = CreateClub(admin, "1", out name);
             string page = "/DesktopDefault.aspx?pageid=34&clubId=" + clubId;
             admin.Get(page);
-            admin.Post("drpdnlstClass", "3", "txtBoardSubject01", "공지", "rdobtnlstBoardType01", "공지사항", "btnCommit", "저장");
+            admin.Post(Form("drpdnlstClass", "3", "txtBoardSubject01", "공지", "rdobtnlstBoardType01", "공지사항", "btnCommit", "저장"));
             Assert.Equal(Main, admin.Location);
             Assert.Contains(name, admin.Get("/DesktopDefault.aspx?pageid=31&classId=3"));
             admin.Get(page);
@@ -341,10 +256,10 @@ namespace Enterprise.Tests
             Assert.Contains("value=\"공지\" maxlength=\"50\" name=\"ctl00$ctl00$txtBoardSubject01\"", admin.Body);
 
             string file = Path.Combine(ClubsDir, "clubId_" + clubId, "logo.txt");
-            admin.PostFile("fileForUpload", "logo.txt", "btnFileUpload", "올리기");
+            admin.Post(Form("btnFileUpload", "올리기"), new Dictionary<string, (string, byte[])> { ["fileForUpload"] = ("logo.txt", Encoding.UTF8.GetBytes("club file")) });
             Assert.Contains(">logo.txt</option>", admin.Body);
             Assert.True(File.Exists(file));
-            admin.Post("lstboxClubFiles", Regex.Match(admin.Body, "<option value=\"([^\"]*)\">logo.txt").Groups[1].Value, "btnFileDelete", "지우기");
+            admin.Post(Form("lstboxClubFiles", Regex.Match(admin.Body, "<option value=\"([^\"]*)\">logo.txt").Groups[1].Value, "btnFileDelete", "지우기"));
             Assert.DoesNotContain("logo.txt", admin.Body);
             Assert.False(File.Exists(file));
 
@@ -357,14 +272,14 @@ namespace Enterprise.Tests
         public void MyClubs_OfTheClubsTemplate_LeadToTheClubHome()
         {
             Assert.Contains("<option selected=\"selected\" value=\"\">---- 로그인 후 사용가능 ----</option>", new Client().Get(Main));
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             member.Get(Main);
             Assert.Contains("<option value=\"2\">주말 산행</option>", member.Body);
-            member.Post("__EVENTTARGET", member.Name("drpdnlstMyClubs"), "drpdnlstMyClubs", "2");
+            member.Post(Form("__EVENTTARGET", member.Name("drpdnlstMyClubs"), "drpdnlstMyClubs", "2"));
             Assert.Matches("^/DesktopDefault.aspx\\?pageid=33&clubId=2&dlIdx1=\\d+$", member.Location);
             member.Get(member.Location);
             Assert.Contains("<option selected=\"selected\" value=\"2\">주말 산행</option>", member.Body);
-            member.Post("__EVENTTARGET", member.Name("drpdnlstMyClubs"), "drpdnlstMyClubs", "");
+            member.Post(Form("__EVENTTARGET", member.Name("drpdnlstMyClubs"), "drpdnlstMyClubs", ""));
             Assert.Equal(Main, member.Location);
         }
     }

@@ -1,104 +1,28 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Net;
 using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
     /// <summary>PelvoRa home, sign-in, joining, admin settings, announcements, contacts, documents (issue 14).</summary>
     public class PelvoRaHomeTests
     {
-        const string Home = "/DesktopDefault.aspx", LoginPage = Home + "?pageid=2", JoinPage = Home + "?pageid=3";
+        const string Home = "/DesktopDefault.aspx", JoinPage = Home + "?pageid=3";
         const string EditFrag = "/Home/Admin/EditFragBoard.aspx?mcKey=__Module14&mId=14";
-
-        /// <summary>A browser: keeps cookies, shows redirects, posts a page's form back as a browser would.</summary>
-        sealed class Browser
-        {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public Uri Url;
-            public HttpResponseMessage Response;
-            public string Body;
-
-            public string Get(string path) => Send(new HttpRequestMessage(HttpMethod.Get, new Uri(new Uri(Web.PelvoRa), path)));
-
-            public string Location => Response.Headers.Location?.OriginalString;
-
-            /// <summary>Posts the form of the current page: its fields (disabled ones left out), the values given (a key
-            /// matches the end of a field's name; null drops the field) and the button, an image button when it ends in ".x".</summary>
-            public string Post(string button, Dictionary<string, string> values = null, byte[] file = null, string fileName = null)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Attr(tag, "name"), type = Attr(tag, "type");
-                    if (name == "" || tag.Contains("disabled") || Regex.IsMatch(type, "submit|image|button|file")
-                        || Regex.IsMatch(type, "checkbox|radio") && !tag.Contains("checked")) continue;
-                    form[name] = Attr(tag, "value");
-                }
-                foreach (Match select in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-                {
-                    var options = Regex.Matches(select.Groups[2].Value, "<option[^>]*>").Cast<Match>().Select(m => m.Value).ToList();
-                    string chosen = options.FirstOrDefault(o => o.Contains("selected")) ?? options.FirstOrDefault();
-                    if (chosen != null) form[WebUtility.HtmlDecode(select.Groups[1].Value)] = Attr(chosen, "value");
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[WebUtility.HtmlDecode(area.Groups[1].Value)] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (var value in values ?? new Dictionary<string, string>())
-                {
-                    string name = form.Keys.FirstOrDefault(k => k.EndsWith(value.Key)) ?? value.Key;
-                    if (value.Value == null) form.Remove(name); else form[name] = value.Value;
-                }
-                string buttonName = Regex.Match(Body, "name=\"([^\"]*" + Regex.Escape(button.Replace(".x", "")) + ")\"").Groups[1].Value;
-                if (button.EndsWith(".x")) { form[buttonName + ".x"] = "1"; form[buttonName + ".y"] = "1"; }
-                else form[buttonName] = "1";
-                var action = new Uri(Url, WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value));
-                HttpContent content = new FormUrlEncodedContent(form);
-                if (file != null)
-                {
-                    var multipart = new MultipartFormDataContent();
-                    foreach (var field in form) multipart.Add(new StringContent(field.Value, Encoding.UTF8), field.Key);
-                    multipart.Add(new ByteArrayContent(file), Attr(Regex.Match(Body, "<input[^>]*type=\"file\"[^>]*>").Value, "name"), fileName);
-                    content = multipart;
-                }
-                return Send(new HttpRequestMessage(HttpMethod.Post, action) { Content = content });
-            }
-
-            string Send(HttpRequestMessage request)
-            {
-                Url = request.RequestUri;
-                Response = http.SendAsync(request).Result;
-                Body = Encoding.UTF8.GetString(Response.Content.ReadAsByteArrayAsync().Result);
-                return Body;
-            }
-
-            static string Attr(string tag, string name) =>
-                WebUtility.HtmlDecode(Regex.Match(tag, "\\b" + name + "=\"([^\"]*)\"").Groups[1].Value);
-        }
-
-        static Browser SignedIn(string id, string password)
-        {
-            var browser = new Browser();
-            browser.Get(LoginPage);
-            browser.Post("btnLogin", new Dictionary<string, string> { { "txtLoginID", id }, { "txtLoginPassword", password } });
-            Assert.Equal(HttpStatusCode.Found, browser.Response.StatusCode);
-            return browser;
-        }
-
-        static bool IsGif(byte[] bytes) => Encoding.ASCII.GetString(bytes, 0, 4) == "GIF8";
 
         [Fact]
         public void LoginModule_RefusesAWrongPassword_SignsIn_AndMakesTheWelcomeImage()
         {
-            var browser = new Browser();
-            browser.Get(LoginPage);
-            browser.Post("btnLogin", new Dictionary<string, string> { { "txtLoginID", "member" }, { "txtLoginPassword", "wrong" } });
+            var browser = new Client();
+            browser.LogIn(LoginPage, "member", "wrong");
             Assert.Contains("alert('입력하신 ID나 비밀번호가 맞지 안습니다.')", browser.Body);
 
-            browser = SignedIn("member", "member");
+            browser = new Client().SignIn("member");
             Assert.Equal("/", browser.Location);
             string home = browser.Get(Home);
             Assert.Contains("<img src='/User/UserDir/Users1/member/Welcome.gif'", home);
@@ -108,47 +32,30 @@ namespace Enterprise.Tests
         [Fact]
         public void LoginBox_SignsInAndOut()
         {
-            var browser = new Browser();
+            var browser = new Client();
             browser.Get(Home);
-            browser.Post("rolingbtnLogin.x", new Dictionary<string, string> { { "txtLoginID1", "admin" }, { "txtLoginPassword1", "nimda" } });
+            browser.Click("rolingbtnLogin", set: new Dictionary<string, string> { { "txtLoginID1", "admin" }, { "txtLoginPassword1", "nimda" } });
             Assert.Contains("맞지 안습니다", browser.Body);
 
             browser.Get(Home);
-            browser.Post("rolingbtnLogin.x", new Dictionary<string, string> { { "txtLoginID1", "admin" }, { "txtLoginPassword1", "admin" } });
+            browser.Click("rolingbtnLogin", set: new Dictionary<string, string> { { "txtLoginID1", "admin" }, { "txtLoginPassword1", "admin" } });
             Assert.Equal("/Default.aspx", browser.Location);
             Assert.Contains("/User/UserDir/Users1/admin/Welcome.gif", browser.Get(Home));
 
-            browser.Post("rolingbtnLogout.x");
+            browser.Click("rolingbtnLogout");
             Assert.Equal(Home, browser.Location);
             Assert.Contains("txtLoginID1", browser.Get(Home));
             Assert.DoesNotContain("Welcome.gif", browser.Body);
         }
-
-        /// <summary>A resident number (주민번호) with a right check digit, unique enough for a run.</summary>
-        static string[] Joomin(Random random)
-        {
-            string digits = string.Format("{0:00}{1:00}{2:00}1{3:00000}", random.Next(50, 100), random.Next(1, 13), random.Next(1, 29), random.Next(100000));
-            int[] weights = { 2, 3, 4, 5, 6, 7, 8, 9, 2, 3, 4, 5 };
-            int sum = digits.Select((c, i) => (c - '0') * weights[i]).Sum();
-            return new[] { digits.Substring(0, 6), digits.Substring(6) + (11 - sum % 11) % 10 };
-        }
-
-        static Dictionary<string, string> JoinForm(string id, string[] joomin) => new Dictionary<string, string>
-        {
-            { "txtUserID", id }, { "txtName", "시험" }, { "txtPassword", "pw" + id }, { "txtPasswordConfirm", "pw" + id },
-            { "txtEmail", id + "@127.0.0.1" }, { "txtJoomin1", joomin[0] }, { "txtJoomin2", joomin[1] },
-            { "drpdnlstYear", "1980" }, { "drpdnlstMonth", "5" }, { "drpdnlstDay", "6" }, { "txtPhone", "02-111-2222" },
-            { "txtZip1", "135" }, { "txtZip2", "080" }, { "txtAddress1", "서울시 강남구 역삼동" }, { "txtAddress2", "1번지" },
-        };
 
         [Fact]
         public void Joining_AddsAUser_WhoChangesTheirOwnDetails()
         {
             var random = new Random();
             string id = "t" + random.Next(1000000, 9999999);
-            var browser = new Browser();
+            var browser = new Client();
             browser.Get(JoinPage);
-            browser.Post("btnSubmit", JoinForm(id, Joomin(random)));
+            browser.Post(JoinForm(id, Joomin(random)));
             Assert.Equal(Home + "?pageid=1", browser.Location);
             Assert.Contains("/User/UserDir/Users1/" + id + "/Welcome.gif", browser.Get(Home));
 
@@ -156,11 +63,11 @@ namespace Enterprise.Tests
             string form = browser.Get(JoinPage);
             Assert.Matches("value=\"" + id + "\"[^>]*disabled", form);
             Assert.Contains("value=\"02-111-2222\"", form);
-            browser.Post("btnSubmit", new Dictionary<string, string> { { "txtName", "바뀐이름" }, { "txtPhone", "02-333-4444" } });
+            browser.Post(new Dictionary<string, string> { { "txtName", "바뀐이름" }, { "txtPhone", "02-333-4444" }, { "btnSubmit", "1" } });
             Assert.Equal(Home + "?pageid=1", browser.Location);
             Assert.Contains("value=\"02-333-4444\"", browser.Get(JoinPage));
             Assert.Contains("value=\"바뀐이름\"", browser.Body);
-            SignedIn(id, "pw" + id);
+            new Client().SignIn(id, "pw" + id);
         }
 
         [Fact]
@@ -168,18 +75,18 @@ namespace Enterprise.Tests
         {
             var random = new Random();
             string[] joomin = Joomin(random);
-            var browser = new Browser();
+            var browser = new Client();
             browser.Get(JoinPage);
-            browser.Post("btnSubmit", JoinForm("member", joomin));
+            browser.Post(JoinForm("member", joomin));
             Assert.Contains("alert('이미 존제하는 ID입니다.')", browser.Body);
 
             browser.Get(JoinPage);
-            browser.Post("btnSubmit", JoinForm("t" + random.Next(1000000, 9999999), new[] { "800101", "1000008" }));
+            browser.Post(JoinForm("t" + random.Next(1000000, 9999999), new[] { "800101", "1000008" }));
             Assert.Contains("alert('이미 존제하는 주민번호 입니다.')", browser.Body);
 
             browser.Get(JoinPage);
             joomin[1] = joomin[1].Substring(0, 6) + (joomin[1][6] - '0' + 1) % 10;
-            browser.Post("btnSubmit", JoinForm("t" + random.Next(1000000, 9999999), joomin));
+            browser.Post(JoinForm("t" + random.Next(1000000, 9999999), joomin));
             Assert.Contains("alert('입력하신 정보가 올바르지 않습니다..')", browser.Body);
         }
 
@@ -208,19 +115,19 @@ namespace Enterprise.Tests
         public void Home_ShowsTheHotNews_WhichTheAdministratorEdits()
         {
             string news = "<b>PelvoRa</b>에 오신 것을 환영합니다.";
-            Assert.DoesNotContain("EditHotNews.aspx", SignedIn("member", "member").Get(Home));
-            var admin = SignedIn("admin", "admin");
+            Assert.DoesNotContain("EditHotNews.aspx", new Client().SignIn("member").Get(Home));
+            var admin = new Client().SignIn("admin");
             Assert.Contains("HotNewsContent\">" + news + "</div>", admin.Get(Home));
             Assert.Contains("href=\"/Home/Admin/EditHotNews.aspx\">편집</a>", admin.Body);
 
             admin.Get("/Home/Admin/EditHotNews.aspx");
-            admin.Post("btnSave", new Dictionary<string, string> { { "txtNewsContent", "<i>새 소식</i>" } });
+            admin.Post(new Dictionary<string, string> { { "txtNewsContent", "<i>새 소식</i>" }, { "btnSave", "1" } });
             Assert.Equal("/", admin.Location);
-            Assert.Contains("HotNewsContent\"><i>새 소식</i></div>", new Browser().Get(Home));
+            Assert.Contains("HotNewsContent\"><i>새 소식</i></div>", new Client().Get(Home));
 
             admin.Get("/Home/Admin/EditHotNews.aspx");
             Assert.Contains("&lt;i&gt;새 소식&lt;/i&gt;</textarea>", admin.Body);
-            admin.Post("btnSave", new Dictionary<string, string> { { "txtNewsContent", news } });
+            admin.Post(new Dictionary<string, string> { { "txtNewsContent", news }, { "btnSave", "1" } });
         }
 
         static string Fragment(string page) => Regex.Match(page, "datlstSkinBoard.*?</table>", RegexOptions.Singleline).Value;
@@ -228,7 +135,7 @@ namespace Enterprise.Tests
         [Fact]
         public void FragBoard_ShowsTheNewestPostsInEachTemplate_AsEditFragBoardSetsIt()
         {
-            var admin = SignedIn("admin", "admin");
+            var admin = new Client().SignIn("admin");
             string home = admin.Get(Home);
             Assert.Contains("href=\"" + EditFrag.Replace("&", "&amp;") + "\">편집</a>", home);
             try
@@ -239,34 +146,34 @@ namespace Enterprise.Tests
 
                 // 1: links to the content page, with writer and date; 2: also the content.
                 admin.Get(EditFrag);
-                admin.Post("btnSave", new Dictionary<string, string> { { "rdobtnlstFragBoardType", "1" } });
+                admin.Post(new Dictionary<string, string> { { "rdobtnlstFragBoardType", "1" }, { "btnSave", "1" } });
                 Assert.Equal("/", admin.Location);
-                string list = Fragment(new Browser().Get(Home));
+                string list = Fragment(new Client().Get(Home));
                 Assert.InRange(Regex.Matches(list, "<a href='/DesktopDefault.aspx\\?pageid=12&TableId=1&page=0&group0=\\d+:\\d+'>[^<]+</a>").Count, 3, 5);
                 Assert.Matches("- [^ ]+ \\(\\d{4}-\\d\\d-\\d\\d\\)", list);
                 Assert.DoesNotContain("#666666", list);
 
                 admin.Get(EditFrag);
                 Assert.Contains("value=\"1\" checked=\"checked\"", admin.Body);
-                admin.Post("btnSave", new Dictionary<string, string> { { "rdobtnlstFragBoardType", "2" } });
-                Assert.InRange(Regex.Matches(Fragment(new Browser().Get(Home)), "<font color=\"#666666\">").Count, 3, 5);
+                admin.Post(new Dictionary<string, string> { { "rdobtnlstFragBoardType", "2" }, { "btnSave", "1" } });
+                Assert.InRange(Regex.Matches(Fragment(new Client().Get(Home)), "<font color=\"#666666\">").Count, 3, 5);
 
                 // Removed: the module says it has no setting.
                 admin.Get(EditFrag);
-                admin.Post("btnRemoveSetting");
-                Assert.Contains("모듈에 대한 설정이 되지 않았습니다.", new Browser().Get(Home));
+                admin.Press("btnRemoveSetting");
+                Assert.Contains("모듈에 대한 설정이 되지 않았습니다.", new Client().Get(Home));
 
                 // Open at start: the first post opens once per browser session.
                 admin.Get(EditFrag);
-                admin.Post("btnSave", new Dictionary<string, string> { { "rdobtnlstFragBoardType", "0" }, { "chkboxOpenWindowAtStart", "on" } });
-                var guest = new Browser();
+                admin.Post(new Dictionary<string, string> { { "rdobtnlstFragBoardType", "0" }, { "chkboxOpenWindowAtStart", "on" }, { "btnSave", "1" } });
+                var guest = new Client();
                 Assert.Matches("__onloadFunctionArray = +new Array\\('OpenFragBoardChailWin", guest.Get(Home));
                 Assert.DoesNotContain("new Array('OpenFragBoardChailWin", guest.Get(Home));
             }
             finally
             {
                 admin.Get(EditFrag);
-                admin.Post("btnSave", new Dictionary<string, string> { { "drpdnlstBoardSelect", "1" }, { "rdobtnlstFragBoardType", "0" }, { "chkboxOpenWindowAtStart", null } });
+                admin.Post(new Dictionary<string, string> { { "drpdnlstBoardSelect", "1" }, { "rdobtnlstFragBoardType", "0" }, { "chkboxOpenWindowAtStart", null }, { "btnSave", "1" } });
             }
         }
 
@@ -284,38 +191,11 @@ namespace Enterprise.Tests
         [Fact]
         public void UserInfoView_ShowsTheAvatarAndNewMailOfTheSignedInUser()
         {
-            Assert.Contains("로그인하시면 아바타와 새 메일을 볼 수 있습니다.", new Browser().Get(Home));
-            string home = SignedIn("member", "member").Get(Home);
+            Assert.Contains("로그인하시면 아바타와 새 메일을 볼 수 있습니다.", new Client().Get(Home));
+            string home = new Client().SignIn("member").Get(Home);
             Assert.Contains("AvatarPlugIn1_tableOuter\" cellpadding=\"0\" bgcolor=\"\" cellspacing=\"0\" onclick=\"window.location.href=&#39;/DesktopDefault.aspx?pageid=72&#39;\"", home);
             Assert.Matches("새 메일 \\d+통<br>\\s*새 메세지 \\d+개", home);
             Assert.DoesNotContain("로그인하시면", home);
-        }
-
-        [Fact]
-        public void ShopOverImageManager_ListsAndUploadsOverlayImages_GifOrJpgOnly()
-        {
-            string name = "t" + new Random().Next(1000000, 9999999) + ".gif";
-            var browser = new Browser();
-            browser.Get("/Chapter20/ShopOverImageManager.aspx?kind=S");
-            Assert.Contains("<img src='/Shop/Images/Sale/Over1.gif'><br>Over1.gif", browser.Body);
-            try
-            {
-                // The name as Internet Explorer sends it: the whole path on the client.
-                byte[] gif = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACwAAAAAAQABAAACAkQBADs=");
-                browser.Post("btnImageUpload", null, gif, "C:\\My Pictures\\" + name.ToUpper());
-                Assert.Contains("<img src='/Shop/Images/Sale/" + name + "'><br>" + name, browser.Body);
-                Assert.True(IsGif(new HttpClient().GetByteArrayAsync(Web.PelvoRa + "Shop/Images/Sale/" + name).Result));
-            }
-            finally
-            {
-                string dir = AppDomain.CurrentDomain.BaseDirectory;
-                while (!System.IO.Directory.Exists(System.IO.Path.Combine(dir, "044_PelvoRa"))) dir = System.IO.Path.GetDirectoryName(dir);
-                System.IO.File.Delete(System.IO.Path.Combine(dir, "044_PelvoRa/src/Shop/Images/Sale/" + name));
-            }
-
-            browser.Get("/Chapter20/ShopOverImageManager.aspx?kind=B");
-            browser.Post("btnImageUpload", null, Encoding.ASCII.GetBytes("text"), "note.txt");
-            Assert.Contains("alert('Jpeg나 Gif 형식의 파일만 업로드 가능합니다.')", browser.Body);
         }
 
         [Fact]
@@ -349,13 +229,13 @@ namespace Enterprise.Tests
         [Fact]
         public void WebForm1_ValidatesItsTwoFields()
         {
-            var browser = new Browser();
+            var browser = new Client();
             browser.Get("/WebForm1.aspx");
-            browser.Post("Button1");
+            browser.Press("Button1");
             Assert.Contains("TextBox1을 입력하세요.", browser.Body);
             Assert.Contains("TextBox2를 입력하세요.", browser.Body);
 
-            browser.Post("Button1", new Dictionary<string, string> { { "TextBox1", "a" }, { "TextBox2", "b" } });
+            browser.Post(new Dictionary<string, string> { { "TextBox1", "a" }, { "TextBox2", "b" }, { "Button1", "1" } });
             Assert.StartsWith("포스트 백!", browser.Body);
             Assert.DoesNotContain("입력하세요.", browser.Body);
         }

@@ -2,10 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net;
-using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -14,99 +14,26 @@ namespace Enterprise.Tests
     {
         const string List = "/DesktopDefault.aspx?pageid=11", Content = "/DesktopDefault.aspx?pageid=12&TableId=1&page=0";
 
-        /// <summary>A browser that keeps cookies, shows redirects, and posts the form of the last page it got.</summary>
-        sealed class Client
+        /// <summary>Writes a post on board 1 (files by input id) and returns its ID and thread (from the board list).</summary>
+        static (string Id, string Group) Write(Client writer, string subject, string content, string format = "0", Dictionary<string, (string, byte[])> files = null)
         {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public HttpStatusCode Status;
-            public string Location, Body, Path;
-            public byte[] Bytes;
-            public HttpResponseMessage Response;
-
-            public string Get(string path, string referer = null)
-            {
-                var request = new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/'));
-                if (referer != null) request.Headers.Referrer = new Uri(Web.PelvoRa + referer.TrimStart('/'));
-                Path = path;
-                return Send(request);
-            }
-
-            string Send(HttpRequestMessage request)
-            {
-                Response = http.SendAsync(request).Result;
-                Status = Response.StatusCode;
-                Location = Response.Headers.Location?.OriginalString;
-                Bytes = Response.Content.ReadAsByteArrayAsync().Result;
-                return Body = Encoding.UTF8.GetString(Bytes);
-            }
-
-            /// <summary>The name of the form field whose name ends with <paramref name="id"/> (the n-th of them).</summary>
-            public string Name(string id, int n = 0) => Regex.Matches(Body, "name=\"([^\"]*\\$" + id + ")\"")[n].Groups[1].Value;
-
-            /// <summary>Posts the page's form with its inputs as a browser fills them, changed by <paramref name="set"/>.</summary>
-            public string Post(Dictionary<string, string> set, Dictionary<string, (string, byte[])> files = null)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Regex.Match(tag, "name=\"([^\"]*)\"").Groups[1].Value;
-                    string type = Regex.Match(tag, "type=\"([^\"]*)\"").Groups[1].Value;
-                    if (name == "" || type == "submit" || type == "button" || type == "image" || type == "file") continue;
-                    if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
-                    form[name] = WebUtility.HtmlDecode(Regex.Match(tag, "value=\"([^\"]*)\"").Groups[1].Value);
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[area.Groups[1].Value] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (var pair in set)
-                    if (pair.Value == null) form.Remove(pair.Key); else form[pair.Key] = pair.Value;
-                var content = new MultipartFormDataContent();
-                foreach (var pair in form) content.Add(new StringContent(pair.Value), pair.Key);
-                foreach (var file in files ?? new Dictionary<string, (string, byte[])>())
-                    content.Add(new ByteArrayContent(file.Value.Item2), file.Key, file.Value.Item1);
-                string action = WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value);
-                if (!action.StartsWith("/")) action = Path.Substring(0, Path.Split('?')[0].LastIndexOf('/') + 1) + action;
-                return Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + action.TrimStart('/')) { Content = content });
-            }
-
-            public Client SignIn(string id)
-            {
-                Get("/DesktopDefault.aspx?pageid=2");
-                Post(new Dictionary<string, string> { [Name("txtLoginID")] = id, [Name("txtLoginPassword")] = id, [Name("btnLogin")] = "로그인" });
-                Assert.Equal(HttpStatusCode.Found, Status);
-                return this;
-            }
-
-            /// <summary>Writes a post on board 1 (files by input id) and returns its ID and thread (from the board list).</summary>
-            public (string Id, string Group) Write(string subject, string content, string format = "0", Dictionary<string, (string, byte[])> files = null)
-            {
-                Get("/DesktopDefault.aspx?pageid=13&TableId=1");
-                Post(new Dictionary<string, string> { [Name("txtSubject")] = subject, [Name("txtContent")] = content, [Name("rdobtnFormat")] = format, [Name("btnWrite")] = "글쓰기" },
-                    files?.ToDictionary(f => Name(f.Key), f => f.Value));
-                Assert.Equal(List, Location);
-                Match m = Regex.Match(Get(List + "&firstAcc=true"), "group0=(\\d+):(\\d+)'>" + Regex.Escape(subject) + "<");
-                Assert.True(m.Success, subject);
-                return (m.Groups[2].Value, m.Groups[1].Value);
-            }
-
-            /// <summary>Presses a button of the n-th post shown on the content page.</summary>
-            public void Press(string button, int n = 0) => Post(new Dictionary<string, string> { [Name(button, n)] = "x" });
-
-            /// <summary>Deletes the n-th post shown, as the confirmed delete button does (a postback of lnkbtnDelete).</summary>
-            public void Delete(int n = 0) =>
-                Post(new Dictionary<string, string> { ["__EVENTTARGET"] = Regex.Matches(Body, "__doPostBack\\(&#39;([^&]*lnkbtnDelete)&#39;")[n].Groups[1].Value });
+            writer.Get("/DesktopDefault.aspx?pageid=13&TableId=1");
+            writer.Post(new Dictionary<string, string> { ["txtSubject"] = subject, ["txtContent"] = content, ["rdobtnFormat"] = format, ["btnWrite"] = "글쓰기" }, files);
+            Assert.Equal(List, writer.Location);
+            Match m = Regex.Match(writer.Get(List + "&firstAcc=true"), "group0=(\\d+):(\\d+)'>" + Regex.Escape(subject) + "<");
+            Assert.True(m.Success, subject);
+            return (m.Groups[2].Value, m.Groups[1].Value);
         }
 
-        static string Tag() => Guid.NewGuid().ToString("N").Substring(0, 8);
-
-        static string[] Rows(string body) =>
-            Regex.Matches(body, "group0=\\d+:\\d+'>([^<]*)</a>").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
+        /// <summary>Deletes the n-th post shown, as the confirmed delete button does (a postback of lnkbtnDelete).</summary>
+        static void Delete(Client client, int n = 0) => client.PostBack(client.Link("lnkbtnDelete", n));
 
         [Fact]
         public void List_PagesAndStacksSearchConditions()
         {
             string tag = Tag();
             var member = new Client().SignIn("member");
-            for (int i = 1; i <= 11; i++) member.Write("p" + tag + " " + i, "글 " + i + (i == 7 ? " seven" : ""));
+            for (int i = 1; i <= 11; i++) Write(member, "p" + tag + " " + i, "글 " + i + (i == 7 ? " seven" : ""));
 
             var guest = new Client();
             guest.Get(List);
@@ -141,8 +68,8 @@ namespace Enterprise.Tests
         {
             var member = new Client().SignIn("member");
             string tag = Tag();
-            var first = member.Write("a" + tag, "첫째 줄\n<둘째>");
-            var other = member.Write("b" + tag, "다른 글");
+            var first = Write(member, "a" + tag, "첫째 줄\n<둘째>");
+            var other = Write(member, "b" + tag, "다른 글");
             // The list's check boxes lead to one content page for several threads (group0, group1, ...).
             string body = new Client().Get(Content + "&group0=" + first.Group + ":" + first.Id + "&group1=" + other.Group + ":" + other.Id);
             Assert.Contains(">a" + tag + "</span>", body);
@@ -160,7 +87,7 @@ namespace Enterprise.Tests
             var member = new Client().SignIn("member");
             byte[] gif = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==");
             string subject = "h" + Tag();
-            var post = member.Write(subject, "<p>그림 <img src=\"$$pic.gif$$\"></p>", "1", new Dictionary<string, (string, byte[])>
+            var post = Write(member, subject, "<p>그림 <img src=\"$$pic.gif$$\"></p>", "1", new Dictionary<string, (string, byte[])>
                 { ["File1"] = ("pic.gif", gif), ["File2"] = ("notes.txt", Encoding.UTF8.GetBytes("안녕")) });
             Assert.Contains("alt=\"file\"", member.Body);
 
@@ -202,8 +129,8 @@ namespace Enterprise.Tests
         {
             var member = new Client().SignIn("member");
             string tag = Tag();
-            var post = member.Write("r" + tag, "질문");
-            member.Write("s" + tag, "다음 글");
+            var post = Write(member, "r" + tag, "질문");
+            Write(member, "s" + tag, "다음 글");
             member.Get(Content + "&group0=" + post.Group + ":" + post.Id);
             member.Press("btnReply");
             Assert.StartsWith("/DesktopDefault.aspx?pageid=15&id=" + post.Id + "&page=0&TableId=1&before=", member.Location);
@@ -224,7 +151,7 @@ namespace Enterprise.Tests
         {
             var member = new Client().SignIn("member");
             string subject = "e" + Tag();
-            var post = member.Write(subject, "처음", "0", new Dictionary<string, (string, byte[])> { ["File1"] = ("a.txt", new byte[] { 97 }) });
+            var post = Write(member, subject, "처음", "0", new Dictionary<string, (string, byte[])> { ["File1"] = ("a.txt", new byte[] { 97 }) });
             Func<bool, string, string> edit = (delete, file) =>
             {
                 member.Get(Content + "&group0=" + post.Group + ":" + post.Id);
@@ -245,7 +172,7 @@ namespace Enterprise.Tests
             Assert.Contains(">c.txt(1)</a>", replaced);
 
             // Another writer's post: the edit button is off, and the edit page sends the member back.
-            var admins = new Client().SignIn("admin").Write("x" + Tag(), "관리자 글");
+            var admins = Write(new Client().SignIn("admin"), "x" + Tag(), "관리자 글");
             Assert.Contains("value=\"수정\" disabled=\"disabled\"", member.Get(Content + "&group0=" + admins.Group + ":" + admins.Id));
             member.Get("/DesktopDefault.aspx?pageid=14&id=" + admins.Id + "&page=0&TableId=1");
             Assert.Contains("alert('수정할 수 있는 권한이 없습니다.');", member.Body);
@@ -256,7 +183,7 @@ namespace Enterprise.Tests
         {
             var member = new Client().SignIn("member");
             string tag = Tag();
-            var post = member.Write("d" + tag, "지울 글");
+            var post = Write(member, "d" + tag, "지울 글");
             member.Get(Content + "&group0=" + post.Group + ":" + post.Id);
             member.Press("btnReply");
             member.Get(member.Location);
@@ -264,13 +191,13 @@ namespace Enterprise.Tests
             string reply = Regex.Match(member.Get(List + "&firstAcc=true"), "group0=" + post.Group + ":(\\d+)'>\\[Re\\]").Groups[1].Value;
 
             member.Get(Content + "&group0=" + post.Group + ":" + post.Id + "," + reply);
-            member.Delete(0);
+            Delete(member, 0);
             Assert.Contains("alert('딸린글이 있어서 지울수가 없습니다.');", member.Body);
             member.Get(Content + "&group0=" + post.Group + ":" + post.Id + "," + reply);
-            member.Delete(1);
+            Delete(member, 1);
             Assert.Equal(Content + "&group0=" + post.Group + ":" + post.Id + "&", member.Location);
             member.Get(member.Location);
-            member.Delete(0);
+            Delete(member, 0);
             Assert.Equal(List + "&page=0&TableId=1", member.Location);
             Assert.DoesNotContain("d" + tag, member.Get(List + "&firstAcc=true"));
         }
@@ -278,7 +205,7 @@ namespace Enterprise.Tests
         [Fact]
         public void VisitCount_GoesUpOnceForEachVisitFromTheList()
         {
-            var post = new Client().SignIn("member").Write("v" + Tag(), "조회");
+            var post = Write(new Client().SignIn("member"), "v" + Tag(), "조회");
             var guest = new Client();
             Func<string> viewed = () => Regex.Match(guest.Get(Content + "&group0=" + post.Group + ":" + post.Id), "lblViewed_0\">(\\d+)<").Groups[1].Value;
             guest.Get(List);

@@ -3,10 +3,9 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Http;
-using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -16,86 +15,16 @@ namespace Enterprise.Tests
         const string MyPage = "/DesktopDefault.aspx?pageid=70", Messages = "/DesktopDefault.aspx?pageid=71",
             AvatarPage = "/DesktopDefault.aspx?pageid=72", AdminList = "/Avatar/EditModules/AvatarAdminList.aspx";
 
-        /// <summary>A browser that keeps cookies, shows redirects, and posts the form of the last page it got.</summary>
-        sealed class Client
+        /// <summary>Opens the plan popup of a day and presses Save (with a note) or Delete (note null).</summary>
+        static string Plan(Client member, DateTime day, string note)
         {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public HttpStatusCode Status;
-            public string Location, Body, Path;
-
-            public string Get(string path, string referer = null)
-            {
-                var request = new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/'));
-                if (referer != null) request.Headers.Referrer = new Uri(Web.PelvoRa + referer.TrimStart('/'));
-                Path = path;
-                return Send(request);
-            }
-
-            string Send(HttpRequestMessage request)
-            {
-                HttpResponseMessage response = http.SendAsync(request).Result;
-                Status = response.StatusCode;
-                Location = response.Headers.Location?.OriginalString;
-                return Body = Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
-            }
-
-            /// <summary>The name of the (n-th) form field whose id is <paramref name="id"/>, inside naming containers or not.</summary>
-            public string Name(string id, int n = 0) => Regex.Matches(Body, "name=\"((?:[^\"]*\\$)?" + id + ")\"")[n].Groups[1].Value;
-
-            /// <summary>The target of the (n-th) postback link whose id ends with <paramref name="id"/>.</summary>
-            public string Link(string id, int n = 0) => Regex.Matches(Body, "__doPostBack\\((?:&#39;|')([^&']*" + Regex.Escape(id) + ")(?:&#39;|')")[n].Groups[1].Value;
-
-            /// <summary>Posts the page's form with its inputs as a browser fills them, changed by <paramref name="set"/>.</summary>
-            public string Post(Dictionary<string, string> set, Dictionary<string, byte[]> files = null)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Regex.Match(tag, "name=\"([^\"]*)\"").Groups[1].Value;
-                    string type = Regex.Match(tag, "type=\"([^\"]*)\"").Groups[1].Value;
-                    if (name == "" || type == "submit" || type == "button" || type == "file") continue;
-                    if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
-                    form[name] = WebUtility.HtmlDecode(Regex.Match(tag, "value=\"([^\"]*)\"").Groups[1].Value);
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[area.Groups[1].Value] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (Match select in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-                    form[select.Groups[1].Value] = Regex.Match(select.Groups[2].Value,
-                        select.Value.Contains("selected=") ? "<option selected=\"selected\" value=\"([^\"]*)\"" : "<option value=\"([^\"]*)\"").Groups[1].Value;
-                foreach (var pair in set) form[pair.Key] = pair.Value;
-                var content = new MultipartFormDataContent();
-                foreach (var pair in form) content.Add(new StringContent(pair.Value), pair.Key);
-                foreach (var file in files ?? new Dictionary<string, byte[]>())
-                    content.Add(new ByteArrayContent(file.Value), file.Key, "upload.gif");
-                string action = WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value);
-                if (!action.StartsWith("/")) action = Path.Substring(0, Path.Split('?')[0].LastIndexOf('/') + 1) + action;
-                return Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + action.TrimStart('/')) { Content = content });
-            }
-
-            /// <summary>Presses a postback link (LinkButton, calendar, pager).</summary>
-            public string PostBack(string target, string argument = "") =>
-                Post(new Dictionary<string, string> { ["__EVENTTARGET"] = target, ["__EVENTARGUMENT"] = argument });
-
-            public Client SignIn(string id)
-            {
-                Get("/DesktopDefault.aspx?pageid=2");
-                Post(new Dictionary<string, string> { [Name("txtLoginID")] = id, [Name("txtLoginPassword")] = id, [Name("btnLogin")] = "로그인" });
-                Assert.Equal(HttpStatusCode.Found, Status);
-                return this;
-            }
-
-            /// <summary>Opens the plan popup of a day and presses Save (with a note) or Delete (note null).</summary>
-            public string Plan(DateTime day, string note)
-            {
-                Get("/MyPage/DailyPlanInput.aspx?date=" + day.ToString("yyyy-MM-dd") + "&identity=" + day.ToString("yyyy-MM"));
-                return note == null ? Post(new Dictionary<string, string> { ["btnDelete"] = "삭제" })
-                    : Post(new Dictionary<string, string> { ["txtNote"] = note, ["btnSave"] = "저장" });
-            }
-
-            /// <summary>The avatar layers drawn by AvatarPlugIn: "z-index image" each.</summary>
-            public string[] Layers() => Regex.Matches(Body, "z-index:(\\d+)'><img id=layerimgl1 src='([^']*)'")
-                .Cast<Match>().Select(m => m.Groups[1].Value + " " + m.Groups[2].Value).ToArray();
+            member.Get("/MyPage/DailyPlanInput.aspx?date=" + day.ToString("yyyy-MM-dd") + "&identity=" + day.ToString("yyyy-MM"));
+            return member.Post(note == null ? new Dictionary<string, string> { ["btnDelete"] = "삭제" } : new Dictionary<string, string> { ["txtNote"] = note, ["btnSave"] = "저장" });
         }
+
+        /// <summary>The avatar layers drawn by AvatarPlugIn: "z-index image" each.</summary>
+        static string[] Layers(string body) => Regex.Matches(body, "z-index:(\\d+)'><img id=layerimgl1 src='([^']*)'")
+            .Cast<Match>().Select(m => m.Groups[1].Value + " " + m.Groups[2].Value).ToArray();
 
         /// <summary>A quote in a postback link, as ASP.NET writes it there.</summary>
         const string Q = "(?:'|&#39;)";
@@ -103,21 +32,12 @@ namespace Enterprise.Tests
         /// <summary>Text as the page shows it (HtmlEncode, lines with br).</summary>
         static string Encode(string text) => text.Replace("<", "&lt;").Replace(">", "&gt;").Replace("\n", "<br>");
 
-        static string Tag() => Guid.NewGuid().ToString("N").Substring(0, 8);
-
-        static string Src(string path)
-        {
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
-                if (Directory.Exists(System.IO.Path.Combine(dir.FullName, "044_PelvoRa/src"))) return System.IO.Path.Combine(dir.FullName, "044_PelvoRa/src" + path);
-            throw new DirectoryNotFoundException(path);
-        }
-
         [Fact]
         public void MyPageMain_ShowsTheAvatarTodaysPlanMailCountsAndSpace()
         {
             var member = new Client().SignIn("member");
             string note = "오늘 <" + Tag() + ">\n두 줄";
-            member.Plan(DateTime.Today, note);
+            Plan(member, DateTime.Today, note);
 
             member.Get(MyPage);
             Assert.Equal(HttpStatusCode.OK, member.Status);
@@ -125,7 +45,7 @@ namespace Enterprise.Tests
             Assert.Contains("lblTodayPlan\">" + Encode(note) + "</span>", member.Body);
             // The member has chosen no items: the default avatar (category 1), in layers, links to the avatar page.
             Assert.Equal(new[] { "30 /Avatar/ImageSource/Pos30/item1.gif", "41 /Avatar/ImageSource/Pos40/item1.gif",
-                "50 /Avatar/ImageSource/Pos60/item1.gif", "51 /Avatar/ImageSource/Pos50/item1.gif" }, member.Layers());
+                "50 /Avatar/ImageSource/Pos60/item1.gif", "51 /Avatar/ImageSource/Pos50/item1.gif" }, Layers(member.Body));
             Assert.Contains("onclick=\"window.location.href=&#39;" + AvatarPage + "&#39;\"", member.Body);
             // Mail counts of the three boxes and the space, from issue 21's webmail data (20 MB: MailLimitSize).
             Assert.Equal(3, Regex.Matches(member.Body, "안 읽은 메일 \\d+ / 전체 \\d+").Count);
@@ -140,8 +60,8 @@ namespace Enterprise.Tests
             var member = new Client().SignIn("member");
             DateTime first = new DateTime(DateTime.Today.Year, DateTime.Today.Month, 1), second = first.AddDays(1);
             string note = "달력 " + Tag();
-            member.Plan(first, note);
-            member.Plan(second, null);
+            Plan(member, first, note);
+            Plan(member, second, null);
 
             member.Get(MyPage);
             Assert.Matches("<td class=\"planExist\"[^>]*OpenDailyPlanInut\\(&#39;" + first.ToString("yyyy-MM-dd") + "&#39;\\)", member.Body);
@@ -160,18 +80,18 @@ namespace Enterprise.Tests
         {
             var member = new Client().SignIn("member");
             DateTime day = DateTime.Today.AddDays(40);
-            member.Plan(day, null);
+            Plan(member, day, null);
 
             member.Get("/MyPage/DailyPlanInput.aspx?date=" + day.ToString("yyyy-MM-dd") + "&identity=x");
             Assert.Contains(day.ToString("yyyy년 MM월 dd일"), member.Body);
             Assert.DoesNotContain("btnDelete", member.Body);
 
-            member.Plan(day, "첫 \"계획\"");
+            Plan(member, day, "첫 \"계획\"");
             Assert.Contains("openerIdentity = \"" + day.ToString("yyyy-MM") + "\";", member.Body);
             Assert.Contains("dailyPlanNote =\"" + day.ToString("yyyy-MM-dd") + "<br><br>첫 &quot;계획&quot;\";", member.Body);
             Assert.Contains("SetOpener(true);", member.Body);
 
-            member.Plan(day, "바꾼 계획");
+            Plan(member, day, "바꾼 계획");
             Assert.Contains(">바꾼 계획</textarea>", member.Get("/MyPage/DailyPlanInput.aspx?date=" + day.ToString("yyyy-MM-dd") + "&identity=x"));
             Assert.Contains("name=\"btnDelete\"", member.Body);
 
@@ -251,7 +171,7 @@ namespace Enterprise.Tests
                 Assert.Equal(MyPage, admin.Location);
                 admin.Get(MyPage);
                 Assert.Equal(new[] { "25 /Avatar/ImageSource/Pos10/item1.gif", "30 /Avatar/ImageSource/Pos30/item1.gif",
-                    "41 /Avatar/ImageSource/Pos40/item2.gif", "71 /Avatar/ImageSource/Pos70/item1.gif", "82 /Avatar/ImageSource/Pos80/item1.gif" }, admin.Layers());
+                    "41 /Avatar/ImageSource/Pos40/item2.gif", "71 /Avatar/ImageSource/Pos70/item1.gif", "82 /Avatar/ImageSource/Pos80/item1.gif" }, Layers(admin.Body));
             }
             finally
             {
@@ -276,7 +196,7 @@ namespace Enterprise.Tests
             member.Get("/DesktopDefault.aspx?pageid=12&TableId=1&page=0&" + post.Groups[1].Value);
             Assert.Equal(new[] { "30 /Avatar/ImageSource/Pos30/item1.gif", "41 /Avatar/ImageSource/Pos40/item1.gif",
                 "50 /Avatar/ImageSource/Pos60/item1.gif", "51 /Avatar/ImageSource/Pos50/item1.gif",
-                "35 /Avatar/ImageSource/Expression/exp2.gif" }, member.Layers());
+                "35 /Avatar/ImageSource/Expression/exp2.gif" }, Layers(member.Body));
         }
 
         [Fact]
@@ -295,7 +215,7 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["txtItemName"] = name, ["drpdnlstPosition"] = "80", ["drpdnlstCategory"] = "4",
                 ["txtCost"] = "", ["txtThumbnailImage"] = "/Avatar/ImageSource/Pos80/item1.gif", ["rdobtnlstSex"] = "2",
                 ["rdobtnlstFrontLayerPos"] = "3", ["rdobtnlstBackLayerPos"] = "2", ["chkboxlstDependPosition$1"] = "40",
-                ["__EVENTTARGET"] = "lnkbtnUpdate" }, new Dictionary<string, byte[]> { ["fileFrontImage"] = gif, ["fileBackImage"] = gif });
+                ["__EVENTTARGET"] = "lnkbtnUpdate" }, new Dictionary<string, (string, byte[])> { ["fileFrontImage"] = ("upload.gif", gif), ["fileBackImage"] = ("upload.gif", gif) });
             Assert.Equal(AdminList, admin.Location);
 
             // The list's last page holds the new item with its two images.
@@ -323,7 +243,7 @@ namespace Enterprise.Tests
                 Assert.Matches("chkboxlstDependPosition\\$1\" checked=\"checked\" value=\"40\"|chkboxlstDependPosition\\$1\" value=\"40\" checked=\"checked\"", admin.Body);
                 admin.Post(new Dictionary<string, string> { [admin.Name("txtItemName")] = name + "!", [admin.Name("txtCost")] = "70",
                     [admin.Name("chkboxFrontUpdate")] = "on", ["__EVENTTARGET"] = admin.Link("lnkbtnUpdate") },
-                    new Dictionary<string, byte[]> { [admin.Name("fileFrontImage")] = gif.Concat(new byte[] { 0 }).ToArray() });
+                    new Dictionary<string, (string, byte[])> { ["fileFrontImage"] = ("upload.gif", gif.Concat(new byte[] { 0 }).ToArray()) });
                 Assert.Contains(name + "! (위치 80, 분류 4, 70원)", admin.Body);
                 Assert.Equal(gif.Length + 1, new FileInfo(Src(front)).Length);
                 Assert.Matches("src='" + back + "' border=\"0\" alt='22'", admin.Body);

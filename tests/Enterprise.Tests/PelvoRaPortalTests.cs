@@ -1,12 +1,12 @@
 using System;
 using System.Collections.Generic;
-using System.IO;
+using System.Data.SqlClient;
+using System.Linq;
 using System.Net;
-using System.Net.Http;
-using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -15,73 +15,11 @@ namespace Enterprise.Tests
     {
         const string Desktop = "Mozilla/5.0 (X11; Linux x86_64; rv:100.0) Gecko/20100101 Firefox/100.0";
         const string Mobile = "Nokia6600/1.0 (4.09.1) SymbianOS/7.0s Series60/2.0 Profile/MIDP-2.0 Configuration/CLDC-1.0";
-        const string LoginPage = "/DesktopDefault.aspx?pageid=2";
-
-        /// <summary>A browser that keeps cookies and shows redirects instead of following them.</summary>
-        sealed class Client
-        {
-            readonly HttpClient http;
-            public HttpStatusCode Status;
-            public string Location, Body;
-
-            public Client(string userAgent = Desktop)
-            {
-                http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-                http.DefaultRequestHeaders.TryAddWithoutValidation("User-Agent", userAgent);
-            }
-
-            public string Get(string path) => Send(new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/')));
-
-            public string Post(string path, Dictionary<string, string> form) =>
-                Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + path.TrimStart('/')) { Content = new FormUrlEncodedContent(form) });
-
-            string Send(HttpRequestMessage request)
-            {
-                HttpResponseMessage response = http.SendAsync(request).Result;
-                Status = response.StatusCode;
-                Location = response.Headers.Location?.OriginalString;
-                Body = Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
-                return Body;
-            }
-
-            /// <summary>Fills the login form of the page at <paramref name="path"/> and posts it.</summary>
-            public void SignIn(string path, string id, string password)
-            {
-                Get(path);
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string name = Regex.Match(input.Value, "name=\"([^\"]*)\"").Groups[1].Value;
-                    if (name == "" || input.Value.Contains("type=\"submit\"")) continue;
-                    form[name] = name.EndsWith("txtLoginID") ? id : name.EndsWith("txtLoginPassword") ? password
-                        : WebUtility.HtmlDecode(Regex.Match(input.Value, "value=\"([^\"]*)\"").Groups[1].Value);
-                }
-                form[Regex.Match(Body, "name=\"([^\"]*btnLogin)\"").Groups[1].Value] = "로그인";
-                Post(WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value), form);
-            }
-        }
-
-        static Client SignedIn(string id)
-        {
-            var client = new Client();
-            client.SignIn(LoginPage, id, id);
-            Assert.Equal(HttpStatusCode.Found, client.Status);
-            return client;
-        }
-
-        /// <summary>The markup of a template's pane, up to the next pane or the end of the form ("" when hidden).</summary>
-        static string Pane(string body, string pane)
-        {
-            int start = body.IndexOf("_" + pane + "\"");
-            if (start < 0) return "";
-            int end = body.IndexOf("Pane\"", start + pane.Length + 2);
-            return body.Substring(start, (end < 0 ? body.IndexOf("</form>", start) : end) - start);
-        }
 
         [Fact]
         public void Default_SendsDesktopBrowsersToDesktopDefaultAndMobileOnesToMobileDefault()
         {
-            var desktop = new Client();
+            var desktop = new Client(Desktop);
             desktop.Get("/");
             Assert.EndsWith("/DesktopDefault.aspx", desktop.Location);
 
@@ -92,29 +30,43 @@ namespace Enterprise.Tests
             Assert.Equal(HttpStatusCode.OK, mobile.Status);
         }
 
+        /// <summary>The query keys the site's own links to a page carry (the other pages take none): the board lists'
+        /// links and buttons (posts of db/PelvoRa.sql: lecture 1 and club notice 1 are admin's), the download list's
+        /// edit and review links, the club pages' links (club 1, admin's; its board 2), the shop's product links and
+        /// the admin page's badge links.</summary>
+        static readonly Dictionary<int, string> Keys = new Dictionary<int, string>
+        {
+            [12] = "&TableId=1&page=0&group0=1:1", [13] = "&TableId=1", [14] = "&id=1&page=0&TableId=1", [15] = "&id=1&page=0&TableId=1",
+            [22] = "&id=1", [23] = "&id=1&page=0", [31] = "&classId=1", [33] = "&clubId=1", [34] = "&clubId=1", [35] = "&clubId=1",
+            [36] = "&clubId=1&TableId=2", [37] = "&TableId=2&clubId=1&page=0&group0=1:1", [38] = "&TableId=2&clubId=1",
+            [39] = "&pid=1&page=0&clubId=1&TableId=2", [40] = "&pid=1&page=0&clubId=1&TableId=2",
+            [42] = "&TableId=2&page=0&group0=1:1", [43] = "&TableId=2", [44] = "&id=1&page=0&TableId=2", [45] = "&id=1&page=0&TableId=2",
+            [52] = "&prodId=1", [82] = "&kind=B",
+        };
+
         [Fact]
         public void EveryPageOfTheConfiguration_OpensWithItsTemplate()
         {
-            string sql = File.ReadAllText(FindUp("db/PelvoRa.sql"));
-            var templates = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(sql, @"\((\d+), '(\w+)', '/Templates/\w+\.ascx'\)"))
-                templates[m.Groups[1].Value] = m.Groups[2].Value;
-            var guest = new Client();
-            var admin = SignedIn("admin");
-            int pages = 0;
-            foreach (Match m in Regex.Matches(sql, @"\((\d+), \d+, \d+, '[^']+', (\d+), '([^']+)'\)"))
+            // Every page of the Pages table, as a guest where all users may see it, else as the administrator. The
+            // cart page (쇼핑장바구니) is left out: its module only alerts and ends the response (PelvoRaShopTests).
+            var pages = new List<(int Id, string Roles, string Template)>();
+            using (var cn = new SqlConnection("Server=127.0.0.1;Database=PelvoRa;User ID=sa;Password=;"))
             {
-                bool open = m.Groups[3].Value == "All Users;";
-                // Signed-in users' club pages fill the "my clubs" list with issue 17's Club_GetUserClubs.
-                if (!open && m.Groups[2].Value == "3") continue;
-                // Issue 20's product page needs ?prodId=, its badge page ?kind=, and its cart page only alerts.
-                if (m.Groups[1].Value == "52" || m.Groups[1].Value == "53" || m.Groups[1].Value == "82") continue;
-                string body = (open ? guest : admin).Get("/DesktopDefault.aspx?pageid=" + m.Groups[1].Value);
-                Assert.True(HttpStatusCode.OK == (open ? guest : admin).Status, "page " + m.Groups[1].Value);
-                Assert.Contains("class=\"" + templates[m.Groups[2].Value] + "\"", body);
-                pages++;
+                cn.Open();
+                var cmd = new SqlCommand("SELECT p.PageID, p.AuthorizedRoles, t.TemplateName FROM Pages p JOIN PageTemplates t ON t.TemplateID = p.TemplateID", cn);
+                using (SqlDataReader dr = cmd.ExecuteReader())
+                    while (dr.Read()) pages.Add((dr.GetInt32(0), dr.GetString(1), dr.GetString(2)));
             }
-            Assert.True(pages > 30);
+            var guest = new Client();
+            var admin = new Client().SignIn("admin");
+            foreach (var page in pages.Where(p => p.Id != 53))
+            {
+                var client = page.Roles.Contains("All Users") ? guest : admin;
+                string body = client.Get("/DesktopDefault.aspx?pageid=" + page.Id + (Keys.ContainsKey(page.Id) ? Keys[page.Id] : ""));
+                Assert.True(HttpStatusCode.OK == client.Status, "page " + page.Id);
+                Assert.Contains("class=\"" + page.Template + "\"", body);
+            }
+            Assert.True(pages.Count > 40);
         }
 
         [Fact]
@@ -131,7 +83,7 @@ namespace Enterprise.Tests
         {
             // The general menu of the admin page (관리메인) has CacheTime 5: after 5 s the first request renders it
             // (its controls keep view state), the next one writes the cached text (no controls, less view state).
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             Thread.Sleep(6000);
             string rendered = admin.Get("/DesktopDefault.aspx?pageid=80");
             string cached = admin.Get("/DesktopDefault.aspx?pageid=80");
@@ -150,11 +102,11 @@ namespace Enterprise.Tests
             string login = guest.Location;
             Assert.Equal(LoginPage + "&ReturnUrl=/DesktopDefault.aspx?pageid=70$x=1", login);
 
-            guest.SignIn(login, "member", "wrong");
+            guest.LogIn(login, "member", "wrong");
             Assert.Equal(HttpStatusCode.OK, guest.Status);
             Assert.Contains("맞지 안습니다", guest.Body);
 
-            guest.SignIn(login, "member", "member");
+            guest.LogIn(login, "member", "member");
             Assert.Equal("/DesktopDefault.aspx?pageid=70&x=1", guest.Location);
             guest.Get(guest.Location);
             Assert.Equal(HttpStatusCode.OK, guest.Status);
@@ -164,7 +116,7 @@ namespace Enterprise.Tests
         [Fact]
         public void MemberWithoutThePagesRoles_GetsAccessDenied()
         {
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             member.Get("/DesktopDefault.aspx?pageid=80");
             Assert.Equal("/Admin/AccessDenied.aspx", member.Location);
             member.Get("/DesktopDefault.aspx?pageid=81");
@@ -182,15 +134,8 @@ namespace Enterprise.Tests
         public void GeneralMenu_ShowsTheAdminLinkToTheAdministratorOnly()
         {
             Assert.DoesNotContain("hyplnkAdmin", new Client().Get(LoginPage));
-            Assert.DoesNotContain("hyplnkAdmin", SignedIn("member").Get(LoginPage));
-            Assert.Matches("hyplnkAdmin\" href=\"/DesktopDefault.aspx\\?pageid=80\">관리</a>", SignedIn("admin").Get(LoginPage));
-        }
-
-        static string FindUp(string path)
-        {
-            for (var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null; dir = dir.Parent)
-                if (File.Exists(Path.Combine(dir.FullName, path))) return Path.Combine(dir.FullName, path);
-            throw new FileNotFoundException(path);
+            Assert.DoesNotContain("hyplnkAdmin", new Client().SignIn("member").Get(LoginPage));
+            Assert.Matches("hyplnkAdmin\" href=\"/DesktopDefault.aspx\\?pageid=80\">관리</a>", new Client().SignIn("admin").Get(LoginPage));
         }
     }
 }

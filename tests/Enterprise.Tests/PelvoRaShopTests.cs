@@ -6,11 +6,10 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Http;
-using System.Net.Http.Headers;
 using System.Text;
 using System.Text.RegularExpressions;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -20,105 +19,18 @@ namespace Enterprise.Tests
         const string Main = "/DesktopDefault.aspx?pageid=50", List = "/DesktopDefault.aspx?pageid=51&indexId=";
         const string Detail = "/DesktopDefault.aspx?pageid=52&prodId=", Manage = "/Shop/Admin/ShopProductManage.aspx";
 
-        /// <summary>A browser that keeps cookies, shows redirects, and posts the form of the last page it got.</summary>
-        sealed class Client
-        {
-            public readonly CookieContainer Cookies = new CookieContainer();
-            readonly HttpClient http;
-            public HttpStatusCode Status;
-            public string Location, Body, Path;
-            public byte[] Bytes;
-
-            public Client() { http = new HttpClient(new HttpClientHandler { CookieContainer = Cookies, AllowAutoRedirect = false }); }
-
-            public string Get(string path, string referer = null)
-            {
-                var request = new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/'));
-                if (referer != null) request.Headers.Referrer = new Uri(Web.PelvoRa + referer.TrimStart('/'));
-                Path = path;
-                return Send(request);
-            }
-
-            string Send(HttpRequestMessage request)
-            {
-                HttpResponseMessage response = http.SendAsync(request).Result;
-                Status = response.StatusCode;
-                Location = response.Headers.Location?.OriginalString;
-                Bytes = response.Content.ReadAsByteArrayAsync().Result;
-                return Body = Encoding.UTF8.GetString(Bytes);
-            }
-
-            /// <summary>The n-th form field whose name is <paramref name="id"/> or ends with "$" + id.</summary>
-            public string Name(string id, int n = 0) => Regex.Matches(Body, "name=\"((?:[^\"]*\\$)?" + id + ")\"")[n].Groups[1].Value;
-
-            /// <summary>The n-th post-back target whose link text is <paramref name="text"/>.</summary>
-            public string Link(string text, int n = 0) => Regex.Matches(Body, "__doPostBack\\(&#39;([^&]*)&#39;,&#39;&#39;\\)\">" + text + "<")[n].Groups[1].Value;
-
-            /// <summary>Posts the page's form as a browser fills it, changed by <paramref name="set"/>.</summary>
-            public string Post(Dictionary<string, string> set, Dictionary<string, (string, byte[])> files = null)
-            {
-                var form = new Dictionary<string, string>();
-                var fileInputs = new List<string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Regex.Match(tag, "name=\"([^\"]*)\"").Groups[1].Value;
-                    string type = Regex.Match(tag, "type=\"([^\"]*)\"").Groups[1].Value;
-                    if (type == "file") fileInputs.Add(name);
-                    if (name == "" || type == "submit" || type == "button" || type == "image" || type == "file") continue;
-                    if ((type == "checkbox" || type == "radio") && !tag.Contains("checked")) continue;
-                    Match value = Regex.Match(tag, "value=\"([^\"]*)\"");
-                    form[name] = value.Success ? WebUtility.HtmlDecode(value.Groups[1].Value) : type == "checkbox" ? "on" : "";
-                }
-                foreach (Match select in Regex.Matches(Body, "<select name=\"([^\"]*)\".*?</select>", RegexOptions.Singleline))
-                {
-                    Match option = Regex.Match(select.Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                    if (!option.Success) option = Regex.Match(select.Value, "<option value=\"([^\"]*)\"");
-                    if (option.Success) form[select.Groups[1].Value] = WebUtility.HtmlDecode(option.Groups[1].Value);
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>\r?\n?(.*?)</textarea>", RegexOptions.Singleline))
-                    form[area.Groups[1].Value] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (var pair in set) form[pair.Key] = pair.Value;
-                var content = new MultipartFormDataContent();
-                foreach (var pair in form) content.Add(new StringContent(pair.Value), pair.Key);
-                foreach (string file in fileInputs)
-                {
-                    string id = file.Split('$').Last();
-                    var part = files != null && files.ContainsKey(id) ? files[id] : ("", new byte[0]);
-                    // As a browser sends a file input: an empty part with filename="" when no file is chosen.
-                    var data = new ByteArrayContent(part.Item2);
-                    data.Headers.ContentDisposition = new ContentDispositionHeaderValue("form-data") { Name = "\"" + file + "\"", FileName = "\"" + part.Item1 + "\"" };
-                    data.Headers.ContentType = new MediaTypeHeaderValue("application/octet-stream");
-                    content.Add(data);
-                }
-                string action = WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value);
-                if (!action.StartsWith("/")) action = Path.Substring(0, Path.Split('?')[0].LastIndexOf('/') + 1) + action;
-                return Send(new HttpRequestMessage(HttpMethod.Post, Web.PelvoRa + action.TrimStart('/')) { Content = content });
-            }
-
-            /// <summary>Clicks the image button <paramref name="id"/> at (x, y).</summary>
-            public string Click(string id, int x, int y) => Post(new Dictionary<string, string> { [Name(id) + ".x"] = x.ToString(), [Name(id) + ".y"] = y.ToString() });
-
-            public Client SignIn(string id)
-            {
-                Get("/DesktopDefault.aspx?pageid=2");
-                Post(new Dictionary<string, string> { [Name("txtLoginID")] = id, [Name("txtLoginPassword")] = id, [Name("btnLogin")] = "로그인" });
-                Assert.Equal(HttpStatusCode.Found, Status);
-                return this;
-            }
-        }
-
-        static string Tag() => Guid.NewGuid().ToString("N").Substring(0, 8);
-
         /// <summary>The products a DataList of the page links to, in order.</summary>
         static string[] Products(string body, string list) =>
             Regex.Matches(Regex.Match(body, list + ".*?</table>", RegexOptions.Singleline).Value, "prodId=(\\d+)'").Cast<Match>().Select(m => m.Groups[1].Value).ToArray();
 
-        static byte[] Jpeg(int size)
+        /// <summary>A black square image.</summary>
+        static byte[] Picture(int size, ImageFormat format)
         {
             using (var bitmap = new Bitmap(size, size))
             using (var stream = new MemoryStream())
             {
-                bitmap.Save(stream, ImageFormat.Jpeg);
+                using (Graphics graphics = Graphics.FromImage(bitmap)) graphics.Clear(Color.Black);
+                bitmap.Save(stream, format);
                 return stream.ToArray();
             }
         }
@@ -249,7 +161,7 @@ namespace Enterprise.Tests
 
             admin.Get("/Shop/Admin/" + write, Manage);
             string name = "e" + Tag();
-            byte[] small = Jpeg(75), middle = Jpeg(150);
+            byte[] small = Picture(75, ImageFormat.Jpeg), middle = Picture(150, ImageFormat.Jpeg);
             admin.Post(new Dictionary<string, string> { ["txtName"] = name, ["txtPrice"] = "50000", ["txtDCPercent"] = "0", ["txtWeight"] = "4",
                 ["txtStone"] = "가넷", ["txtDescription"] = "귀걸이", ["drpdnlstBrand"] = "2", ["btnWrite"] = "등록" },
                 new Dictionary<string, (string, byte[])> { ["fileImageS"] = ("s.jpg", small), ["fileImageM"] = ("m.jpg", middle), ["fileImageL"] = ("l.JPG", middle) });
@@ -264,19 +176,19 @@ namespace Enterprise.Tests
             Assert.Equal(middle, files.Bytes);
 
             // Edit: the row's fields come from the product; a price that is no number is refused.
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("수정") });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("수정") });
             Assert.Contains("value=\"" + name + "\"", admin.Body);
             Assert.Contains("가넷", admin.Body);
             string edit = admin.Body;
-            admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "오만원", ["__EVENTTARGET"] = admin.Link("저장") });
+            admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "오만원", ["__EVENTTARGET"] = admin.LinkText("저장") });
             Assert.Contains("alert('입력하신 가격정보가 올바르지 안습니다.');", admin.Body);
             admin.Body = edit;   // history.back()
-            admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "45000", [admin.Name("txtDCPercent")] = "20", ["__EVENTTARGET"] = admin.Link("저장") });
+            admin.Post(new Dictionary<string, string> { [admin.Name("txtPrice")] = "45000", [admin.Name("txtDCPercent")] = "20", ["__EVENTTARGET"] = admin.LinkText("저장") });
             Assert.Contains(name + " 45000원 (할인 20%)", admin.Body);
             // On sale now: the shop shows it with the sale badge.
             Assert.Matches("ProdImgS_" + image + "S\\d{18}\\.gif' border=\"0\"><br>" + name, new Client().Get(List + "3"));
 
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("삭제") });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("삭제") });
             Assert.DoesNotContain(name, admin.Body);
             Assert.DoesNotContain("prodId=" + id + "'", new Client().Get(List + "3"));
             files.Get("/Shop/Images/Products/ProdImgM_" + image + ".jpg");
@@ -301,7 +213,7 @@ namespace Enterprise.Tests
 
             form["txtDCPercent"] = "0";
             admin.Get("/Shop/Admin/WriteProduct.aspx?bypass=true&indexId=3&topId=1", Manage);
-            admin.Post(form, new Dictionary<string, (string, byte[])> { ["fileImageS"] = ("s.gif", Jpeg(10)) });
+            admin.Post(form, new Dictionary<string, (string, byte[])> { ["fileImageS"] = ("s.gif", Picture(10, ImageFormat.Jpeg)) });
             Assert.Contains("alert('JPEG 파일만 업로드할 수 있습니다.');", admin.Body);
             Assert.DoesNotContain(name, new Client().Get(List + "3"));
         }
@@ -321,15 +233,15 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["txtText"] = tag, ["btnAddOption"] = "추가" });
             Assert.Equal(new[] { "기본 포장", "선물 포장", tag }, values());
             // Selecting a row opens it for editing; up moves it and keeps it selected.
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("선택", 2) });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("선택", 2) });
             admin.Post(new Dictionary<string, string> { ["btnUp"] = "위로" });
             Assert.Equal(new[] { "기본 포장", tag, "선물 포장" }, values());
-            admin.Post(new Dictionary<string, string> { [admin.Name("txtSelText")] = tag + "!", ["__EVENTTARGET"] = admin.Link("저장") });
+            admin.Post(new Dictionary<string, string> { [admin.Name("txtSelText")] = tag + "!", ["__EVENTTARGET"] = admin.LinkText("저장") });
             Assert.Equal(new[] { "기본 포장", tag + "!", "선물 포장" }, values());
             Assert.Matches("포장 <select[^>]*>\\s*<option value=\"4\">기본 포장</option>\\s*<option value=\"\\d+\">" + tag + "!</option>", new Client().Get(Detail + "10"));
 
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("선택", 1) });
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Link("삭제") });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("선택", 1) });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("삭제") });
             Assert.Equal(new[] { "기본 포장", "선물 포장" }, values());
         }
 
@@ -367,15 +279,53 @@ namespace Enterprise.Tests
             Assert.Contains("src=\"/Shop/Images/Recom/Over1.gif\"", admin.Body);
             admin.Post(new Dictionary<string, string> { [admin.Name("txtOverRotate")] = "10", [admin.Name("ImageButton1") + ".x"] = "190", [admin.Name("ImageButton1") + ".y"] = "240" });
             Assert.Matches("/Shop/Images/CompositionImage\\d+R_1\\.gif", admin.Body);
-            // The overlay picker (Chapter20/ShopOverImageManager.aspx) calls SetOverImage(name): hiddenOverImage and a post-back.
-            string target = Regex.Match(admin.Body, "__doPostBack\\('([^']*lnkbtnChangeOverImage)'").Groups[1].Value;
-            admin.Post(new Dictionary<string, string> { [admin.Name("hiddenOverImage")] = "Over1.gif", ["__EVENTTARGET"] = target });
-            Assert.Matches("/Shop/Images/CompositionImage\\d+R_0\\.gif", admin.Body);
             admin.Post(new Dictionary<string, string> { [admin.Name("btnApply")] = "적용" });
             Assert.Equal(Main, admin.Location);
 
             Assert.Matches("value=\"10\"[^>]*txtOverRotate", admin.Get("/DesktopDefault.aspx?pageid=82&kind=R"));
             Assert.Matches("value=\"0\"[^>]*txtOverRotate", admin.Get("/DesktopDefault.aspx?pageid=82&kind=B"));
+        }
+
+        [Fact]
+        public void OverlayPicker_ListsAndUploadsOverlays_GifOrJpgOnly_AndTheSetUpComposesWithTheOneChosen()
+        {
+            // The set-up modules open the picker (Chapter20/ShopOverImageManager.aspx) of their kind; an overlay there calls
+            // the module's SetOverImage(name), which puts the name into hiddenOverImage and posts lnkbtnChangeOverImage back.
+            var admin = new Client().SignIn("admin");
+            var files = new Client();
+            foreach (var (kind, folder, setUp) in new[] { ("S", "Sale", "/DesktopDefault.aspx?pageid=81"), ("R", "Recom", "/DesktopDefault.aspx?pageid=82&kind=R") })
+            {
+                Func<string, byte[]> preview = overlay =>
+                {
+                    admin.PostBack(admin.Link("lnkbtnChangeOverImage"), "", new Dictionary<string, string> { ["hiddenOverImage"] = overlay });
+                    Assert.Contains("src=\"/Shop/Images/" + folder + "/" + overlay + "\"", admin.Body);
+                    files.Get(Regex.Match(admin.Body, "/Shop/Images/CompositionImage\\d+" + (kind == "S" ? "" : kind) + "_0\\.gif").Value);
+                    return files.Bytes;
+                };
+                string name = "t" + Tag() + ".gif";
+                admin.Get("/Chapter20/ShopOverImageManager.aspx?kind=" + kind);
+                Assert.Contains("<a href=\"javascript:opener.SetOverImage('Over1.gif');window.close();\"><img src='/Shop/Images/" + folder + "/Over1.gif'", admin.Body);
+                try
+                {
+                    // The name as Internet Explorer sends it: the whole path on the client.
+                    admin.Post(new Dictionary<string, string> { ["btnImageUpload"] = "올리기" },
+                        new Dictionary<string, (string, byte[])> { ["fileOverImage"] = ("C:\\My Pictures\\" + name.ToUpper(), Picture(40, ImageFormat.Gif)) });
+                    Assert.Contains("javascript:opener.SetOverImage('" + name + "')", admin.Body);
+                    files.Get("/Shop/Images/" + folder + "/" + name);
+                    Assert.True(IsGif(files.Bytes));
+
+                    admin.Get(setUp);
+                    Assert.NotEqual(preview("Over1.gif"), preview(name));
+                }
+                finally
+                {
+                    File.Delete(Src("Shop/Images/" + folder + "/" + name));
+                }
+            }
+            admin.Get("/Chapter20/ShopOverImageManager.aspx?kind=B");
+            admin.Post(new Dictionary<string, string> { ["btnImageUpload"] = "올리기" },
+                new Dictionary<string, (string, byte[])> { ["fileOverImage"] = ("note.txt", Encoding.ASCII.GetBytes("text")) });
+            Assert.Contains("alert('Jpeg나 Gif 형식의 파일만 업로드 가능합니다.')", admin.Body);
         }
     }
 }

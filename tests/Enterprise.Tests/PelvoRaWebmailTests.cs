@@ -3,12 +3,12 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Net.Http;
 using System.Net.Sockets;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Xunit;
+using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
@@ -18,87 +18,11 @@ namespace Enterprise.Tests
         const string Main = "/DesktopDefault.aspx?pageid=60", Read = "/DesktopDefault.aspx?pageid=61",
             Write = "/DesktopDefault.aspx?pageid=62", Receipts = "/DesktopDefault.aspx?pageid=63", Book = "/DesktopDefault.aspx?pageid=64";
         const string Domain = "127.0.0.1:8044";
-        static readonly string UserDir = Path.Combine(Mail.Root, "044_PelvoRa", "src", "User", "UserDir", "Users1");
+        static readonly string UserDir = Src("User/UserDir/Users1");
 
-        /// <summary>A browser: keeps cookies, shows redirects, posts the form of the last page as a browser fills it.</summary>
-        sealed class Browser
-        {
-            readonly HttpClient http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer(), AllowAutoRedirect = false });
-            public HttpResponseMessage Response;
-            public string Body;
-
-            public string Get(string path) => Send(new HttpRequestMessage(HttpMethod.Get, Web.PelvoRa + path.TrimStart('/')));
-
-            public byte[] Bytes(string path) => http.GetByteArrayAsync(Web.PelvoRa + WebUtility.HtmlDecode(path).TrimStart('/')).Result;
-
-            /// <summary>Posts the form; a key of <paramref name="set"/> names the end of a field's name ("on" ticks a check box).</summary>
-            public string Post(Dictionary<string, string> set, string file = null, byte[] data = null)
-            {
-                var form = new Dictionary<string, string>();
-                foreach (Match input in Regex.Matches(Body, "<input[^>]*>"))
-                {
-                    string tag = input.Value, name = Attr(tag, "name"), type = Attr(tag, "type");
-                    if (name == "" || Regex.IsMatch(type, "submit|button|file") || Regex.IsMatch(type, "checkbox|radio") && !tag.Contains("checked")) continue;
-                    form[name] = Attr(tag, "value");
-                }
-                foreach (Match area in Regex.Matches(Body, "<textarea[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</textarea>", RegexOptions.Singleline))
-                    form[WebUtility.HtmlDecode(area.Groups[1].Value)] = WebUtility.HtmlDecode(area.Groups[2].Value);
-                foreach (Match select in Regex.Matches(Body, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-                {
-                    Match chosen = Regex.Match(select.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                    if (chosen.Success) form[select.Groups[1].Value] = WebUtility.HtmlDecode(chosen.Groups[1].Value);
-                }
-                foreach (var pair in set)
-                    form[form.Keys.FirstOrDefault(k => k.EndsWith(pair.Key)) ?? Regex.Match(Body, "name=\"([^\"]*" + Regex.Escape(pair.Key) + ")\"").Groups[1].Value] = pair.Value;
-                var action = Web.PelvoRa + WebUtility.HtmlDecode(Regex.Match(Body, "<form[^>]*action=\"([^\"]*)\"").Groups[1].Value).TrimStart('/');
-                HttpContent content = new StringContent(string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value))),
-                    Encoding.UTF8, "application/x-www-form-urlencoded");
-                if (file != null)
-                {
-                    var multipart = new MultipartFormDataContent();
-                    foreach (var field in form) multipart.Add(new StringContent(field.Value, Encoding.UTF8), field.Key);
-                    var part = new ByteArrayContent(data);
-                    part.Headers.TryAddWithoutValidation("Content-Disposition", "form-data; name=\"" + Regex.Match(Body, "name=\"([^\"]*fileAttach)\"").Groups[1].Value + "\"; filename=\"" + file + "\"");
-                    multipart.Add(part);
-                    content = multipart;
-                }
-                return Send(new HttpRequestMessage(HttpMethod.Post, action) { Content = content });
-            }
-
-            /// <summary>Clicks the postback link whose target holds <paramref name="id"/>: the last one before the text
-            /// <paramref name="before"/>, or the first one.</summary>
-            public string PostBack(string id, string before = null, Dictionary<string, string> set = null)
-            {
-                string head = before == null ? Body : Body.Substring(0, Body.IndexOf(before, StringComparison.Ordinal));
-                var links = Regex.Matches(head, "__doPostBack\\((?:&#39;|')([^&']*" + Regex.Escape(id) + "[^&']*)(?:&#39;|')");
-                var all = new Dictionary<string, string>(set ?? new Dictionary<string, string>());
-                all["__EVENTTARGET"] = links[before == null ? 0 : links.Count - 1].Groups[1].Value;
-                return Post(all);
-            }
-
-            /// <summary>The check box of the list row that shows <paramref name="text"/>.</summary>
-            public string Check(string text) =>
-                Regex.Match(Body, "name=\"([^\"]*chkboxCheck)\"(?:(?!chkboxCheck).)*?" + Regex.Escape(text), RegexOptions.Singleline).Groups[1].Value;
-
-            public string Alert => Regex.Match(Body, "alert\\('([^']*)'\\)").Groups[1].Value;
-
-            string Send(HttpRequestMessage request)
-            {
-                Response = http.SendAsync(request).Result;
-                return Body = Encoding.UTF8.GetString(Response.Content.ReadAsByteArrayAsync().Result);
-            }
-
-            static string Attr(string tag, string name) => WebUtility.HtmlDecode(Regex.Match(tag, "\\b" + name + "=\"([^\"]*)\"").Groups[1].Value);
-        }
-
-        static Browser SignedIn(string id, string password = null)
-        {
-            var browser = new Browser();
-            browser.Get("/DesktopDefault.aspx?pageid=2");
-            browser.Post(new Dictionary<string, string> { ["txtLoginID"] = id, ["txtLoginPassword"] = password ?? id, ["btnLogin"] = "로그인" });
-            Assert.Equal(HttpStatusCode.Found, browser.Response.StatusCode);
-            return browser;
-        }
+        /// <summary>The check box of the list row that shows <paramref name="text"/>.</summary>
+        static string Check(Client client, string text) =>
+            Regex.Match(client.Body, "name=\"([^\"]*chkboxCheck)\"(?:(?!chkboxCheck).)*?" + Regex.Escape(text), RegexOptions.Singleline).Groups[1].Value;
 
         /// <summary>A message handed to the SMTP stand-in as a mail server outside the portal would, once stored.</summary>
         static void Deliver(string to, string subject, string attachment = null, byte[] data = null)
@@ -124,7 +48,7 @@ namespace Enterprise.Tests
             for (int i = 0; i < 40 && Regex.Matches(File.ReadAllText(log), Regex.Escape(done)).Count == before; i++) Thread.Sleep(250);
         }
 
-        static int[] Counts(Browser browser)
+        static int[] Counts(Client browser)
         {
             browser.Get(Main);
             return Regex.Matches(browser.Body, "<td id=\"\\w+\">(\\d+)</td><td>(\\d+)</td>").Cast<Match>()
@@ -134,7 +58,7 @@ namespace Enterprise.Tests
         [Fact]
         public void MailMain_CountsTheThreeBoxes_AndTheSpaceUsed()
         {
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             int[] before = Counts(member);
             Deliver("member@" + Domain, "count " + Guid.NewGuid().ToString("N"));
             int[] after = Counts(member);
@@ -149,9 +73,9 @@ namespace Enterprise.Tests
         public void WriteMail_SendsWithCcBccAttachmentAndAvatar_KeepsASentCopy_AndTheMailArrivesInTheInbox()
         {
             string token = Guid.NewGuid().ToString("N");
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             admin.Get(Write);
-            admin.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "note.txt", Encoding.ASCII.GetBytes("note " + token));
+            admin.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, new Dictionary<string, (string, byte[])> { ["fileAttach"] = ("note.txt", Encoding.ASCII.GetBytes("note " + token)) });
             Assert.Contains("<option value=\"01" + (5 + token.Length) + "\">note.txt</option>", admin.Body);
             admin.Post(new Dictionary<string, string> {
                 ["txtTo"] = "member@" + Domain, ["txtCC"] = "kim@mail.example", ["txtBcc"] = "lee@mail.example",
@@ -164,15 +88,15 @@ namespace Enterprise.Tests
                 + Convert.ToBase64String(Encoding.ASCII.GetBytes("note " + token)));
             Assert.Contains("Cc: <kim@mail.example>", sent);
             Assert.Contains("안녕<br>&lt;b&gt;", sent);
-            Assert.Contains("/Avatar/ImageSource/Expression/exp1.gif", sent);
+            Assert.Contains("/Avatar/ImageSource/Expression/exp2.gif", sent);
             Assert.Matches("<img src=\"http://" + Domain + "/Webmail/SetReceptionCheck.ashx\\?id=\\d+\"", sent);
 
             admin.Get(Read + "&mailboxtype=1");
             Assert.Contains("<b>편지 " + token + "</b>", admin.Body);
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             member.Get(Read);
             Assert.Contains("<b>편지 " + token + "</b>", member.Body);
-            member.PostBack("lnkbtnSubject", "편지 " + token);
+            member.PostBack(member.Link("lnkbtnSubject", "편지 " + token));
             Assert.Contains("안녕<br>&lt;b&gt;", member.Body);
             Assert.Matches(">note.txt</a> \\(0KB\\)", member.Body);
         }
@@ -184,7 +108,7 @@ namespace Enterprise.Tests
             Deliver("member@" + Domain, "in " + token, "in.csv", Encoding.ASCII.GetBytes("a,b " + token));
             Deliver("nobody@" + Domain, "in " + token + " nobody");
             Deliver("member@127.0.0.1", "in " + token + " elsewhere");
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             member.Get(Read);
             Assert.Contains("<b>in " + token + "</b>", member.Body);
             Assert.DoesNotContain(token + " ", member.Body);
@@ -197,42 +121,42 @@ namespace Enterprise.Tests
             string token = Guid.NewGuid().ToString("N").Substring(0, 8);
             for (int i = 0; i < 11; i++)
                 Deliver("member@" + Domain, "page" + i + " " + token, i == 0 ? "p.txt" : null, Encoding.ASCII.GetBytes("p " + token));
-            var member = SignedIn("member");
+            var member = new Client().SignIn("member");
             member.Get(Read);
             Assert.Equal(10, Regex.Matches(member.Body, "lnkbtnSubject&#39;").Count);
             Assert.DoesNotContain("page0 " + token, member.Body);
-            member.PostBack("datgrdMailList", ">2</a>");
+            member.PostBack(member.Link("datgrdMailList", ">2</a>"));
             Assert.Contains("<b>page0 " + token + "</b>", member.Body);
 
-            member.PostBack("lnkbtnSubject", "page0 " + token);
+            member.PostBack(member.Link("lnkbtnSubject", "page0 " + token));
             Assert.Contains("lblSubject\">page0 " + token + "</span>", member.Body);
             Assert.Contains("&lt;kim@mail.example&gt;</a>", member.Body);
             string link = Regex.Match(member.Body, "href=\"(/WebMail/DownloadMailAttach.ashx[^\"]*)\">p.txt</a>").Groups[1].Value;
             string saved = Regex.Match(link, "savedFile=([^&]*)").Groups[1].Value;
-            Assert.Equal("p " + token, Encoding.ASCII.GetString(member.Bytes(link)));
-            member.PostBack("btnReplyMail");
-            Assert.Matches("&mode=reply&to=Kim\\+.*&subject=page0\\+" + token, member.Response.Headers.Location.OriginalString);
-            member.Get(member.Response.Headers.Location.OriginalString);
+            Assert.Equal("p " + token, Encoding.ASCII.GetString(member.Fetch(WebUtility.HtmlDecode(link))));
+            member.PostBack(member.Link("btnReplyMail"));
+            Assert.Matches("&mode=reply&to=Kim\\+.*&subject=page0\\+" + token, member.Location);
+            member.Get(member.Location);
             Assert.Contains("value=\"Kim &lt;kim@mail.example>\"", member.Body);
             Assert.Contains("value=\"[Re]page0 " + token + "\"", member.Body);
 
             member.Get(Read);
-            member.Post(new Dictionary<string, string> { [member.Check("page10 " + token)] = "on", [member.Check("page9 " + token)] = "on", ["btnToWastebasket"] = "휴지통으로" });
+            member.Post(new Dictionary<string, string> { [Check(member, "page10 " + token)] = "on", [Check(member, "page9 " + token)] = "on", ["btnToWastebasket"] = "휴지통으로" });
             Assert.DoesNotContain("page10 " + token, member.Body);
             member.Get(Read + "&mailboxtype=2");
             Assert.Contains("value=\"받은 편지함으로\"", member.Body);
-            member.Post(new Dictionary<string, string> { [member.Check("page9 " + token)] = "on", ["btnToWastebasket"] = "받은 편지함으로" });
+            member.Post(new Dictionary<string, string> { [Check(member, "page9 " + token)] = "on", ["btnToWastebasket"] = "받은 편지함으로" });
             Assert.DoesNotContain("page9 " + token, member.Body);
             member.Post(new Dictionary<string, string> { ["btnDeleteWastebasket"] = "휴지통 비우기" });
             Assert.DoesNotContain("lnkbtnSubject", member.Body);
             member.Get(Read);
             Assert.Contains("page9 " + token, member.Body);
             Assert.DoesNotContain("page10 " + token, member.Body);
-            member.Post(new Dictionary<string, string> { [member.Check("page9 " + token)] = "on", ["btnDeleteAll"] = "삭제" });
+            member.Post(new Dictionary<string, string> { [Check(member, "page9 " + token)] = "on", ["btnDeleteAll"] = "삭제" });
             Assert.DoesNotContain("page9 " + token, member.Body);
 
-            member.PostBack("lnkbtnSubject", "page0 " + token);
-            member.PostBack("btnDeleteMail");
+            member.PostBack(member.Link("lnkbtnSubject", "page0 " + token));
+            member.PostBack(member.Link("btnDeleteMail"));
             Assert.DoesNotContain("page0 " + token, member.Body);
             Assert.False(File.Exists(Path.Combine(UserDir, "member", "mail_file", saved)));
         }
@@ -241,7 +165,7 @@ namespace Enterprise.Tests
         public void ReadReceipt_IsRecordedWhenTheReceiptImageIsFetched_AndTheListDeletes()
         {
             string token = Guid.NewGuid().ToString("N");
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             admin.Get(Write);
             admin.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "receipt " + token, ["txtMessage"] = "m", ["btnSend"] = "보내기" });
             string image = Regex.Match(Mail.WaitForDrop(token), "src=\"http://" + Domain + "(/Webmail/SetReceptionCheck.ashx\\?id=\\d+)\"").Groups[1].Value;
@@ -249,10 +173,10 @@ namespace Enterprise.Tests
             string row = "receipt " + token + "</td><td>kim@mail.example</td><td>[^<]+</td><td>";
             admin.Get(Receipts);
             Assert.Matches(row + "&nbsp;</td>", admin.Body);
-            Assert.Empty(new Browser().Bytes(image));
+            Assert.Empty(new Client().Get(image));
             admin.Get(Receipts);
             Assert.Matches(row + "\\d{4}-\\d\\d-\\d\\d \\d\\d:\\d\\d</td>", admin.Body);
-            admin.Post(new Dictionary<string, string> { [admin.Check("receipt " + token)] = "on", ["btnDelete"] = "삭제" });
+            admin.Post(new Dictionary<string, string> { [Check(admin, "receipt " + token)] = "on", ["btnDelete"] = "삭제" });
             Assert.DoesNotContain("receipt " + token, admin.Body);
         }
 
@@ -260,7 +184,7 @@ namespace Enterprise.Tests
         public void AddressBook_AddsSortsEditsDeletes_AndFillsTheRecipients()
         {
             string id = "k" + Guid.NewGuid().ToString("N").Substring(0, 8), mail = id + "@mail.example";
-            var admin = SignedIn("admin");
+            var admin = new Client().SignIn("admin");
             admin.Get(Book + "&name=" + Uri.EscapeDataString("가가") + "&email=" + Uri.EscapeDataString("<" + mail + ">"));
             Assert.Contains("value=\"" + mail + "\"", admin.Body);
             admin.Post(new Dictionary<string, string> { ["txtPhone"] = "010-1111-2222", ["txtFriendUserID"] = id, ["btnAddAddress"] = "추가" });
@@ -269,9 +193,9 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$drpdnlstSortMethod", ["drpdnlstSortMethod"] = "FriendUserID" });
             Assert.True(admin.Body.IndexOf(">" + id + "<") < admin.Body.IndexOf(">member<"));
 
-            admin.PostBack("datgrdAddressBook", "</a></td><td>가가<");
+            admin.PostBack(admin.Link("datgrdAddressBook", "</a></td><td>가가<"));
             Assert.Contains("value=\"010-1111-2222\"", admin.Body);
-            admin.PostBack("lnkbtnUpdate", null, new Dictionary<string, string> { ["txtSelPhone"] = "010-3333-4444" });
+            admin.PostBack(admin.Link("lnkbtnUpdate"), "", new Dictionary<string, string> { ["txtSelPhone"] = "010-3333-4444" });
             Assert.Contains("<td>010-3333-4444</td>", admin.Body);
 
             admin.Get(Write);
@@ -279,7 +203,7 @@ namespace Enterprise.Tests
             Assert.Contains("document.getElementById(&#39;ctl00_ctl01_txtTo&#39;).value = document.getElementById(&#39;ctl00_ctl01_drpdnlstAddrBookTo&#39;)", admin.Body);
 
             admin.Get(Book);
-            admin.PostBack("datgrdAddressBook", "</a></td><td>가가<", new Dictionary<string, string> { ["rdobtnlstSelectAction"] = "1" });
+            admin.PostBack(admin.Link("datgrdAddressBook", "</a></td><td>가가<"), "", new Dictionary<string, string> { ["rdobtnlstSelectAction"] = "1" });
             Assert.DoesNotContain(mail, admin.Body);
             Assert.Contains(">회원<", admin.Body);
         }
@@ -290,24 +214,19 @@ namespace Enterprise.Tests
             // short of MailLimitSize (20 MB).
             var random = new Random();
             string id = "w" + random.Next(1000000, 9999999);
-            string digits = string.Format("{0:00}{1:00}{2:00}1{3:00000}", random.Next(50, 100), random.Next(1, 13), random.Next(1, 29), random.Next(100000));
-            int check = (11 - digits.Select((c, i) => (c - '0') * new[] { 2, 3, 4, 5, 6, 7, 8, 9, 2, 3, 4, 5 }[i]).Sum() % 11) % 10;
-            var user = new Browser();
+            var user = new Client();
             user.Get("/DesktopDefault.aspx?pageid=3");
-            user.Post(new Dictionary<string, string> { ["txtUserID"] = id, ["txtName"] = "메일", ["txtPassword"] = id, ["txtPasswordConfirm"] = id,
-                ["txtEmail"] = id + "@mail.example", ["txtJoomin1"] = digits.Substring(0, 6), ["txtJoomin2"] = digits.Substring(6) + check,
-                ["drpdnlstYear"] = "1980", ["drpdnlstMonth"] = "5", ["drpdnlstDay"] = "6", ["txtPhone"] = "02-111-2222", ["txtZip1"] = "135",
-                ["txtZip2"] = "080", ["txtAddress1"] = "서울시", ["txtAddress2"] = "1번지", ["btnSubmit"] = "1" });
+            user.Post(JoinForm(id, Joomin(random)));
             Deliver(id + "@" + Domain, "big", "big.bin", new byte[29 * 512 * 1024]);
-            user = SignedIn(id);
+            user = new Client().SignIn(id, "pw" + id);
             user.Get(Main);
             Assert.Matches("사용한 공간 20\\d\\d\\dKB<br />남은 공간 1\\d\\dKB", user.Body);
 
             user.Get(Write);
-            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "", new byte[0]);
+            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, new Dictionary<string, (string, byte[])>());
             Assert.Equal("업로드할 파일을 선택하세요.", user.Alert);
             user.Get(Write);
-            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, "a.bin", new byte[300 * 1024]);
+            user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, new Dictionary<string, (string, byte[])> { ["fileAttach"] = ("a.bin", new byte[300 * 1024]) });
             Assert.Equal("할당된 사용량을 초과하였습니다.", user.Alert);
             user.Get(Write);
             user.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "quota " + id, ["txtMessage"] = new string('m', 300 * 1024),
@@ -316,7 +235,7 @@ namespace Enterprise.Tests
             Assert.Equal(new[] { 1, 1, 0, 0, 0, 0 }, Counts(user));
 
             user.Get(Read);
-            user.Post(new Dictionary<string, string> { [user.Check("big")] = "on", ["btnDeleteAll"] = "삭제" });
+            user.Post(new Dictionary<string, string> { [Check(user, "big")] = "on", ["btnDeleteAll"] = "삭제" });
             Assert.Empty(Directory.GetFiles(Path.Combine(UserDir, id, "mail_file")));
             foreach (Match big in Regex.Matches(File.ReadAllText(Path.Combine(Mail.Root, ".run", "smtp.log")), "(\\S+): stored in the inbox of " + id))
                 File.Delete(Path.Combine(Mail.Drop, big.Groups[1].Value));

@@ -1,6 +1,8 @@
+using System.Collections.Generic;
 using System.Net;
 using System.Net.Http;
 using System.Text;
+using System.Text.RegularExpressions;
 
 namespace Enterprise.Tests
 {
@@ -13,6 +15,31 @@ namespace Enterprise.Tests
         /// <summary>A client of its own, keeping cookies like a browser does.</summary>
         public static HttpClient Browser() =>
             new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer() });
+
+        /// <summary>Opens a page in the given browser.</summary>
+        public static string Open(HttpClient browser, string url)
+        {
+            return browser.GetStringAsync(url).Result;
+        }
+
+        /// <summary>The hidden fields (__VIEWSTATE, __EVENTVALIDATION, ...) of a page's form.</summary>
+        public static Dictionary<string, string> Hidden(string page)
+        {
+            var form = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(page, "<input type=\"hidden\" name=\"(__\\w+)\" id=\"\\w+\" value=\"([^\"]*)\""))
+                form[m.Groups[1].Value] = m.Groups[2].Value;
+            return form;
+        }
+
+        /// <summary>Posts the page's form back as a browser does: its hidden fields plus the given ones.</summary>
+        public static string PostBack(HttpClient browser, string url, string page, IDictionary<string, string> fields)
+        {
+            Dictionary<string, string> form = Hidden(page);
+            foreach (var field in fields)
+                form[field.Key] = field.Value;
+            HttpResponseMessage response = browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;
+            return Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
+        }
 
         public static string Get(string url)
         {

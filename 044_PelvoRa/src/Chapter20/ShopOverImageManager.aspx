@@ -8,7 +8,7 @@
 <form id="Form1" method="post" enctype="multipart/form-data" runat="server">
 <asp:DataList id="datlstOverImages" runat="server" RepeatColumns="4">
 <ItemTemplate>
-<img src='/Shop/Images/<%# dirName %>/<%# Container.DataItem %>'><br><%# Container.DataItem %>
+<a href="javascript:opener.SetOverImage('<%# Container.DataItem %>');window.close();"><img src='/Shop/Images/<%# dirName %>/<%# Container.DataItem %>' border="0"></a><br><%# Container.DataItem %>
 </ItemTemplate>
 </asp:DataList>
 <input type="file" id="fileOverImage" runat="server">

@@ -116,7 +116,7 @@ namespace PelvoRa.Clubs.Board
 
 				// 아바타 관련 속성
 				chkboxUseAvatar.Checked = gnds.GetBoolean(10);
-				rdobtnlstAvatarExp.SelectedIndex = Math.Max(rdobtnlstAvatarExp.Items.IndexOf(rdobtnlstAvatarExp.Items.FindByValue(gnds.GetByte(11).ToString())), 0);
+				rdobtnlstAvatarExp.SelectedIndex = ((int)gnds.GetByte(11));
 				
 				Form.Enctype = "multipart/form-data";
 			}
