@@ -59,27 +59,25 @@ INSERT INTO tbDataPresentation2 (id, title, author, price, page, publishDate, de
 CREATE TABLE tbDataPresentation2_Orders (
 	id           INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
 	prodId       INT NOT NULL,
-	purchaseDate DATETIME NOT NULL,
-	quantity     INT NOT NULL,
-	customer     VARCHAR(20) NULL
+	purchaseDate DATETIME NOT NULL
 );
 
-INSERT INTO tbDataPresentation2_Orders (prodId, purchaseDate, quantity, customer) VALUES
-(1, '2002-04-01', 1, '홍길동'), (2, '2002-06-02', 2, '성춘향'), (3, '2002-04-03', 1, '이몽룡'),
-(1, '2002-04-04', 3, '임꺽정'), (4, '2002-08-05', 1, '심청'), (5, '2002-04-06', 2, '홍길동'),
-(2, '2002-06-07', 1, '흥부'), (3, '2002-04-08', 5, '놀부'), (1, '2002-04-09', 1, '성춘향'),
-(4, '2002-08-10', 2, '이몽룡'), (5, '2002-04-11', 1, '심청'), (2, '2002-06-12', 4, '임꺽정'),
-(3, '2002-04-13', 1, '흥부'), (1, '2002-04-14', 2, '놀부'), (4, '2002-08-15', 1, '홍길동'),
-(5, '2002-04-16', 3, '성춘향'), (2, '2002-06-17', 1, '이몽룡'), (3, '2002-04-18', 2, '심청'),
-(1, '2002-04-19', 1, '임꺽정'), (4, '2002-08-20', 6, '흥부'), (5, '2002-04-21', 1, '놀부'),
-(2, '2002-06-22', 2, '홍길동'), (3, '2002-04-23', 1, '성춘향');
+INSERT INTO tbDataPresentation2_Orders (prodId, purchaseDate) VALUES
+(1, '2002-04-01'), (2, '2002-06-02'), (3, '2002-04-03'),
+(1, '2002-04-04'), (4, '2002-08-05'), (5, '2002-04-06'),
+(2, '2002-06-07'), (3, '2002-04-08'), (1, '2002-04-09'),
+(4, '2002-08-10'), (5, '2002-04-11'), (2, '2002-06-12'),
+(3, '2002-04-13'), (1, '2002-04-14'), (4, '2002-08-15'),
+(5, '2002-04-16'), (2, '2002-06-17'), (3, '2002-04-18'),
+(1, '2002-04-19'), (4, '2002-08-20'), (5, '2002-04-21'),
+(2, '2002-06-22'), (3, '2002-04-23');
 
 DELIMITER //
 -- Page p_PAGE (1-based) of the orders, p_ROW_COUNT rows a page.
 CREATE PROCEDURE GetPagePortionInOrders(IN p_PAGE INT, IN p_ROW_COUNT INT)
 BEGIN
 	DECLARE skipRows INT DEFAULT (p_PAGE - 1) * p_ROW_COUNT;
-	SELECT id, prodId, purchaseDate, quantity, customer FROM tbDataPresentation2_Orders ORDER BY id LIMIT skipRows, p_ROW_COUNT;
+	SELECT id, prodId, purchaseDate FROM tbDataPresentation2_Orders ORDER BY id LIMIT skipRows, p_ROW_COUNT;
 END //
 DELIMITER ;
 -- end 011_Chapter19, 012_Chapter20

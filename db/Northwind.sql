@@ -1,6 +1,6 @@
 -- Northwind: the SQL Server sample database "Northwind" as the parts read it, in MariaDB (loaded by start.sh).
 -- Standard table and column names and types (nchar/nvarchar -> CHAR/VARCHAR, money -> DECIMAL(19,4), real -> FLOAT,
--- ntext -> LONGTEXT, image -> LONGBLOB, identity -> AUTO_INCREMENT); only the tables the code reads; the rows are our own.
+-- ntext -> LONGTEXT, identity -> AUTO_INCREMENT); only the tables the code reads; the rows are our own.
 --   Customers       001, 002, 024, 026, 038 (ContactName unique and non-null: 026/038 make it the key)
 --   Orders          001, 002 (first OrderID 10248, at least two orders)
 --   [Order Details] 001, 002
@@ -27,9 +27,7 @@ CREATE TABLE Customers (
 
 CREATE TABLE Categories (
 	CategoryID   INT AUTO_INCREMENT PRIMARY KEY,
-	CategoryName VARCHAR(15) NOT NULL,
-	Description  LONGTEXT    NULL,
-	Picture      LONGBLOB    NULL
+	CategoryName VARCHAR(15) NOT NULL
 );
 
 CREATE TABLE Suppliers (
@@ -65,18 +63,9 @@ CREATE TABLE Products (
 CREATE TABLE Orders (
 	OrderID        INT AUTO_INCREMENT PRIMARY KEY,
 	CustomerID     CHAR(5)       NULL,
-	EmployeeID     INT           NULL,
 	OrderDate      DATETIME      NULL,
 	RequiredDate   DATETIME      NULL,
 	ShippedDate    DATETIME      NULL,
-	ShipVia        INT           NULL,
-	Freight        DECIMAL(19,4) NULL DEFAULT 0,
-	ShipName       VARCHAR(40)   NULL,
-	ShipAddress    VARCHAR(60)   NULL,
-	ShipCity       VARCHAR(15)   NULL,
-	ShipRegion     VARCHAR(15)   NULL,
-	ShipPostalCode VARCHAR(10)   NULL,
-	ShipCountry    VARCHAR(15)   NULL,
 	FOREIGN KEY (CustomerID) REFERENCES Customers (CustomerID)
 );
 
@@ -113,11 +102,11 @@ INSERT INTO Customers VALUES
 ('QUILL', 'Quill & Ledger Imports',  'Harlan Beaumont', 'Order Administrator','901 Inkwell Blvd.',    'Portland',  'OR',   '97205',    'USA',     '(503) 555-0133', NULL),
 ('ROWAN', 'Rowan Tree Provisions',   'Aoife Gallagher', 'Owner',              '3 Rowan Quay',         'Galway',    NULL,   'H91 X2C4', 'Ireland', '091-555 420', NULL);
 
-INSERT INTO Categories (CategoryID, CategoryName, Description) VALUES
-(1, 'Drinks',  'Juices, teas and sparkling waters'),
-(2, 'Sauces',  'Relishes, dressings and pastes'),
-(3, 'Sweets',  'Biscuits, sweets and preserves'),
-(4, 'Cheeses', 'Hard and soft cheeses');
+INSERT INTO Categories (CategoryID, CategoryName) VALUES
+(1, 'Drinks'),
+(2, 'Sauces'),
+(3, 'Sweets'),
+(4, 'Cheeses');
 
 INSERT INTO Suppliers (SupplierID, CompanyName, ContactName, ContactTitle, Address, City, Region, PostalCode, Country, Phone) VALUES
 (1, 'Fjordlys Drikker',       'Ingvild Rasmussen', 'Sales Manager',    'Bryggen 4',           'Bergen',   NULL, '5003',      'Norway',  '55 55 01 02'),
@@ -134,14 +123,14 @@ INSERT INTO Products (ProductID, ProductName, SupplierID, CategoryID, QuantityPe
 (5, 'Spruce Tip Syrup',      5, 1, '12 - 250 ml bottles', 14.7500, 30, 0, 10, 1),
 (6, 'Matcha Shortbread',     3, 3, '20 - 150 g packs',    9.8000,  55, 0, 25, 0);
 
-INSERT INTO Orders (OrderID, CustomerID, EmployeeID, OrderDate, RequiredDate, ShippedDate, ShipVia, Freight, ShipName, ShipAddress, ShipCity, ShipRegion, ShipPostalCode, ShipCountry) VALUES
-(10248, 'AMBER', 3, '1997-03-04', '1997-04-01', '1997-03-11', 2, 21.4000, 'Amber Lantern Foods',      '14 Lantern Alley',  'Graz',     NULL, '8010',     'Austria'),
-(10249, 'QUILL', 1, '1997-03-05', '1997-04-02', '1997-03-09', 1, 48.9000, 'Quill & Ledger Imports',   '901 Inkwell Blvd.', 'Portland', 'OR', '97205',    'USA'),
-(10250, 'BIRCH', 4, '1997-03-07', '1997-04-04', '1997-03-14', 3, 12.3000, 'Birchwood General Store',  '2 Birch Hill',      'Leeds',    NULL, 'LS1 4AB',  'UK'),
-(10251, 'AMBER', 2, '1997-03-10', '1997-04-07', NULL,         2, 30.0500, 'Amber Lantern Foods',      '14 Lantern Alley',  'Graz',     NULL, '8010',     'Austria'),
-(10252, 'CEDAR', 5, '1997-03-12', '1997-04-09', '1997-03-18', 1, 7.6000,  'Cedar Point Market',       'Av. del Cedro 310', 'Valencia', NULL, '46001',    'Spain'),
-(10253, 'DUNES', 3, '1997-03-14', '1997-03-28', '1997-03-20', 2, 55.2500, 'Dunes & Co. Delicatessen', 'Duinweg 56',        'Haarlem',  NULL, '2011 AB',  'Netherlands'),
-(10254, 'ROWAN', 1, '1997-03-17', '1997-04-14', '1997-03-24', 3, 19.8000, 'Rowan Tree Provisions',    '3 Rowan Quay',      'Galway',   NULL, 'H91 X2C4', 'Ireland');
+INSERT INTO Orders (OrderID, CustomerID, OrderDate, RequiredDate, ShippedDate) VALUES
+(10248, 'AMBER', '1997-03-04', '1997-04-01', '1997-03-11'),
+(10249, 'QUILL', '1997-03-05', '1997-04-02', '1997-03-09'),
+(10250, 'BIRCH', '1997-03-07', '1997-04-04', '1997-03-14'),
+(10251, 'AMBER', '1997-03-10', '1997-04-07', NULL),
+(10252, 'CEDAR', '1997-03-12', '1997-04-09', '1997-03-18'),
+(10253, 'DUNES', '1997-03-14', '1997-03-28', '1997-03-20'),
+(10254, 'ROWAN', '1997-03-17', '1997-04-14', '1997-03-24');
 
 INSERT INTO `Order Details` (OrderID, ProductID, UnitPrice, Quantity, Discount) VALUES
 (10248, 1, 16.5000, 12, 0),

@@ -14,26 +14,19 @@
 -- Roles: AuthorizedRoles and AuthorizedEditRoles are ';'-separated role names ("A;B;"). "All Users" is passed by
 -- everyone, guests included; every signed-in user has "Users"; "Administrators" holds the last tab (관리), which
 -- grants the admin links. A page opens with its template (PageTemplates.TemplateSrc) and its modules
--- (Modules, in ModuleOrder, each in its PaneName); a module whose .ascx does not exist yet is left out.
+-- (Modules, in ModuleOrder, each in its PaneName).
 -- GetLink(name) gives /DesktopDefault.aspx?pageid=<PageID of the page with that PageName>.
 
 -- == issue 13: portal framework ==
-CREATE TABLE Portals (
-	PortalID	INT NOT NULL PRIMARY KEY,
-	PortalName	VARCHAR(50) NOT NULL
-);
-
 CREATE TABLE Tabs (
 	TabID		INT NOT NULL PRIMARY KEY,
 	PortalID	INT NOT NULL,
 	TabOrder	INT NOT NULL,
-	TabName		VARCHAR(50) NOT NULL,
 	AuthorizedRoles	VARCHAR(256) NOT NULL
 );
 
 CREATE TABLE PageTemplates (
 	TemplateID	INT NOT NULL PRIMARY KEY,
-	TemplateName	VARCHAR(50) NOT NULL,
 	TemplateSrc	VARCHAR(100) NOT NULL
 );
 
@@ -51,7 +44,6 @@ CREATE TABLE Modules (
 	PageID		INT NOT NULL,
 	ModuleOrder	INT NOT NULL,
 	PaneName	VARCHAR(50) NOT NULL,
-	ModuleTitle	VARCHAR(100) NOT NULL,
 	DesktopSrc	VARCHAR(100) NOT NULL,
 	CacheTime	INT NOT NULL DEFAULT 0,		-- seconds; 0 = not cached
 	AuthorizedEditRoles	VARCHAR(256) NOT NULL
@@ -81,8 +73,7 @@ CREATE TABLE Users (
 	Phone		VARCHAR(20) NOT NULL,
 	Address1	VARCHAR(100) NOT NULL,
 	Address2	VARCHAR(100) NOT NULL,
-	UserDirectory	VARCHAR(50) NOT NULL,
-	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+	UserDirectory	VARCHAR(50) NOT NULL
 );
 
 CREATE TABLE UserRoles (
@@ -96,30 +87,28 @@ CREATE TABLE GlobalSettings (
 	SettingValue	TEXT NOT NULL
 );
 
-INSERT INTO Portals VALUES (1, 'PelvoRa');
-
 -- DesktopTabs in TabOrder; the last one is the admin tab.
 INSERT INTO Tabs VALUES
-	(1, 1, 1, '홈', 'All Users;'),
-	(2, 1, 2, '강좌', 'All Users;'),
-	(3, 1, 3, '자료실', 'All Users;'),
-	(4, 1, 4, '클럽', 'All Users;'),
-	(5, 1, 5, '쇼핑', 'All Users;'),
-	(6, 1, 6, '메일', 'Users;'),
-	(7, 1, 7, '마이페이지', 'Users;'),
-	(8, 1, 8, '관리', 'Administrators;');
+	(1, 1, 1, 'All Users;'),	-- 홈
+	(2, 1, 2, 'All Users;'),	-- 강좌
+	(3, 1, 3, 'All Users;'),	-- 자료실
+	(4, 1, 4, 'All Users;'),	-- 클럽
+	(5, 1, 5, 'All Users;'),	-- 쇼핑
+	(6, 1, 6, 'Users;'),	-- 메일
+	(7, 1, 7, 'Users;'),	-- 마이페이지
+	(8, 1, 8, 'Administrators;');	-- 관리
 
 INSERT INTO PageTemplates VALUES
-	(1, 'AdminTemplate01', '/Templates/AdminTemplate01.ascx'),
-	(2, 'AdminTemplate011', '/Templates/AdminTemplate011.ascx'),
-	(3, 'ClubsTemplate01', '/Templates/ClubsTemplate01.ascx'),
-	(4, 'DotNetTemplate01', '/Templates/DotNetTemplate01.ascx'),
-	(5, 'GeneralTemplate01', '/Templates/GeneralTemplate01.ascx'),
-	(6, 'GeneralTemplate02', '/Templates/GeneralTemplate02.ascx'),
-	(7, 'HomeTemplate01', '/Templates/HomeTemplate01.ascx'),
-	(8, 'MyPageTemplate01', '/Templates/MyPageTemplate01.ascx'),
-	(9, 'ShopTemplate01', '/Templates/ShopTemplate01.ascx'),
-	(10, 'WebmailTemplate01', '/Templates/WebmailTemplate01.ascx');
+	(1, '/Templates/AdminTemplate01.ascx'),
+	(2, '/Templates/AdminTemplate011.ascx'),
+	(3, '/Templates/ClubsTemplate01.ascx'),
+	(4, '/Templates/DotNetTemplate01.ascx'),
+	(5, '/Templates/GeneralTemplate01.ascx'),
+	(6, '/Templates/GeneralTemplate02.ascx'),
+	(7, '/Templates/HomeTemplate01.ascx'),
+	(8, '/Templates/MyPageTemplate01.ascx'),
+	(9, '/Templates/ShopTemplate01.ascx'),
+	(10, '/Templates/WebmailTemplate01.ascx');
 
 -- Pages: (PageID, TabID, PageOrder, PageName, TemplateID, AuthorizedRoles). The first page (tab 1, order 1) is
 -- the home page, opened when no pageid is given. web.config's loginUrl names page 2 (로그인).
@@ -170,87 +159,87 @@ INSERT INTO Pages VALUES
 	(81, 8, 2, '쇼핑세일이미지설정', 2, 'Administrators;'),
 	(82, 8, 3, '쇼핑배지이미지설정', 2, 'Administrators;');
 
--- Modules: (ModuleID, PageID, ModuleOrder, PaneName, ModuleTitle, DesktopSrc, CacheTime, AuthorizedEditRoles).
+-- Modules: (ModuleID, PageID, ModuleOrder, PaneName, DesktopSrc, CacheTime, AuthorizedEditRoles).
 -- ModuleID = PageID * 10 + n.
 INSERT INTO Modules VALUES
-	(11, 1, 1, 'LeftPane', '로그인', '/Home/LoginBox.ascx', 0, 'Administrators;'),
-	(12, 1, 2, 'LeftPane', '사용자 정보', '/Home/UserInfoView.ascx', 0, 'Administrators;'),
-	(13, 1, 3, 'ContentPane', '홈', '/Home/Home01.ascx', 0, 'Administrators;'),
-	(14, 1, 4, 'RightPane', '새 글', '/Home/FragBoard1.ascx', 0, 'Administrators;'),
-	(21, 2, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
-	(22, 2, 2, 'ContentPane', '로그인', '/Home/Login.ascx', 0, 'Administrators;'),
-	(31, 3, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
-	(32, 3, 2, 'ContentPane', '회원가입', '/Home/Joining.ascx', 0, 'Administrators;'),
-	(41, 4, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 0, 'Administrators;'),
-	(42, 4, 2, 'ContentPane', '공지사항', '/Announcements.ascx', 0, 'Administrators;'),
-	(43, 4, 3, 'RightPane', '연락처', '/Contacts.ascx', 0, 'Administrators;'),
-	(101, 10, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(102, 10, 2, 'ContentPane', '강좌', '/NewStudy/CommonBoard/Main.ascx', 0, 'Administrators;'),
-	(111, 11, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(112, 11, 2, 'ContentPane', '강좌 게시판', '/NewStudy/Lacture/LactureList.ascx', 0, 'Administrators;'),
-	(121, 12, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(122, 12, 2, 'ContentPane', '강좌 게시판', '/NewStudy/Lacture/ContentBody.ascx', 0, 'Administrators;'),
-	(131, 13, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(132, 13, 2, 'ContentPane', '강좌 게시판', '/NewStudy/Lacture/Write.ascx', 0, 'Administrators;'),
-	(141, 14, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(142, 14, 2, 'ContentPane', '강좌 게시판', '/NewStudy/Lacture/LactureEdit.ascx', 0, 'Administrators;'),
-	(151, 15, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(152, 15, 2, 'ContentPane', '강좌 게시판', '/NewStudy/Lacture/LactureReply.ascx', 0, 'Administrators;'),
-	(201, 20, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(202, 20, 2, 'ContentPane', '자료실', '/NewStudy/DownloadBoard/DownloadList.ascx', 0, 'Administrators;'),
-	(203, 20, 3, 'RightPane', '새 자료', '/NewStudy/DownloadBoard/DownloadMainFragment.ascx', 60, 'Administrators;'),
-	(211, 21, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(212, 21, 2, 'ContentPane', '자료 올리기', '/NewStudy/DownloadBoard/DownloadWrite.ascx', 0, 'Administrators;'),
-	(221, 22, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(222, 22, 2, 'ContentPane', '자료 고치기', '/NewStudy/DownloadBoard/DownloadEdit.ascx', 0, 'Administrators;'),
-	(231, 23, 1, 'LeftPane', '강좌 메뉴', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
-	(232, 23, 2, 'ContentPane', '의견', '/NewStudy/DownloadBoard/ReviewsList.ascx', 0, 'Administrators;'),
-	(233, 23, 3, 'ContentPane', '의견 쓰기', '/NewStudy/DownloadBoard/ReviewsWrite.ascx', 0, 'Administrators;'),
-	(234, 23, 4, 'ContentPane', '평가', '/NewStudy/DownloadBoard/VoteWrite.ascx', 0, 'Administrators;'),
-	(301, 30, 1, 'ContentPane', '클럽', '/Clubs/ClubsMain.ascx', 0, 'Administrators;'),
-	(302, 30, 2, 'ContentPane', '클럽 분류', '/Clubs/FragClubClass.ascx', 0, 'Administrators;'),
-	(303, 30, 3, 'ContentPane', '클럽 공지사항', '/Clubs/FragAnnouncements.ascx', 0, 'Administrators;'),
-	(311, 31, 1, 'ContentPane', '클럽 목록', '/Clubs/ClubClassList.ascx', 0, 'Administrators;'),
-	(321, 32, 1, 'ContentPane', '클럽 만들기', '/Clubs/ClubCreate.ascx', 0, 'Administrators;'),
-	(331, 33, 1, 'ContentPane', '클럽', '/Clubs/ClubSubMain.ascx', 0, 'Administrators;'),
-	(341, 34, 1, 'ContentPane', '클럽 관리', '/Clubs/ClubMangement.ascx', 0, 'Administrators;'),
-	(351, 35, 1, 'ContentPane', '클럽 회원', '/Clubs/MemberList.ascx', 0, 'Administrators;'),
-	(361, 36, 1, 'ContentPane', '클럽 게시판', '/Clubs/Board/ClubList.ascx', 0, 'Administrators;'),
-	(371, 37, 1, 'ContentPane', '클럽 게시판', '/Clubs/Board/ClubContentBody.ascx', 0, 'Administrators;'),
-	(381, 38, 1, 'ContentPane', '클럽 게시판', '/Clubs/Board/ClubWrite.ascx', 0, 'Administrators;'),
-	(391, 39, 1, 'ContentPane', '클럽 게시판', '/Clubs/Board/ClubEdit.ascx', 0, 'Administrators;'),
-	(401, 40, 1, 'ContentPane', '클럽 게시판', '/Clubs/Board/ClubReply.ascx', 0, 'Administrators;'),
-	(411, 41, 1, 'ContentPane', '클럽 공지사항', '/NewStudy/Lacture/LactureList.ascx', 0, 'Administrators;'),
-	(421, 42, 1, 'ContentPane', '클럽 공지사항', '/NewStudy/Lacture/ContentBody.ascx', 0, 'Administrators;'),
-	(431, 43, 1, 'ContentPane', '클럽 공지사항', '/NewStudy/Lacture/Write.ascx', 0, 'Administrators;'),
-	(441, 44, 1, 'ContentPane', '클럽 공지사항', '/NewStudy/Lacture/LactureEdit.ascx', 0, 'Administrators;'),
-	(451, 45, 1, 'ContentPane', '클럽 공지사항', '/NewStudy/Lacture/LactureReply.ascx', 0, 'Administrators;'),
-	(501, 50, 1, 'ContentPane', '쇼핑 분류', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
-	(502, 50, 2, 'ContentPane', '쇼핑', '/Shop/ShopMain.ascx', 0, 'Administrators;'),
-	(511, 51, 1, 'ContentPane', '쇼핑 분류', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
-	(512, 51, 2, 'ContentPane', '제품 목록', '/Shop/ShopProdList.ascx', 0, 'Administrators;'),
-	(521, 52, 1, 'ContentPane', '쇼핑 분류', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
-	(522, 52, 2, 'ContentPane', '제품', '/Shop/ShopProdDetail.ascx', 0, 'Administrators;'),
-	(531, 53, 1, 'ContentPane', '장바구니', '/Shop/ShoppingCartList.ascx', 0, 'Administrators;'),
-	(601, 60, 1, 'LeftPane', '메일 메뉴', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
-	(602, 60, 2, 'ContentPane', '메일', '/WebMail/WebmailMain.ascx', 0, 'Administrators;'),
-	(611, 61, 1, 'LeftPane', '메일 메뉴', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
-	(612, 61, 2, 'ContentPane', '메일 읽기', '/WebMail/WebmailReadMail.ascx', 0, 'Administrators;'),
-	(621, 62, 1, 'LeftPane', '메일 메뉴', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
-	(622, 62, 2, 'ContentPane', '메일 쓰기', '/WebMail/WebmailWriteMail.ascx', 0, 'Administrators;'),
-	(631, 63, 1, 'LeftPane', '메일 메뉴', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
-	(632, 63, 2, 'ContentPane', '수신 확인', '/WebMail/ReceptionCheck.ascx', 0, 'Administrators;'),
-	(641, 64, 1, 'LeftPane', '메일 메뉴', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
-	(642, 64, 2, 'ContentPane', '주소록', '/WebMail/AddressBookManage.ascx', 0, 'Administrators;'),
-	(701, 70, 1, 'LeftPane', '마이페이지 메뉴', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
-	(702, 70, 2, 'ContentPane', '마이페이지', '/MyPage/MyPageMain.ascx', 0, 'Administrators;'),
-	(711, 71, 1, 'LeftPane', '마이페이지 메뉴', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
-	(712, 71, 2, 'ContentPane', '메세지', '/MyPage/MyPage.ascx', 0, 'Administrators;'),
-	(721, 72, 1, 'LeftPane', '마이페이지 메뉴', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
-	(722, 72, 2, 'ContentPane', '아바타', '/MyPage/UserAvatarManage.ascx', 0, 'Administrators;'),
-	(801, 80, 1, 'LeftPane', '메뉴', '/GeneralMenu.ascx', 5, 'Administrators;'),
-	(811, 81, 1, 'ContentPane', '세일 이미지', '/Shop/ShopSetUpSaleDaltavan.ascx', 0, 'Administrators;'),
-	(821, 82, 1, 'ContentPane', '베스트/추천 이미지', '/Shop/ShopSetUpBothDaltavan.ascx', 0, 'Administrators;');
+	(11, 1, 1, 'LeftPane', '/Home/LoginBox.ascx', 0, 'Administrators;'),
+	(12, 1, 2, 'LeftPane', '/Home/UserInfoView.ascx', 0, 'Administrators;'),
+	(13, 1, 3, 'ContentPane', '/Home/Home01.ascx', 0, 'Administrators;'),
+	(14, 1, 4, 'RightPane', '/Home/FragBoard1.ascx', 0, 'Administrators;'),
+	(21, 2, 1, 'LeftPane', '/GeneralMenu.ascx', 0, 'Administrators;'),
+	(22, 2, 2, 'ContentPane', '/Home/Login.ascx', 0, 'Administrators;'),
+	(31, 3, 1, 'LeftPane', '/GeneralMenu.ascx', 0, 'Administrators;'),
+	(32, 3, 2, 'ContentPane', '/Home/Joining.ascx', 0, 'Administrators;'),
+	(41, 4, 1, 'LeftPane', '/GeneralMenu.ascx', 0, 'Administrators;'),
+	(42, 4, 2, 'ContentPane', '/Announcements.ascx', 0, 'Administrators;'),
+	(43, 4, 3, 'RightPane', '/Contacts.ascx', 0, 'Administrators;'),
+	(101, 10, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(102, 10, 2, 'ContentPane', '/NewStudy/CommonBoard/Main.ascx', 0, 'Administrators;'),
+	(111, 11, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(112, 11, 2, 'ContentPane', '/NewStudy/Lacture/LactureList.ascx', 0, 'Administrators;'),
+	(121, 12, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(122, 12, 2, 'ContentPane', '/NewStudy/Lacture/ContentBody.ascx', 0, 'Administrators;'),
+	(131, 13, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(132, 13, 2, 'ContentPane', '/NewStudy/Lacture/Write.ascx', 0, 'Administrators;'),
+	(141, 14, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(142, 14, 2, 'ContentPane', '/NewStudy/Lacture/LactureEdit.ascx', 0, 'Administrators;'),
+	(151, 15, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(152, 15, 2, 'ContentPane', '/NewStudy/Lacture/LactureReply.ascx', 0, 'Administrators;'),
+	(201, 20, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(202, 20, 2, 'ContentPane', '/NewStudy/DownloadBoard/DownloadList.ascx', 0, 'Administrators;'),
+	(203, 20, 3, 'RightPane', '/NewStudy/DownloadBoard/DownloadMainFragment.ascx', 60, 'Administrators;'),
+	(211, 21, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(212, 21, 2, 'ContentPane', '/NewStudy/DownloadBoard/DownloadWrite.ascx', 0, 'Administrators;'),
+	(221, 22, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(222, 22, 2, 'ContentPane', '/NewStudy/DownloadBoard/DownloadEdit.ascx', 0, 'Administrators;'),
+	(231, 23, 1, 'LeftPane', '/NewStudy/Menu.ascx', 0, 'Administrators;'),
+	(232, 23, 2, 'ContentPane', '/NewStudy/DownloadBoard/ReviewsList.ascx', 0, 'Administrators;'),
+	(233, 23, 3, 'ContentPane', '/NewStudy/DownloadBoard/ReviewsWrite.ascx', 0, 'Administrators;'),
+	(234, 23, 4, 'ContentPane', '/NewStudy/DownloadBoard/VoteWrite.ascx', 0, 'Administrators;'),
+	(301, 30, 1, 'ContentPane', '/Clubs/ClubsMain.ascx', 0, 'Administrators;'),
+	(302, 30, 2, 'ContentPane', '/Clubs/FragClubClass.ascx', 0, 'Administrators;'),
+	(303, 30, 3, 'ContentPane', '/Clubs/FragAnnouncements.ascx', 0, 'Administrators;'),
+	(311, 31, 1, 'ContentPane', '/Clubs/ClubClassList.ascx', 0, 'Administrators;'),
+	(321, 32, 1, 'ContentPane', '/Clubs/ClubCreate.ascx', 0, 'Administrators;'),
+	(331, 33, 1, 'ContentPane', '/Clubs/ClubSubMain.ascx', 0, 'Administrators;'),
+	(341, 34, 1, 'ContentPane', '/Clubs/ClubMangement.ascx', 0, 'Administrators;'),
+	(351, 35, 1, 'ContentPane', '/Clubs/MemberList.ascx', 0, 'Administrators;'),
+	(361, 36, 1, 'ContentPane', '/Clubs/Board/ClubList.ascx', 0, 'Administrators;'),
+	(371, 37, 1, 'ContentPane', '/Clubs/Board/ClubContentBody.ascx', 0, 'Administrators;'),
+	(381, 38, 1, 'ContentPane', '/Clubs/Board/ClubWrite.ascx', 0, 'Administrators;'),
+	(391, 39, 1, 'ContentPane', '/Clubs/Board/ClubEdit.ascx', 0, 'Administrators;'),
+	(401, 40, 1, 'ContentPane', '/Clubs/Board/ClubReply.ascx', 0, 'Administrators;'),
+	(411, 41, 1, 'ContentPane', '/NewStudy/Lacture/LactureList.ascx', 0, 'Administrators;'),
+	(421, 42, 1, 'ContentPane', '/NewStudy/Lacture/ContentBody.ascx', 0, 'Administrators;'),
+	(431, 43, 1, 'ContentPane', '/NewStudy/Lacture/Write.ascx', 0, 'Administrators;'),
+	(441, 44, 1, 'ContentPane', '/NewStudy/Lacture/LactureEdit.ascx', 0, 'Administrators;'),
+	(451, 45, 1, 'ContentPane', '/NewStudy/Lacture/LactureReply.ascx', 0, 'Administrators;'),
+	(501, 50, 1, 'ContentPane', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
+	(502, 50, 2, 'ContentPane', '/Shop/ShopMain.ascx', 0, 'Administrators;'),
+	(511, 51, 1, 'ContentPane', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
+	(512, 51, 2, 'ContentPane', '/Shop/ShopProdList.ascx', 0, 'Administrators;'),
+	(521, 52, 1, 'ContentPane', '/Shop/ShopMasterViewLeftMenu.ascx', 0, 'Administrators;'),
+	(522, 52, 2, 'ContentPane', '/Shop/ShopProdDetail.ascx', 0, 'Administrators;'),
+	(531, 53, 1, 'ContentPane', '/Shop/ShoppingCartList.ascx', 0, 'Administrators;'),
+	(601, 60, 1, 'LeftPane', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
+	(602, 60, 2, 'ContentPane', '/WebMail/WebmailMain.ascx', 0, 'Administrators;'),
+	(611, 61, 1, 'LeftPane', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
+	(612, 61, 2, 'ContentPane', '/WebMail/WebmailReadMail.ascx', 0, 'Administrators;'),
+	(621, 62, 1, 'LeftPane', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
+	(622, 62, 2, 'ContentPane', '/WebMail/WebmailWriteMail.ascx', 0, 'Administrators;'),
+	(631, 63, 1, 'LeftPane', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
+	(632, 63, 2, 'ContentPane', '/WebMail/ReceptionCheck.ascx', 0, 'Administrators;'),
+	(641, 64, 1, 'LeftPane', '/WebMail/WebmailLeftMenu.ascx', 0, 'Administrators;'),
+	(642, 64, 2, 'ContentPane', '/WebMail/AddressBookManage.ascx', 0, 'Administrators;'),
+	(701, 70, 1, 'LeftPane', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
+	(702, 70, 2, 'ContentPane', '/MyPage/MyPageMain.ascx', 0, 'Administrators;'),
+	(711, 71, 1, 'LeftPane', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
+	(712, 71, 2, 'ContentPane', '/MyPage/MyPage.ascx', 0, 'Administrators;'),
+	(721, 72, 1, 'LeftPane', '/MyPage/MyPageLeftMenu.ascx', 0, 'Administrators;'),
+	(722, 72, 2, 'ContentPane', '/MyPage/UserAvatarManage.ascx', 0, 'Administrators;'),
+	(801, 80, 1, 'LeftPane', '/GeneralMenu.ascx', 5, 'Administrators;'),
+	(811, 81, 1, 'ContentPane', '/Shop/ShopSetUpSaleDaltavan.ascx', 0, 'Administrators;'),
+	(821, 82, 1, 'ContentPane', '/Shop/ShopSetUpBothDaltavan.ascx', 0, 'Administrators;');
 
 -- LactureList reads the board number from its module setting TableID (boards: issue 15's BBSInfo rows;
 -- board 1 = 강좌게시판_*, board 2 = '클럽 공지사항' with the 클럽일반보드_* pages).
@@ -269,9 +258,7 @@ INSERT INTO Users (UserID, Password, Name, Email, Joomin, Birthday, ZipNumber, P
 	('member', 'member', '회원', 'member@127.0.0.1', '850505-2000003', '1985-05-05', '135-080', '02-000-0001', '서울시 강남구', '2번지', 'Users1');
 
 INSERT INTO UserRoles VALUES
-	('admin', 1),
-	('admin', 2),
-	('member', 2);
+	('admin', 1);
 
 INSERT INTO GlobalSettings VALUES
 	('hotNewsContent', '<b>PelvoRa</b>에 오신 것을 환영합니다.'),
@@ -282,7 +269,7 @@ DELIMITER //
 -- DesktopTabs, in order (PortalSettings).
 CREATE PROCEDURE PortalGetTabs()
 BEGIN
-	SELECT t.PortalID, t.TabID, t.TabName, t.AuthorizedRoles
+	SELECT t.PortalID, t.TabID, t.AuthorizedRoles
 	FROM Tabs t
 	ORDER BY t.TabOrder;
 END //
@@ -321,14 +308,6 @@ BEGIN
 	FROM UserRoles ur
 		JOIN Roles r ON r.RoleID = ur.RoleID
 	WHERE ur.UserID = UserID;
-END //
-
--- A user's name and folder (Global: the usersInfo cookie).
-CREATE PROCEDURE PortalGetUserInfo(IN UserID VARCHAR(12))
-BEGIN
-	SELECT u.Name, u.UserDirectory
-	FROM Users u
-	WHERE u.UserID = UserID;
 END //
 
 DELIMITER ;
@@ -434,8 +413,8 @@ END //
 CREATE PROCEDURE SP_LACTURE_GET_Recent_List(IN TableName VARCHAR(50), IN TopCount CHAR(3))
 BEGIN
 	SET @lacture_sql = CONCAT('SELECT ID, Subject, TreeID, Writer, RegDate, GroupID, Content, Format FROM `',
-		REPLACE(TableName, '`', '``'), '` ORDER BY `Order` DESC LIMIT ', CAST(TRIM(TopCount) AS UNSIGNED));
-	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+		REPLACE(TableName, '`', '``'), '` ORDER BY `Order` DESC LIMIT ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING CAST(TRIM(TopCount) AS UNSIGNED); DEALLOCATE PREPARE s;
 END //
 
 -- Paging in two steps (BoardLactureDB.GetList): the count gives RecCount, PageCount and ASC_Count, the number of
@@ -457,8 +436,8 @@ CREATE PROCEDURE LactureListPage(IN TableName VARCHAR(50), IN WhereClause VARCHA
 BEGIN
 	SET @lacture_sql = CONCAT('SELECT ID, Subject, Writer, Viewed, RegDate, Email, TreeID, GroupID, FileCount ',
 		'FROM (SELECT * FROM `', REPLACE(TableName, '`', '``'), '` ', IFNULL(WhereClause, ''),
-		' ORDER BY `Order` LIMIT ', GREATEST(ASC_COUNT, 0), ') p ORDER BY `Order` DESC LIMIT ', GREATEST(ROW_COUNT, 0));
-	PREPARE s FROM @lacture_sql; EXECUTE s; DEALLOCATE PREPARE s;
+		' ORDER BY `Order` LIMIT ?) p ORDER BY `Order` DESC LIMIT ?');
+	PREPARE s FROM @lacture_sql; EXECUTE s USING ASC_COUNT, ROW_COUNT; DEALLOCATE PREPARE s;
 END //
 
 CREATE PROCEDURE SP_LACTURE_BOARD_LIST_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT,
@@ -851,10 +830,16 @@ CREATE TABLE ClubsBoardInfo (
 	KEY (ClubID)
 );
 
+-- A club as the Club_GetClubList* procedures list it (ClubsMain, ClubClassList).
+CREATE VIEW ClubList AS
+	SELECT c.ID, c.Subject, c.ClassID, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
+		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
+	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID;
+
 -- The club side menu (Clubs/SubClubMenu: board choice kept in dlIdx2) above the member list and the board list.
 INSERT INTO Modules VALUES
-	(350, 35, 0, 'ContentPane', '클럽 메뉴', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;'),
-	(360, 36, 0, 'ContentPane', '클럽 메뉴', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;');
+	(350, 35, 0, 'ContentPane', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;'),
+	(360, 36, 0, 'ContentPane', '/Clubs/SubClubMenu.ascx', 0, 'Administrators;');
 
 DELIMITER //
 
@@ -918,8 +903,7 @@ END //
 CREATE PROCEDURE Club_JoinClubUser(IN ClubID INT, IN UserID VARCHAR(12), IN SelfIntroduction VARCHAR(300),
 	IN OpenInformations VARCHAR(200), IN Agreement BOOLEAN, OUT RETURN_VALUE INT)
 BEGIN
-	INSERT INTO ClubUsers (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement)
-	VALUES (ClubID, UserID, SelfIntroduction, OpenInformations, Agreement);
+	CALL Club_UserJoin(ClubID, UserID, SelfIntroduction, OpenInformations, Agreement);
 	SET RETURN_VALUE = 1;
 END //
 
@@ -1050,59 +1034,46 @@ BEGIN
 	SELECT k.Name, k.ImagePath FROM ClubClasses k WHERE k.ID = ID;
 END //
 
--- Club lists (ClubsMain, ClubClassList): ID, Subject, class, PublicType, sysop, MemberCount, CreatedDate, IntroHtml.
 CREATE PROCEDURE Club_GetClubList(IN ClassID INT)
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	WHERE c.ClassID = ClassID
-	ORDER BY c.Subject;
+	SELECT l.* FROM ClubList l
+	WHERE l.ClassID = ClassID
+	ORDER BY l.Subject;
 END //
 
 CREATE PROCEDURE Club_GetClubListOrderByCreatedDate()
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	ORDER BY c.CreatedDate DESC, c.ID DESC
+	SELECT l.* FROM ClubList l
+	ORDER BY l.CreatedDate DESC, l.ID DESC
 	LIMIT 10;
 END //
 
 CREATE PROCEDURE Club_GetClubListOrderByMemberCount()
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	ORDER BY MemberCount DESC, c.ID
+	SELECT l.* FROM ClubList l
+	ORDER BY l.MemberCount DESC, l.ID
 	LIMIT 10;
 END //
 
 CREATE PROCEDURE Club_GetClubListWhereSubject(IN Subject VARCHAR(50))
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	WHERE c.Subject LIKE CONCAT('%', Subject, '%')
-	ORDER BY c.Subject;
+	SELECT l.* FROM ClubList l
+	WHERE l.Subject LIKE CONCAT('%', Subject, '%')
+	ORDER BY l.Subject;
 END //
 
 CREATE PROCEDURE Club_GetClubListWhereIntroHtml(IN IntroHtml VARCHAR(50))
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	WHERE c.IntroHtml LIKE CONCAT('%', IntroHtml, '%')
-	ORDER BY c.Subject;
+	SELECT l.* FROM ClubList l
+	WHERE l.IntroHtml LIKE CONCAT('%', IntroHtml, '%')
+	ORDER BY l.Subject;
 END //
 
 CREATE PROCEDURE Club_GetClubListWhereSysopId(IN SysopID VARCHAR(12))
 BEGIN
-	SELECT c.ID, c.Subject, k.Name AS ClassName, c.PublicType, c.SysopID, c.CreatedDate, c.IntroHtml,
-		(SELECT COUNT(*) FROM ClubUsers m WHERE m.ClubID = c.ID AND m.Agreement = 1) AS MemberCount
-	FROM Clubs c JOIN ClubClasses k ON k.ID = c.ClassID
-	WHERE c.SysopID = SysopID
-	ORDER BY c.Subject;
+	SELECT l.* FROM ClubList l
+	WHERE l.SysopID = SysopID
+	ORDER BY l.Subject;
 END //
 
 DELIMITER ;
@@ -1759,7 +1730,6 @@ CREATE TABLE ShopProducts (
 	BestImageTail	CHAR(18) NOT NULL DEFAULT '',
 	SaleImageTail	CHAR(18) NOT NULL DEFAULT '',
 	RecomImageTail	CHAR(18) NOT NULL DEFAULT '',
-	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
 	KEY (IndexID)
 );
 
@@ -1798,7 +1768,6 @@ CREATE TABLE ShopCart (
 	CartID		VARCHAR(50) NOT NULL,
 	Quantity	INT NOT NULL,
 	ProductID	INT NOT NULL,
-	RegDate		DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP,
 	KEY (CartID)
 );
 
@@ -2109,33 +2078,20 @@ BEGIN
 	SET RETURN_VALUE = BoardID;
 END //
 
--- Paging in two steps (BoardClubDB.GetList): the count gives RecCount, PageCount and ASC_Count, the number of posts
--- from the first of page PAGE to the end of the list; the list takes those ASC_Count last posts and shows the first
--- ROW_COUNT of them. WhereClause: the caller's " where <column> Like '%x%' and ... " or ''.
-CREATE PROCEDURE ClubBoardListCount(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN PAGE INT,
-	INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT, OUT PageCount INT)
-BEGIN
-	SET @club_board_sql = CONCAT('SELECT COUNT(*) INTO @club_board_count FROM `', REPLACE(TableName, '`', '``'), '` ',
-		IFNULL(WhereClause, ''));
-	PREPARE s FROM @club_board_sql; EXECUTE s; DEALLOCATE PREPARE s;
-	SET RecCount = @club_board_count;
-	SET PageCount = CEILING(RecCount / ROW_COUNT);
-	SET ASC_Count = GREATEST(RecCount - (PAGE - 1) * ROW_COUNT, 0);
-END //
-
+-- Paging in two steps as on the lecture boards (BoardClubDB.GetList): the count is the lecture boards' LactureListCount.
 CREATE PROCEDURE ClubBoardListPage(IN TableName VARCHAR(50), IN WhereClause VARCHAR(200), IN ASC_COUNT INT,
 	IN ROW_COUNT INT)
 BEGIN
 	SET @club_board_sql = CONCAT('SELECT PID, Subject, Writer, Visited, RegDate, Email, TreeID, MID, FileCount ',
 		'FROM (SELECT * FROM `', REPLACE(TableName, '`', '``'), '` ', IFNULL(WhereClause, ''),
-		' ORDER BY LinkID LIMIT ', GREATEST(ASC_COUNT, 0), ') p ORDER BY LinkID DESC LIMIT ', GREATEST(ROW_COUNT, 0));
-	PREPARE s FROM @club_board_sql; EXECUTE s; DEALLOCATE PREPARE s;
+		' ORDER BY LinkID LIMIT ?) p ORDER BY LinkID DESC LIMIT ?');
+	PREPARE s FROM @club_board_sql; EXECUTE s USING ASC_COUNT, ROW_COUNT; DEALLOCATE PREPARE s;
 END //
 
 CREATE PROCEDURE SP_Club_BOARD_LIST_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT, OUT RecCount INT,
 	OUT PageCount INT, IN TableName VARCHAR(50))
 BEGIN
-	CALL ClubBoardListCount(TableName, '', PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+	CALL LactureListCount(TableName, '', PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
 END //
 
 CREATE PROCEDURE SP_Club_BOARD_LIST(IN ASC_COUNT INT, IN ROW_COUNT INT, IN TableName VARCHAR(50))
@@ -2146,7 +2102,7 @@ END //
 CREATE PROCEDURE SP_Club_BOARD_LIST_WITH_WHERE_COUNT(IN PAGE INT, INOUT ROW_COUNT INT, OUT ASC_Count INT,
 	OUT RecCount INT, OUT PageCount INT, IN `Where` VARCHAR(200), IN TableName VARCHAR(50))
 BEGIN
-	CALL ClubBoardListCount(TableName, `Where`, PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
+	CALL LactureListCount(TableName, `Where`, PAGE, ROW_COUNT, ASC_Count, RecCount, PageCount);
 END //
 
 CREATE PROCEDURE SP_Club_BOARD_LIST_WITH_WHERE(IN ASC_COUNT INT, IN ROW_COUNT INT, IN WHERE_CLAUSE VARCHAR(200),
@@ -2172,11 +2128,10 @@ BEGIN
 	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
 END //
 
+-- The Files tables of both kinds of board have the same shape.
 CREATE PROCEDURE SP_Club_GET_FILEINFO(IN PID BIGINT, IN TableName VARCHAR(50))
 BEGIN
-	SET @club_board_sql = CONCAT('SELECT blfFileName, blfSize FROM `', REPLACE(CONCAT(TableName, 'Files'), '`', '``'),
-		'` WHERE blfPID = ? ORDER BY blfID');
-	PREPARE s FROM @club_board_sql; EXECUTE s USING PID; DEALLOCATE PREPARE s;
+	CALL SP_LACTURE_GET_FILEINFO(PID, TableName);
 END //
 
 -- A new thread at the top of the list; returns the post's PID.

@@ -3,7 +3,7 @@
 <head><title>CustomerOrderDataGrid</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:DataGrid id="CustomerDataGrid" runat="server" AutoGenerateColumns="false" CellPadding="4" OnItemDataBound="CustomerDataGrid_OnItemDataBound">
+<asp:DataGrid id="CustomerDataGrid" runat="server" AutoGenerateColumns="false" OnItemDataBound="CustomerDataGrid_OnItemDataBound">
 	<Columns>
 		<asp:BoundColumn HeaderText="Customer ID" DataField="CustomerID" />
 		<asp:HyperLinkColumn HeaderText="Company" DataTextField="CompanyName" DataNavigateUrlField="CustomerID"

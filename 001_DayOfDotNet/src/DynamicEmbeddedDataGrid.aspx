@@ -3,7 +3,7 @@
 <head><title>DynamicEmbeddedDataGrid</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:DataGrid id="BookDataGrid" runat="server" AutoGenerateColumns="false" CellPadding="4" OnItemDataBound="BookDataGrid_OnItemDataBound">
+<asp:DataGrid id="BookDataGrid" runat="server" AutoGenerateColumns="false" OnItemDataBound="BookDataGrid_OnItemDataBound">
 	<Columns>
 		<asp:BoundColumn HeaderText="ISBN" DataField="ISBN" />
 		<asp:HyperLinkColumn HeaderText="Title" DataTextField="Title" DataNavigateUrlField="ISBN"

@@ -3,7 +3,7 @@
 <head><title>EditableDataGrid</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:DataGrid id="BookDataGrid" runat="server" AutoGenerateColumns="false" CellPadding="4"
+<asp:DataGrid id="BookDataGrid" runat="server" AutoGenerateColumns="false"
 	OnEditCommand="DataGrid_OnEditCommand" OnCancelCommand="DataGrid_OnCancelCommand" OnUpdateCommand="DataGrid_OnUpdateCommand">
 	<Columns>
 		<asp:EditCommandColumn EditText="Edit" UpdateText="Update" CancelText="Cancel" />

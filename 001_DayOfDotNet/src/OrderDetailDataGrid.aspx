@@ -3,7 +3,7 @@
 <head><title>OrderDetailDataGrid</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:DataGrid id="OrderDataGrid" runat="server" AutoGenerateColumns="false" CellPadding="4" OnItemDataBound="OrderDataGrid_OnItemDataBound">
+<asp:DataGrid id="OrderDataGrid" runat="server" AutoGenerateColumns="false" OnItemDataBound="OrderDataGrid_OnItemDataBound">
 	<Columns>
 		<asp:BoundColumn HeaderText="Order ID" DataField="OrderID" />
 		<asp:TemplateColumn HeaderText="Order Lines" />

@@ -3,7 +3,7 @@
 <head><title>SortingDataGrid2</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:DataGrid id="DataGrid1" runat="server" AllowSorting="true" CellPadding="4" OnSortCommand="SortCommand_OnClick" />
+<asp:DataGrid id="DataGrid1" runat="server" AllowSorting="true" OnSortCommand="SortCommand_OnClick" />
 </form>
 </body>
 </html>

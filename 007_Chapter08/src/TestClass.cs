@@ -1,5 +1,3 @@
-using System;
-
 namespace Chapter08
 {
 	/// <summary>
@@ -7,13 +5,8 @@ namespace Chapter08
 	/// </summary>
 	public class TestClass
 	{
-		private string _a;
-		private string _b;
-
 		public TestClass(string a, string b)
 		{
-			_a = a;
-			_b = b;
 		}
 	}
 }

@@ -12,14 +12,14 @@
 <input id="btnOpenOverManagerWin" type="button" value="대비 이미지 관리" runat="server" onclick="window.open('OverImageManager.aspx', 'OverImageManager', 'width=400,height=500,scrollbars=yes')">
 <input id="hiddenOverImage" type="hidden" runat="server">
 <asp:LinkButton id="lnkbtnChangeOverImage" runat="server">대비 이미지 변경</asp:LinkButton><br>
-문자 위치 <asp:RadioButtonList id="rdobtnlstStringPlace" runat="server" RepeatDirection="Horizontal">
+문자 위치 <asp:RadioButtonList id="rdobtnlstStringPlace" runat="server">
 <asp:ListItem Value="1">앞</asp:ListItem>
 <asp:ListItem Value="2" Selected="True">뒤</asp:ListItem>
 </asp:RadioButtonList>
 추가 문자 <asp:TextBox id="txtAppendString" runat="server">% 할인</asp:TextBox><br>
 글꼴 <asp:DropDownList id="drpdnlstStringFonts" runat="server"></asp:DropDownList>
 크기 <asp:DropDownList id="drpdnlstStringFontSize" runat="server"></asp:DropDownList><br>
-색상 <asp:Table id="tablColors" runat="server" CellSpacing="1"></asp:Table>
+색상 <asp:Table id="tablColors" runat="server"></asp:Table>
 <asp:Label id="lblSelectedColor" runat="server" Width="20px">&nbsp;</asp:Label>
 <asp:TextBox id="txtSelectedColor" runat="server">Red</asp:TextBox><br>
 대비 <asp:DropDownList id="drpdnlstOverAlpha" runat="server"></asp:DropDownList>%<br>

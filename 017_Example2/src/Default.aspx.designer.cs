@@ -1,6 +1,3 @@
-using System;
-using System.Data;
-
 namespace Example2
 {
     public partial class WebForm1
@@ -13,13 +10,9 @@ namespace Example2
         private void InitializeComponent()
         {
             this.ds = new System.Data.DataSet();
-            ((System.ComponentModel.ISupportInitialize)(this.ds)).BeginInit();
             this.btnAddRow.Click += new System.EventHandler(this.btnAddRow_Click);
             this.btnUndo.Click += new System.EventHandler(this.btnUndo_Click);
             this.btnConfirm.Click += new System.EventHandler(this.btnConfirm_Click);
-            this.ds.DataSetName = "dsAuthors";
-            this.ds.Locale = new System.Globalization.CultureInfo("en-US");
-            ((System.ComponentModel.ISupportInitialize)(this.ds)).EndInit();
         }
         #endregion
     }

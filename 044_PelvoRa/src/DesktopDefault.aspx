@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="frmPortal" method="post" runat="server">
+<form runat="server">
 <asp:PlaceHolder id="PagePlaceHolder" runat="server" />
 </form>
 </body>

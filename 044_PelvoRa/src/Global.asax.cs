@@ -45,15 +45,9 @@ namespace PelvoRa
 			HttpCookie rolesCookie = Request.Cookies["portalroles"];
 			if (rolesCookie != null && rolesCookie.Value != null && rolesCookie.Value != "")
 			{
-				try
-				{
-					FormsAuthenticationTicket ticket = FormsAuthentication.Decrypt(rolesCookie.Value);
-					if (ticket != null && ticket.Name == userId && !ticket.Expired)
-						roles = ticket.UserData;
-				}
-				catch (Exception)
-				{
-				}
+				FormsAuthenticationTicket ticket = FormsAuthentication.Decrypt(rolesCookie.Value);
+				if (ticket != null && ticket.Name == userId && !ticket.Expired)
+					roles = ticket.UserData;
 			}
 
 			HttpCookie infoCookie = Request.Cookies["usersInfo"];
@@ -88,25 +82,21 @@ namespace PelvoRa
 				myCommand.Parameters.Add("@UserID", SqlDbType.VarChar, 12).Value = userId;
 				SqlDataReader dr = myCommand.ExecuteReader();
 				while (dr.Read())
-					if ((string)dr["RoleName"] != "Users")
-						roles += ";" + (string)dr["RoleName"];
-				dr.Close();
-
-				myCommand = new SqlCommand("PortalGetUserInfo", myConnection);
-				myCommand.CommandType = CommandType.StoredProcedure;
-				myCommand.Parameters.Add("@UserID", SqlDbType.VarChar, 12).Value = userId;
-				dr = myCommand.ExecuteReader();
-				if (dr.Read())
-				{
-					name = dr["Name"].ToString();
-					userDir = dr["UserDirectory"].ToString();
-				}
+					roles += ";" + (string)dr["RoleName"];
 				dr.Close();
 			}
 			finally
 			{
 				myConnection.Close();
 			}
+
+			SqlDataReader user = new UsersDB().GetSingleUser(userId);
+			if (user.Read())
+			{
+				name = user["Name"].ToString();
+				userDir = user["UserDirectory"].ToString();
+			}
+			user.Close();
 
 			FormsAuthenticationTicket ticket = new FormsAuthenticationTicket(1, userId, DateTime.Now,
 				DateTime.Now.AddHours(1), false, roles);

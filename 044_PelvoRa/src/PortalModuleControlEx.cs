@@ -15,10 +15,7 @@ namespace PelvoRa
 		/// </summary>
 		public string GetLink(string pageName)
 		{
-			PortalSettings settings = (PortalSettings)HttpContext.Current.Items["PortalSettings"];
-			if (settings == null)
-				settings = new PortalSettings(0);
-			return settings.GetPageLink(pageName);
+			return ((PortalSettings)HttpContext.Current.Items["PortalSettings"]).GetPageLink(pageName);
 		}
 
 		// 캐시 키에는 "__Obj"가 앞에 붙는다 (CommonMethods와 같은 키).

@@ -3,8 +3,6 @@ using System.Collections;
 using System.Configuration;
 using System.Data;
 using System.Data.SqlClient;
-using System.IO;
-using System.Web;
 
 namespace PelvoRa
 {
@@ -107,9 +105,7 @@ namespace PelvoRa
 					module.CacheTime = (int)dr["CacheTime"];
 					module.DesktopSrc = (string)dr["DesktopSrc"];
 					module.AuthorizedEditRoles = (string)dr["AuthorizedEditRoles"];
-					// 아직 뷰(.ascx)가 없는 모듈은 건너뛴다. 페이지는 템플릿과 나머지 모듈로 열린다.
-					if (File.Exists(HttpContext.Current.Server.MapPath(module.DesktopSrc)))
-						ActivePage.Modules.Add(module);
+					ActivePage.Modules.Add(module);
 				}
 				dr.Close();
 			}

@@ -6,7 +6,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="Form1" method="post" runat="server">
+<form runat="server">
 <asp:TextBox id="TextBox1" runat="server" />
 <asp:RequiredFieldValidator id="RequiredFieldValidator1" runat="server" ControlToValidate="TextBox1" ErrorMessage="TextBox1을 입력하세요." /><br>
 <asp:TextBox id="TextBox2" runat="server" />

@@ -7,7 +7,6 @@ namespace ADODB
 {
 	public enum SaveOptionsEnum
 	{
-		adSaveCreateNotExist = 1,
 		adSaveCreateOverWrite = 2
 	}
 
@@ -44,8 +43,7 @@ namespace ADODB
 
 		public void SaveToFile(string FileName, SaveOptionsEnum Options)
 		{
-			FileMode mode = Options == SaveOptionsEnum.adSaveCreateOverWrite ? FileMode.Create : FileMode.CreateNew;
-			using (FileStream file = new FileStream(FileName, mode, FileAccess.Write))
+			using (FileStream file = new FileStream(FileName, FileMode.Create, FileAccess.Write))
 				file.Write(data, 0, data.Length);
 		}
 	}

@@ -14,7 +14,6 @@ namespace CdoInterop
 
 	public enum CdoEventStatus
 	{
-		cdoRunNextSink = 0,
-		cdoSkipRemainingSinks = 1
+		cdoRunNextSink = 0
 	}
 }

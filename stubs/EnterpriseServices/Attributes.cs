@@ -9,9 +9,7 @@ namespace System.EnterpriseServices
 	{
 		Disabled = 0,
 		NotSupported = 1,
-		Supported = 2,
-		Required = 3,
-		RequiresNew = 4
+		Required = 3
 	}
 
 	[AttributeUsage(AttributeTargets.Class)]

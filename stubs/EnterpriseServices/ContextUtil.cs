@@ -4,7 +4,6 @@
 // connection opened in the call enlists in it. Built into the stand-in assembly and, with the framework's
 // TransactionOption, into 052_WebServices.
 using System;
-using System.Runtime.InteropServices;
 using System.Transactions;
 
 namespace System.EnterpriseServices
@@ -31,14 +30,12 @@ namespace System.EnterpriseServices
 
 		public static bool DeactivateOnReturn
 		{
-			get { return ObjectContext.Get().Done; }
 			set { ObjectContext.Get().Done = value; }
 		}
 	}
 
 	/// <summary>
-	/// The context of one activation: its transaction (COM+ starts one for Required when the caller has none and for
-	/// RequiresNew, joins the caller's for Required and Supported) and the bits its calls set.
+	/// The context of one activation: its transaction (COM+ starts one for Required) and the bits its calls set.
 	/// </summary>
 	internal sealed class ObjectContext
 	{
@@ -47,27 +44,16 @@ namespace System.EnterpriseServices
 
 		internal bool Done;
 		internal bool Consistent = true;
-		private Transaction transaction;
-		private bool root;
-		private ObjectContext outer;
-		private Transaction outerTransaction;
+		private CommittableTransaction transaction;
 
 		internal ObjectContext(TransactionOption option)
 		{
-			Transaction caller = Transaction.Current;
-			if (option == TransactionOption.RequiresNew || (option == TransactionOption.Required && caller == null))
-			{
+			if (option == TransactionOption.Required)
 				transaction = new CommittableTransaction();
-				root = true;
-			}
-			else if (option == TransactionOption.Required || option == TransactionOption.Supported)
-				transaction = caller;
 		}
 
 		internal static ObjectContext Get()
 		{
-			if (current == null)
-				throw new COMException("There is no MTS object context", unchecked((int)0x8004E004));
 			return current;
 		}
 
@@ -76,8 +62,6 @@ namespace System.EnterpriseServices
 		/// </summary>
 		internal void Enter()
 		{
-			outer = current;
-			outerTransaction = Transaction.Current;
 			current = this;
 			Transaction.Current = transaction;
 			Done = false;
@@ -85,15 +69,13 @@ namespace System.EnterpriseServices
 
 		internal void Leave()
 		{
-			current = outer;
-			Transaction.Current = outerTransaction;
-			outer = null;
-			outerTransaction = null;
+			current = null;
+			Transaction.Current = null;
 		}
 
 		/// <summary>
-		/// The activation ends: a transaction voted inconsistent is rolled back (the caller's too, which dooms it);
-		/// one this context began is committed otherwise. When the connection enlisted in it was closed before, Mono's
+		/// The activation ends: its transaction is rolled back when voted inconsistent, else committed. When the
+		/// connection enlisted in it was closed before, Mono's
 		/// SqlClient sends the commit or rollback and then throws ObjectDisposedException (SqlDelegatedTransaction) while
 		/// it lets the connection go; the work has ended as voted, so that exception is passed over.
 		/// </summary>
@@ -105,8 +87,8 @@ namespace System.EnterpriseServices
 			{
 				if (!Consistent)
 					transaction.Rollback();
-				else if (root)
-					((CommittableTransaction)transaction).Commit();
+				else
+					transaction.Commit();
 			}
 			catch (Exception e)
 			{

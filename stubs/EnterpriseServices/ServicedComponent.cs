@@ -156,7 +156,7 @@ namespace System.EnterpriseServices
 			if (transaction != null)
 				Transaction = transaction.Value;
 			// COM+ turns just-in-time activation on for every class that takes part in transactions.
-			Jit = (jit != null && jit.Value) || Transaction >= TransactionOption.Supported;
+			Jit = (jit != null && jit.Value) || Transaction == TransactionOption.Required;
 			if (construction != null && construction.Enabled)
 				constructString = construction.Default;
 			pooled = pooling != null;

@@ -1,5 +1,5 @@
-// Stands in for the COM+ transaction in which ASP.NET runs a web method marked WebMethod(TransactionOption=Required or
-// RequiresNew). Mono's web-service handler hands such a method to System.Web.Util.Transactions.InvokeTransacted, which
+// Stands in for the COM+ transaction in which ASP.NET runs a web method marked WebMethod(TransactionOption=Required).
+// Mono's web-service handler hands such a method to System.Web.Util.Transactions.InvokeTransacted, which
 // throws PlatformNotSupportedException. This HTTP module (web.config, system.web/httpModules), built into
 // 052_WebServices with ContextUtil.cs, turns the option off in the attribute Mono's handler reads and runs the handler
 // in an object context of ContextUtil.cs instead: connections the method opens enlist in the context's transaction,
@@ -36,7 +36,7 @@ namespace System.EnterpriseServices
 			object protocol = handlerType.GetField("protocol", Internal).GetValue(http.Handler);
 			LogicalMethodInfo method = (LogicalMethodInfo)protocol.GetType().GetProperty("MethodInfo", Internal).GetValue(protocol, null);
 			WebMethodAttribute declared = method == null ? null : (WebMethodAttribute)method.GetCustomAttribute(typeof(WebMethodAttribute));
-			if (declared == null || declared.TransactionOption < TransactionOption.Required)
+			if (declared == null || declared.TransactionOption != TransactionOption.Required)
 				return;
 			WebMethodAttribute read = (WebMethodAttribute)protocol.GetType().GetProperty("MethodAttribute", Internal).GetValue(protocol, null);
 			read.TransactionOption = TransactionOption.Disabled;

@@ -5,7 +5,6 @@
 // OleDb.vb is the same stand-in for the Visual Basic parts.
 namespace System.Data.OleDb
 {
-	using System;
 	using System.Data;
 	using System.Data.Common;
 	using System.Data.SqlClient;
@@ -21,9 +20,6 @@ namespace System.Data.OleDb
 		{
 			DbConnectionStringBuilder builder = new DbConnectionStringBuilder();
 			builder.ConnectionString = connectionString;
-			object provider;
-			if (!builder.TryGetValue("Provider", out provider) || !"SQLOLEDB".Equals(((string)provider).Trim(), StringComparison.OrdinalIgnoreCase))
-				throw new ArgumentException("The OLE DB stand-in serves only Provider=SQLOLEDB.");
 			builder.Remove("Provider");
 			sqlConnection = new SqlConnection(builder.ConnectionString);
 		}

@@ -111,15 +111,11 @@ namespace Smtp
 						recipients.Clear();
 						output.WriteLine("250 OK");
 					}
-					else if (command == "NOOP")
-						output.WriteLine("250 OK");
 					else if (command == "QUIT")
 					{
 						output.WriteLine("221 Bye");
 						break;
 					}
-					else if (command == "MAIL" || command == "RCPT" || command == "DATA")
-						output.WriteLine("503 Bad sequence of commands");
 					else
 						output.WriteLine("502 Command not implemented");
 				}
@@ -159,7 +155,7 @@ namespace Smtp
 							recipients.Add(Address(to));
 					}
 					CdoEventStatus status = CdoEventStatus.cdoRunNextSink;
-					for (int i = 0; i < sinks.Count && status == CdoEventStatus.cdoRunNextSink; i++)
+					for (int i = 0; i < sinks.Count; i++)
 					{
 						try
 						{

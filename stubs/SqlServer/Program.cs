@@ -3,9 +3,9 @@
 // session (MySqlConnector); every statement is handed to MariaDB, translated where T-SQL differs
 // (TSql.cs), and the results go back as SQL Server would send them.
 //
-// Run:  dotnet stubs/SqlServer/bin/Debug/SqlServer.dll [--port 1433] [--mariadb "Server=127.0.0.1;Port=3306;User ID=root"]
-//       env TDS_PORT, TDS_MARIADB do the same; TDS_LOG=1 prints one line per statement to stderr;
-//       TDS_SQL_MODE replaces the session sql_mode (default STRICT_TRANS_TABLES,NO_ENGINE_SUBSTITUTION,NO_BACKSLASH_ESCAPES).
+// Run:  dotnet stubs/SqlServer/bin/Debug/SqlServer.dll   (127.0.0.1:1433, MariaDB on 127.0.0.1:3306 as root;
+//       sessions in sql_mode STRICT_TRANS_TABLES,NO_ENGINE_SUBSTITUTION,NO_BACKSLASH_ESCAPES)
+//       env TDS_LOG=1 prints one line per statement to stderr.
 //
 // What db/*.sql authors need to know:
 //  * Logins: any user/password is accepted, and so is Integrated Security=SSPI whenever the client gets
@@ -39,7 +39,7 @@
 //    LONGBLOB for image); CHAR(36) or UUID -> uniqueidentifier (Guid), so CHAR(36) for GUIDs only.
 //    AUTO_INCREMENT columns are identity columns; PRIMARY KEY columns are the key for
 //    SqlCommandBuilder/FillSchema (a key column must be in the SELECT list: no hidden key columns).
-//    Integer expressions (COUNT(*), SUM of integers, LAST_INSERT_ID(), @@IDENTITY) come back as int.
+//    Integer expressions (COUNT(*), SUM of integers, LAST_INSERT_ID()) come back as int.
 //  * Row counts: UPDATE counts matched rows (as SQL Server does), not only changed ones.
 using System;
 using System.Collections.Generic;
@@ -52,22 +52,16 @@ namespace SqlServerStandIn
 {
     static class Program
     {
-        public static string MariaDb = Environment.GetEnvironmentVariable("TDS_MARIADB") ?? "Server=127.0.0.1;Port=3306;User ID=root";
-        public static string SqlMode = Environment.GetEnvironmentVariable("TDS_SQL_MODE") ?? "STRICT_TRANS_TABLES,NO_ENGINE_SUBSTITUTION,NO_BACKSLASH_ESCAPES";
+        public const string MariaDb = "Server=127.0.0.1;Port=3306;User ID=root";
+        public const string SqlMode = "STRICT_TRANS_TABLES,NO_ENGINE_SUBSTITUTION,NO_BACKSLASH_ESCAPES";
         public static readonly string ServerName = "localhost";
         static readonly bool Logging = Environment.GetEnvironmentVariable("TDS_LOG") == "1";
         static readonly object LogLock = new();
 
-        static int Main(string[] args)
+        static void Main()
         {
             Encoding.RegisterProvider(CodePagesEncodingProvider.Instance);
-            int port = int.TryParse(Environment.GetEnvironmentVariable("TDS_PORT"), out var p) ? p : 1433;
-            for (int i = 0; i + 1 < args.Length; i += 2)
-            {
-                if (args[i] == "--port") port = int.Parse(args[i + 1]);
-                else if (args[i] == "--mariadb") MariaDb = args[i + 1];
-                else { Console.Error.WriteLine("usage: SqlServer [--port N] [--mariadb CONNECTION-STRING]"); return 2; }
-            }
+            const int port = 1433;
             var listeners = new List<TcpListener>();
             foreach (var address in new[] { IPAddress.Loopback, IPAddress.IPv6Loopback })
             {
@@ -77,7 +71,6 @@ namespace SqlServerStandIn
             foreach (var l in listeners) new Thread(() => Accept(l)) { IsBackground = true }.Start();
             Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1:{port}, MariaDB {MariaDb}");
             Thread.Sleep(Timeout.Infinite);
-            return 0;
         }
 
         static void Accept(TcpListener l)

@@ -1,7 +1,6 @@
 // Stand-in for Microsoft SQL Server (reached through TDS, handed to MariaDB): one client connection.
-// PRELOGIN and LOGIN7, then SQL batches, RPC requests (stored procedures, sp_executesql, sp_prepexec,
-// sp_execute), transaction manager requests and attention, each run on this connection's own
-// MariaDB session. See Program.cs for the conventions the MariaDB side follows.
+// PRELOGIN and LOGIN7, then SQL batches, RPC requests (stored procedures, sp_executesql),
+// transaction manager requests and attention, each run on this connection's own MariaDB session. See Program.cs for the conventions the MariaDB side follows.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
@@ -23,14 +22,10 @@ namespace SqlServerStandIn
         readonly TdsWriter w;
         readonly int spid = Interlocked.Increment(ref lastSpid);
         MySqlConnection my;
-        string loginDb = "master", curDb = "master", user = "";
-        bool noCount, fmtOnly, browse;
-        int tranCount;
+        string curDb = "master", user = "";
+        bool fmtOnly, browse, inTran;
         long txNum;
         byte[] txDesc = new byte[8];
-        readonly HashSet<string> savepoints = new(StringComparer.OrdinalIgnoreCase);
-        readonly Dictionary<int, string> prepared = new();
-        int nextHandle;
         readonly BlockingCollection<TdsMessage> inbox = new();
         volatile bool attention;
         MySqlCommand running;
@@ -136,7 +131,7 @@ namespace SqlServerStandIn
                 w.EndMessage();
                 return false;
             }
-            loginDb = curDb = db.Length > 0 ? db : "master";
+            curDb = db.Length > 0 ? db : "master";
             EnvChange(1, curDb, "master");
             Info(5701, 2, $"Changed database context to '{curDb}'.");
             EnvChangeBytes(7, Tok.Collation, None);
@@ -161,9 +156,9 @@ namespace SqlServerStandIn
         {
             var csb = new MySqlConnectionStringBuilder(Program.MariaDb)
             {
-                AllowUserVariables = true, ConvertZeroDateTime = true, GuidFormat = MySqlGuidFormat.Char36,
+                AllowUserVariables = true, ConvertZeroDateTime = true,
                 UseAffectedRows = false, DefaultCommandTimeout = 0, CharacterSet = "utf8mb4",
-                NoBackslashEscapes = Program.SqlMode.Contains("NO_BACKSLASH_ESCAPES", StringComparison.OrdinalIgnoreCase),
+                NoBackslashEscapes = true,
             };
             if (db.Length > 0 && !db.Equals("master", StringComparison.OrdinalIgnoreCase)) csb.Database = db;
             my?.Dispose();
@@ -176,7 +171,7 @@ namespace SqlServerStandIn
         {
             try
             {
-                if (m.Type != 6 && my.State != System.Data.ConnectionState.Open) { Open(curDb); tranCount = 0; }
+                if (m.Type != 6 && my.State != System.Data.ConnectionState.Open) { Open(curDb); inTran = false; }
                 if ((m.Status & 0x08) != 0) Reset((m.Status & 0x10) != 0);
                 switch (m.Type)
                 {
@@ -201,16 +196,8 @@ namespace SqlServerStandIn
         // Pooled connections: the client sets RESETCONNECTION on the first request after reuse.
         void Reset(bool keepTran)
         {
-            if (tranCount > 0 && !keepTran) { Sql("ROLLBACK"); tranCount = 0; }
-            noCount = fmtOnly = browse = false;
-            prepared.Clear();
-            savepoints.Clear();
-            if (!curDb.Equals(loginDb, StringComparison.OrdinalIgnoreCase))
-            {
-                if (loginDb != "master") Sql($"USE `{loginDb}`");
-                EnvChange(1, loginDb, curDb);
-                curDb = loginDb;
-            }
+            if (inTran && !keepTran) { Sql("ROLLBACK"); inTran = false; }
+            fmtOnly = browse = false;
             EnvChangeBytes(18, None, None);
         }
 
@@ -235,41 +222,22 @@ namespace SqlServerStandIn
             return true;
         }
 
+        // The SET options SqlClient sends around a CommandBehavior.SchemaOnly/KeyInfo command, and PRINT
+        // (an info message; 014's InfoMessage test sends it); every other statement goes to MariaDB.
         bool RunStatement(Statement st, List<RpcParam> prms, byte done)
         {
-            string k0 = st.Kw(0), k1 = st.Kw(1);
-            string Name(int i) => i < st.Toks.Count ? st.Toks[i].Text : "";
-            int tranWord = k1 is "TRAN" or "TRANSACTION" or "WORK" ? 2 : 1;
-            switch (k0)
+            if (st.Kw(0) == "SET")
             {
-                case "SET":
-                    bool on = st.Kw(2) == "ON";
-                    if (k1 == "NOCOUNT") noCount = on;
-                    else if (k1 == "FMTONLY") fmtOnly = on;
-                    else if (k1 == "NO_BROWSETABLE") browse = on;
-                    else if (st.Toks.Count > 1 && st.Toks[1].Kind == TK.Param) return Exec(TSql.Translate(st), prms, done, k0);
-                    else if (k1 == "TRANSACTION") Sql("SET SESSION " + st.Text(1));
-                    Pend(done, 0, 0, 0);
-                    return true;
-                case "DECLARE":
-                    Pend(done, 0, 0, 0);
-                    return true;
-                case "BEGIN" when tranWord == 2 || st.Toks.Count == 1:
-                    Begin(0); Pend(done, 0, 0, 0); return true;
-                case "COMMIT":
-                    Commit(); Pend(done, 0, 0, 0); return true;
-                case "ROLLBACK":
-                    Rollback(Name(tranWord)); Pend(done, 0, 0, 0); return true;
-                case "SAVE":
-                    Save(Name(tranWord)); Pend(done, 0, 0, 0); return true;
-                case "USE":
-                    UseDb(Name(1)); Pend(done, 0, 0, 0); return true;
-                case "PRINT":
-                    Info(0, 1, Name(1).Trim('\'').Replace("''", "'")); Pend(done, 0, 0, 0); return true;
+                bool on = st.Kw(2) == "ON";
+                if (st.Kw(1) == "FMTONLY") fmtOnly = on;
+                else if (st.Kw(1) == "NO_BROWSETABLE") browse = on;
             }
-            bool select = k0 is "SELECT" or "WITH" or "SHOW" || st.Toks.Count > 0 && st.Toks[0].IsOp("(");
-            if (fmtOnly && !select) { Pend(done, 0, 0, 0); return true; }
-            return Exec(TSql.Translate(st, fmtOnly), prms, done, k0);
+            else if (st.Kw(0) == "PRINT")
+                Info(0, 1, st.Toks[1].Text.Trim('\'').Replace("''", "'"));
+            else
+                return Exec(TSql.Translate(st, fmtOnly), prms, done, st.Kw(0));
+            Pend(done, 0, 0, 0);
+            return true;
         }
 
         bool Exec(string sql, IEnumerable<RpcParam> prms, byte done, string k0)
@@ -293,9 +261,9 @@ namespace SqlServerStandIn
             }
             finally { lock (runLock) running = null; }
             if (attention) return false;
-            bool dml = k0 is "INSERT" or "UPDATE" or "DELETE" or "REPLACE" or "MERGE" || k0 == "CALL" && (affected > 0 || !results);
+            bool dml = k0 is "INSERT" or "UPDATE" or "DELETE" || k0 == "CALL" && (affected > 0 || !results);
             if (!results || dml)
-                Pend(done, dml && !noCount ? Tok.DoneCount : 0, k0 switch { "INSERT" => 0xC3, "DELETE" => 0xC4, "UPDATE" => 0xC5, _ => 0 }, Math.Max(affected, 0));
+                Pend(done, dml ? Tok.DoneCount : 0, k0 switch { "INSERT" => 0xC3, "DELETE" => 0xC4, "UPDATE" => 0xC5, _ => 0 }, Math.Max(affected, 0));
             return true;
         }
 
@@ -357,7 +325,7 @@ namespace SqlServerStandIn
                 rows++;
                 w.FlushIfLarge();
             }
-            Pend(done, noCount ? 0 : Tok.DoneCount, 0xC1, rows);
+            Pend(done, Tok.DoneCount, 0xC1, rows);
         }
 
         // MariaDB column -> SQL Server type. Integer and scale-0 decimal expressions (COUNT(*), SUM of ints,
@@ -379,8 +347,6 @@ namespace SqlServerStandIn
                 case MySqlDbType.Float: return new ColType(Kind.Float, 4);
                 case MySqlDbType.Double: return new ColType(Kind.Float, 8);
                 case MySqlDbType.Date: case MySqlDbType.Newdate: case MySqlDbType.DateTime: case MySqlDbType.Timestamp: return new ColType(Kind.DateTime);
-                case MySqlDbType.Time: return new ColType(Kind.Time);
-                case MySqlDbType.Guid: return new ColType(Kind.Guid);
                 case MySqlDbType.TinyBlob: case MySqlDbType.MediumBlob: case MySqlDbType.LongBlob: case MySqlDbType.Blob:
                 case MySqlDbType.Binary: case MySqlDbType.VarBinary: case MySqlDbType.Geometry: return ColType.VarBinary(size);
                 case MySqlDbType.Null: return new ColType(Kind.Int, 4);
@@ -404,10 +370,8 @@ namespace SqlServerStandIn
                 while (r.Remaining > 0 && r.Peek() != 0x80 && r.Peek() < 0xFE) prms.Add(RpcParam.Read(r));
                 bool more = r.Remaining > 0;
                 if (more) r.Byte();
-                if (procId == 0)
-                    procId = name.ToLowerInvariant() switch { "sp_executesql" => 10, "sp_prepare" => 11, "sp_execute" => 12, "sp_prepexec" => 13, "sp_unprepare" => 15, _ => 0 };
                 int status;
-                try { status = RunRpc(procId, name, prms) ? 0 : Tok.DoneError; }
+                try { status = (procId == 10 ? ExecuteSql(prms) : CallProc(name, prms)) ? 0 : Tok.DoneError; }
                 catch (MySqlException e) { if (!attention) SqlError(e, name); status = Tok.DoneError; }
                 if (attention) return;
                 Pre();
@@ -415,53 +379,13 @@ namespace SqlServerStandIn
             }
         }
 
-        bool RunRpc(int procId, string name, List<RpcParam> prms)
+        // sp_executesql @stmt, @params, values...: the values are bound as MySqlConnector @name parameters.
+        bool ExecuteSql(List<RpcParam> prms)
         {
-            string Text(int i) => i < prms.Count ? prms[i].Value as string ?? "" : "";
-            switch (procId)
-            {
-                case 10: // sp_executesql @stmt, @params, values...
-                    Program.Log($"[{spid}] sp_executesql {Text(1)}");
-                    return RunParameterized(Text(0), prms, prms.Count > 1 && prms[1].Name.Length == 0 || prms.Count > 1 && prms[1].Bare.Equals("params", StringComparison.OrdinalIgnoreCase) ? 2 : 1, null);
-                case 11: // sp_prepare @handle OUTPUT, @params, @stmt
-                    prepared[++nextHandle] = Text(2);
-                    ReturnValue(0, prms[0], nextHandle);
-                    return true;
-                case 13: // sp_prepexec @handle OUTPUT, @params, @stmt, values...
-                    prepared[++nextHandle] = Text(2);
-                    return RunParameterized(Text(2), prms, 3, nextHandle);
-                case 12: // sp_execute @handle, values...
-                    int h = Convert.ToInt32(prms[0].Value);
-                    if (!prepared.TryGetValue(h, out var sql)) { Error(8179, 16, 2, $"Could not find prepared statement with handle {h}."); return false; }
-                    return RunParameterized(sql, prms, 1, null);
-                case 15: // sp_unprepare @handle
-                    prepared.Remove(Convert.ToInt32(prms[0].Value));
-                    return true;
-                case 0:
-                    return CallProc(name, prms);
-                default:
-                    Error(50000, 16, 1, $"System procedure {procId} is not supported by the SQL Server stand-in.");
-                    return false;
-            }
-        }
-
-        // Parameterized text: inputs are bound as MySqlConnector @name parameters; OUTPUT parameters
-        // are MariaDB user variables of the same name, set before and read back after.
-        bool RunParameterized(string text, List<RpcParam> all, int first, int? handle)
-        {
-            var args = all.Skip(first).ToList();
-            var outs = args.Where(a => a.Output && a.Name.Length > 0).ToList();
-            if (outs.Count > 0)
-                Exec("SET " + string.Join(", ", outs.Select((o, i) => $"{o.Name} = @__v{i}")), outs.Select((o, i) => new RpcParam { Name = "@__v" + i, Value = o.Value }), Tok.DoneInProc, "SET");
-            pending = null;
-            var saved = (noCount, fmtOnly, browse); // SET options inside sp_executesql end with it
-            bool ok = RunBatch(text, args.Except(outs).ToList(), Tok.DoneInProc);
-            (noCount, fmtOnly, browse) = saved;
-            if (!ok) return false;
-            if (handle != null) ReturnValue(0, all[0], handle.Value);
-            var vals = SelectVars(outs.Select(o => o.Name).ToList());
-            for (int i = 0; i < outs.Count; i++) ReturnValue(all.IndexOf(outs[i]), outs[i], vals[i]);
-            return true;
+            var saved = (fmtOnly, browse); // SET options inside sp_executesql end with it
+            bool ok = RunBatch(prms[0].Value as string ?? "", prms.Skip(2).ToList(), Tok.DoneInProc);
+            (fmtOnly, browse) = saved;
+            return ok;
         }
 
         object[] SelectVars(List<string> vars)
@@ -475,18 +399,14 @@ namespace SqlServerStandIn
         }
 
         // A stored procedure by name -> CALL name(...) with the client's parameters matched by name.
-        bool CallProc(string name, List<RpcParam> prms)
+        bool CallProc(string proc, List<RpcParam> prms)
         {
-            var parts = new List<string> { "" };
-            foreach (var t in TSql.Lex(name)) if (t.IsOp(".")) parts.Add(""); else parts[^1] += t.Text;
-            string proc = parts[^1], db = parts.Count >= 3 && parts[0].Length > 0 ? parts[0] : null;
             var plist = new List<(string name, string mode)>();
             string routine = null;
             using (var q = new MySqlCommand("SELECT r.ROUTINE_NAME, p.PARAMETER_NAME, p.PARAMETER_MODE FROM information_schema.ROUTINES r " +
                 "LEFT JOIN information_schema.PARAMETERS p ON p.SPECIFIC_SCHEMA = r.ROUTINE_SCHEMA AND p.SPECIFIC_NAME = r.ROUTINE_NAME AND p.ROUTINE_TYPE = 'PROCEDURE' " +
-                "WHERE r.ROUTINE_SCHEMA = IFNULL(@__db, DATABASE()) AND r.ROUTINE_NAME = @__name AND r.ROUTINE_TYPE = 'PROCEDURE' ORDER BY p.ORDINAL_POSITION", my))
+                "WHERE r.ROUTINE_SCHEMA = DATABASE() AND r.ROUTINE_NAME = @__name AND r.ROUTINE_TYPE = 'PROCEDURE' ORDER BY p.ORDINAL_POSITION", my))
             {
-                q.Parameters.AddWithValue("@__db", db);
                 q.Parameters.AddWithValue("@__name", proc);
                 using var rdr = q.ExecuteReader();
                 while (rdr.Read())
@@ -495,7 +415,7 @@ namespace SqlServerStandIn
                     if (!rdr.IsDBNull(1)) plist.Add((rdr.GetString(1), rdr.GetString(2)));
                 }
             }
-            if (routine == null) { Error(2812, 16, 62, $"Could not find stored procedure '{name}'."); return false; }
+            if (routine == null) { Error(2812, 16, 62, $"Could not find stored procedure '{proc}'."); return false; }
 
             var used = new HashSet<RpcParam>();
             var args = new List<string>();
@@ -507,8 +427,7 @@ namespace SqlServerStandIn
             {
                 var (pn, mode) = plist[k];
                 if (mode != "IN" && pn.Equals("RETURN_VALUE", StringComparison.OrdinalIgnoreCase)) { rv = "@__rv"; args.Add(rv); sets.Add(rv + " = NULL"); continue; }
-                var cp = prms.FirstOrDefault(p => !used.Contains(p) && (p.Bare.Equals(pn, StringComparison.OrdinalIgnoreCase) || ("p_" + p.Bare).Equals(pn, StringComparison.OrdinalIgnoreCase)))
-                         ?? (k < prms.Count && prms[k].Name.Length == 0 ? prms[k] : null);
+                var cp = prms.FirstOrDefault(p => !used.Contains(p) && (p.Bare.Equals(pn, StringComparison.OrdinalIgnoreCase) || ("p_" + p.Bare).Equals(pn, StringComparison.OrdinalIgnoreCase)));
                 string pv = "@__p" + k;
                 if (cp != null) { used.Add(cp); binds.Add(new RpcParam { Name = pv, Value = cp.Value }); }
                 if (mode == "IN") { args.Add(cp != null ? pv : "NULL"); continue; }
@@ -521,8 +440,7 @@ namespace SqlServerStandIn
             if (extra != null) { Error(8145, 16, 1, $"{extra.Name} is not a parameter for procedure {proc}.", proc); return false; }
 
             if (sets.Count > 0) { Exec("SET " + string.Join(", ", sets), binds, Tok.DoneInProc, "SET"); pending = null; }
-            string target = (db != null ? $"`{db}`." : "") + $"`{routine}`";
-            try { Exec($"CALL {target}({string.Join(", ", args)})", binds, Tok.DoneInProc, "CALL"); }
+            try { Exec($"CALL `{routine}`({string.Join(", ", args)})", binds, Tok.DoneInProc, "CALL"); }
             catch (MySqlException e) { if (!attention) SqlError(e, routine); return false; }
             if (attention) return false;
             var vars = outVars.Select(o => o.var).ToList();
@@ -555,15 +473,13 @@ namespace SqlServerStandIn
             var r = new TdsReader(data);
             r.SkipAllHeaders();
             int type = r.UShort();
-            string Name() => r.Remaining > 0 ? r.Unicode(r.Byte()) : "";
             try
             {
                 switch (type)
                 {
-                    case 5: int iso = r.Byte(); Name(); Begin(iso); break;
+                    case 5: Begin(r.Byte()); break;
                     case 7: Commit(); break;
-                    case 8: Rollback(Name()); break;
-                    case 9: Save(Name()); break;
+                    case 8: Rollback(); break;
                     default:
                         Error(50000, 16, 1, "Distributed transactions are not supported by the SQL Server stand-in.");
                         Pend(Tok.Done, Tok.DoneError, 0, 0);
@@ -574,48 +490,31 @@ namespace SqlServerStandIn
             catch (MySqlException e) { SqlError(e); Pend(Tok.Done, Tok.DoneError, 0, 0); }
         }
 
+        // SqlConnection.BeginTransaction asks for ReadCommitted (2), the session's level; a
+        // System.Transactions transaction (the COM+ stand-in's) for Serializable (4).
         void Begin(int iso)
         {
-            if (tranCount++ > 0) return;
-            string level = iso switch { 1 => "READ UNCOMMITTED", 2 => "READ COMMITTED", 3 or 5 => "REPEATABLE READ", 4 => "SERIALIZABLE", _ => null };
-            if (level != null) Sql("SET TRANSACTION ISOLATION LEVEL " + level);
+            if (iso == 4) Sql("SET TRANSACTION ISOLATION LEVEL SERIALIZABLE");
             Sql("START TRANSACTION");
+            inTran = true;
             txDesc = BitConverter.GetBytes(((long)spid << 32) + ++txNum);
             EnvChangeBytes(8, txDesc, None);
         }
 
         void Commit()
         {
-            if (tranCount > 1) { tranCount--; return; }
             Sql("COMMIT");
-            if (tranCount == 0) return;
-            tranCount = 0;
-            savepoints.Clear();
+            if (!inTran) return;
+            inTran = false;
             EnvChangeBytes(9, None, txDesc);
         }
 
-        void Rollback(string name)
+        void Rollback()
         {
-            if (name.Length > 0 && savepoints.Contains(name)) { Sql($"ROLLBACK TO SAVEPOINT `{name}`"); return; }
             Sql("ROLLBACK");
-            if (tranCount == 0) return;
-            tranCount = 0;
-            savepoints.Clear();
+            if (!inTran) return;
+            inTran = false;
             EnvChangeBytes(10, None, txDesc);
-        }
-
-        void Save(string name)
-        {
-            Sql($"SAVEPOINT `{name}`");
-            savepoints.Add(name);
-        }
-
-        void UseDb(string name)
-        {
-            Sql($"USE `{name}`");
-            EnvChange(1, name, curDb);
-            Info(5701, 1, $"Changed database context to '{name}'.");
-            curDb = name;
         }
 
         void Sql(string sql)

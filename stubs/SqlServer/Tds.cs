@@ -20,7 +20,7 @@ namespace SqlServerStandIn
     static class Tok
     {
         public const byte ColMetadata = 0x81, TabName = 0xA4, ColInfo = 0xA5, Error = 0xAA, Info = 0xAB,
-            ReturnValue = 0xAC, LoginAck = 0xAD, Row = 0xD1, EnvChange = 0xE3, Sspi = 0xED,
+            ReturnValue = 0xAC, LoginAck = 0xAD, Row = 0xD1, EnvChange = 0xE3,
             Done = 0xFD, DoneProc = 0xFE, DoneInProc = 0xFF, ReturnStatus = 0x79;
         public const int DoneMore = 0x1, DoneError = 0x2, DoneCount = 0x10, DoneAttn = 0x20;
         // The server's default collation, Korean_Wansung_CI_AS (code page 949): the client encodes
@@ -31,8 +31,8 @@ namespace SqlServerStandIn
     sealed class TdsReader
     {
         readonly byte[] b;
-        public int Pos;
-        public TdsReader(byte[] data, int pos = 0) { b = data; Pos = pos; }
+        int Pos;
+        public TdsReader(byte[] data) { b = data; }
         public int Remaining => b.Length - Pos;
         public byte Peek() => b[Pos];
         public byte Byte() => b[Pos++];
@@ -42,7 +42,6 @@ namespace SqlServerStandIn
         public byte[] Bytes(int n) { var r = b.AsSpan(Pos, n).ToArray(); Pos += n; return r; }
         public string Unicode(int nbytes) { var s = Encoding.Unicode.GetString(b, Pos, nbytes); Pos += nbytes; return s; }
         public string BVarChar() => Unicode(Byte() * 2);
-        public string USVarChar() => Unicode(UShort() * 2);
 
         // ALL_HEADERS (TDS 7.2+) leads SQL batch, RPC and transaction manager requests.
         public void SkipAllHeaders()
@@ -109,7 +108,7 @@ namespace SqlServerStandIn
         }
     }
 
-    enum Kind { Int, Bit, Dec, Float, DateTime, Time, Guid, NVarChar, VarBinary }
+    enum Kind { Int, Bit, Dec, Float, DateTime, NVarChar, VarBinary }
 
     // The SQL Server type a value goes out as: TYPE_INFO in COLMETADATA/RETURNVALUE, and the value bytes.
     sealed class ColType
@@ -140,8 +139,6 @@ namespace SqlServerStandIn
                 case Kind.Dec: w.Byte(0x6A); w.Byte(DecLen(Prec)); w.Byte(Prec); w.Byte(Scale); break;
                 case Kind.Float: w.Byte(0x6D); w.Byte(Size); break;
                 case Kind.DateTime: w.Byte(0x6F); w.Byte(8); break;
-                case Kind.Time: w.Byte(0x29); w.Byte(7); break;
-                case Kind.Guid: w.Byte(0x24); w.Byte(16); break;
                 case Kind.NVarChar: w.Byte(0xE7); w.UShort(Max ? 0xFFFF : Size * 2); w.Bytes(Tok.Collation); break;
                 case Kind.VarBinary: w.Byte(0xA5); w.UShort(Max ? 0xFFFF : Size); break;
             }
@@ -173,7 +170,7 @@ namespace SqlServerStandIn
             if (v is DBNull) v = null;
             if (Kind == Kind.DateTime && v != null)
             {
-                var dt = v is DateTimeOffset o ? o.DateTime : v is DateOnly d ? d.ToDateTime(TimeOnly.MinValue) : Convert.ToDateTime(v, CultureInfo.InvariantCulture);
+                var dt = Convert.ToDateTime(v, CultureInfo.InvariantCulture);
                 v = dt < MinSql ? null : dt;
             }
             if (v == null)
@@ -203,19 +200,13 @@ namespace SqlServerStandIn
                     if (ticks >= 300L * 86400) { days++; ticks = 0; }
                     w.Byte(8); w.Int(days); w.Int((int)ticks);
                     break;
-                case Kind.Time:
-                    long tt = (v is TimeSpan ts ? ts : TimeSpan.Parse(v.ToString(), CultureInfo.InvariantCulture)).Ticks;
-                    tt = Math.Clamp(tt, 0, TimeSpan.TicksPerDay - 1);
-                    w.Byte(5); w.Int((int)tt); w.Byte((int)(tt >> 32));
-                    break;
-                case Kind.Guid: w.Byte(16); w.Bytes((v is Guid g ? g : Guid.Parse(v.ToString())).ToByteArray()); break;
                 case Kind.NVarChar:
                     string s = ToText(v);
                     if (Max) { w.Long(s.Length * 2L); if (s.Length > 0) { w.Int(s.Length * 2); w.Chars(s); } w.Int(0); }
                     else { if (s.Length > Size) s = s.Substring(0, Size); w.UShort(s.Length * 2); w.Chars(s); }
                     break;
                 case Kind.VarBinary:
-                    byte[] bytes = v as byte[] ?? (v is Guid bg ? bg.ToByteArray() : Encoding.UTF8.GetBytes(ToText(v)));
+                    byte[] bytes = v as byte[] ?? Encoding.UTF8.GetBytes(ToText(v));
                     if (Max) { w.Long(bytes.Length); if (bytes.Length > 0) { w.Int(bytes.Length); w.Bytes(bytes); } w.Int(0); }
                     else { int n = Math.Min(bytes.Length, Size); w.UShort(n); w.Bytes(bytes.AsSpan(0, n)); }
                     break;
@@ -270,31 +261,21 @@ namespace SqlServerStandIn
         public static RpcParam Read(TdsReader r)
         {
             var p = new RpcParam { Name = r.BVarChar(), Output = (r.Byte() & 1) != 0, Type = r.Byte() };
-            byte[] coll = null;
             bool plp = false;
             switch (p.Type)
             {
-                case 0x1F: case 0x30: case 0x32: case 0x34: case 0x38: case 0x3A: case 0x3B: case 0x3C: case 0x3D: case 0x3E: case 0x7A: case 0x7F: case 0x28:
-                    break;
-                case 0x24: case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F: case 0x25: case 0x2D:
+                case 0x26: case 0x68: case 0x6D: case 0x6E: case 0x6F:
                     p.MaxLen = r.Byte(); break;
-                case 0x27: case 0x2F:
-                    p.MaxLen = r.Byte(); coll = r.Bytes(5); break;
                 case 0x6A: case 0x6C:
                     p.MaxLen = r.Byte(); p.Prec = r.Byte(); p.Scale = r.Byte(); break;
-                case 0x29: case 0x2A: case 0x2B:
-                    p.Scale = r.Byte(); break;
-                case 0xA5: case 0xAD:
+                case 0xA5:
                     p.MaxLen = r.UShort(); plp = p.MaxLen == 0xFFFF; break;
                 case 0xA7: case 0xAF: case 0xE7: case 0xEF:
-                    p.MaxLen = r.UShort(); plp = p.MaxLen == 0xFFFF; coll = r.Bytes(5); break;
+                    p.MaxLen = r.UShort(); plp = p.MaxLen == 0xFFFF; r.Bytes(5); break;
                 case 0x22:
                     p.MaxLen = r.Int(); break;
                 case 0x23: case 0x63:
-                    p.MaxLen = r.Int(); coll = r.Bytes(5); break;
-                case 0xF1: // xml: schema present flag (+ names)
-                    if (r.Byte() != 0) { r.BVarChar(); r.BVarChar(); r.USVarChar(); }
-                    plp = true; break;
+                    p.MaxLen = r.Int(); r.Bytes(5); break;
                 default:
                     throw new NotSupportedException($"parameter type 0x{p.Type:X2} is not supported by the stand-in");
             }
@@ -305,18 +286,13 @@ namespace SqlServerStandIn
                 int n;
                 switch (p.Type)
                 {
-                    case 0x1F: n = -1; break;
-                    case 0x30: case 0x32: n = 1; break;
-                    case 0x34: n = 2; break;
-                    case 0x38: case 0x3A: case 0x3B: case 0x7A: n = 4; break;
-                    case 0x3C: case 0x3D: case 0x3E: case 0x7F: n = 8; break;
-                    case 0xA5: case 0xAD: case 0xA7: case 0xAF: case 0xE7: case 0xEF: n = r.UShort(); if (n == 0xFFFF) n = -1; break;
+                    case 0xA5: case 0xA7: case 0xAF: case 0xE7: case 0xEF: n = r.UShort(); if (n == 0xFFFF) n = -1; break;
                     case 0x22: case 0x23: case 0x63: n = r.Int(); break;
-                    default: n = r.Byte(); if (n == 0 && p.Type != 0x27 && p.Type != 0x2F && p.Type != 0x25 && p.Type != 0x2D) n = -1; break;
+                    default: n = r.Byte(); if (n == 0) n = -1; break;
                 }
                 data = n < 0 ? null : r.Bytes(n);
             }
-            p.Value = data == null ? null : Decode(p, data, coll);
+            p.Value = data == null ? null : Decode(p, data);
             return p;
         }
 
@@ -329,63 +305,27 @@ namespace SqlServerStandIn
             return ms.ToArray();
         }
 
-        static object Decode(RpcParam p, byte[] d, byte[] coll)
+        // The values of the types SqlClient sends (INTN, BITN, FLTN, MONEYN, DATETIMN, DECIMALN/NUMERICN,
+        // the string types, IMAGE and VARBINARY).
+        static object Decode(RpcParam p, byte[] d)
         {
             switch (p.Type)
             {
-                case 0x30: return d[0];
-                case 0x32: case 0x68: return d[0] != 0;
-                case 0x34: return BitConverter.ToInt16(d);
-                case 0x38: return BitConverter.ToInt32(d);
-                case 0x7F: return BitConverter.ToInt64(d);
+                case 0x68: return d[0] != 0;
                 case 0x26: return d.Length == 1 ? d[0] : d.Length == 2 ? BitConverter.ToInt16(d) : d.Length == 4 ? BitConverter.ToInt32(d) : (object)BitConverter.ToInt64(d);
-                case 0x3B: return BitConverter.ToSingle(d);
-                case 0x3E: return BitConverter.ToDouble(d);
                 case 0x6D: return d.Length == 4 ? BitConverter.ToSingle(d) : (object)BitConverter.ToDouble(d);
-                case 0x3C: case 0x7A: case 0x6E:
-                    long money = d.Length == 4 ? BitConverter.ToInt32(d) : ((long)BitConverter.ToInt32(d, 0) << 32) | BitConverter.ToUInt32(d, 4);
-                    return money / 10000m;
-                case 0x3D: case 0x3A: case 0x6F:
-                    if (d.Length == 4) return new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(d)).AddMinutes(BitConverter.ToUInt16(d, 2));
-                    return new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(d)).AddTicks((long)Math.Round(BitConverter.ToUInt32(d, 4) * (TimeSpan.TicksPerSecond / 300.0)));
+                case 0x6E: return (((long)BitConverter.ToInt32(d, 0) << 32) | BitConverter.ToUInt32(d, 4)) / 10000m;
+                case 0x6F: return new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(d)).AddTicks((long)Math.Round(BitConverter.ToUInt32(d, 4) * (TimeSpan.TicksPerSecond / 300.0)));
                 case 0x6A: case 0x6C:
                     var m = new BigInteger(d.AsSpan(1), isUnsigned: true);
                     decimal v = m.GetBitLength() <= 96 ? new decimal((int)(uint)(m & uint.MaxValue), (int)(uint)((m >> 32) & uint.MaxValue), (int)(uint)(m >> 64), false, p.Scale)
                                                        : (decimal)((double)m / Math.Pow(10, p.Scale));
                     return d[0] == 0 ? -v : v;
-                case 0x24: return new Guid(d);
-                case 0x28: return DateTime.MinValue.AddDays(Day3(d, 0));
-                case 0x29: return new TimeSpan(Time(d, d.Length, p.Scale));
-                case 0x2A: return DateTime.MinValue.AddDays(Day3(d, d.Length - 3)).AddTicks(Time(d, d.Length - 3, p.Scale));
-                case 0x2B:
-                    int tl = d.Length - 5;
-                    var utc = DateTime.MinValue.AddDays(Day3(d, tl)).AddTicks(Time(d, tl, p.Scale));
-                    return utc.AddMinutes(BitConverter.ToInt16(d, tl + 3));
-                case 0xE7: case 0xEF: case 0x63: case 0xF1: return Encoding.Unicode.GetString(d);
-                case 0xA7: case 0xAF: case 0x23: case 0x27: case 0x2F: return CodePage(coll).GetString(d);
-                default: return d; // binary, varbinary, image
+                case 0xE7: case 0xEF: case 0x63: return Encoding.Unicode.GetString(d);
+                // varchar, char, text: encoded in the code page of the server's collation (Korean_Wansung, 949)
+                case 0xA7: case 0xAF: case 0x23: return Encoding.GetEncoding(949).GetString(d);
+                default: return d; // image, varbinary
             }
-        }
-
-        static int Day3(byte[] d, int at) => d[at] | d[at + 1] << 8 | d[at + 2] << 16;
-        static long Time(byte[] d, int n, int scale)
-        {
-            long v = 0;
-            for (int i = n - 1; i >= 0; i--) v = v << 8 | d[i];
-            for (int i = scale; i < 7; i++) v *= 10;
-            return v;
-        }
-
-        // The code page of a collation (LCID + sort id), as the client used it to encode the text.
-        public static Encoding CodePage(byte[] coll)
-        {
-            int cp = 1252;
-            if (coll != null && coll[4] == 0)
-            {
-                int lcid = (coll[0] | coll[1] << 8 | coll[2] << 16) & 0xFFFFF;
-                cp = (lcid & 0x3FF) switch { 0x12 => 949, 0x11 => 932, 0x19 => 1251, 0x04 => lcid == 0x804 || lcid == 0x1004 ? 936 : 950, _ => 1252 };
-            }
-            return Encoding.GetEncoding(cp);
         }
 
         // The type an OUTPUT value goes back as: the client's declared type, with strings as nvarchar(max).
@@ -393,21 +333,13 @@ namespace SqlServerStandIn
         {
             switch (Type)
             {
-                case 0x30: return new ColType(Kind.Int, 1);
-                case 0x34: return new ColType(Kind.Int, 2);
-                case 0x38: return new ColType(Kind.Int, 4);
-                case 0x7F: return new ColType(Kind.Int, 8);
                 case 0x26: return new ColType(Kind.Int, MaxLen);
-                case 0x32: case 0x68: return new ColType(Kind.Bit);
-                case 0x3B: return new ColType(Kind.Float, 4);
-                case 0x3E: return new ColType(Kind.Float, 8);
+                case 0x68: return new ColType(Kind.Bit);
                 case 0x6D: return new ColType(Kind.Float, MaxLen);
-                case 0x3C: case 0x7A: case 0x6E: return new ColType(Kind.Dec, prec: 19, scale: 4);
+                case 0x6E: return new ColType(Kind.Dec, prec: 19, scale: 4);
                 case 0x6A: case 0x6C: return new ColType(Kind.Dec, prec: Prec, scale: Scale);
-                case 0x3A: case 0x3D: case 0x6F: case 0x28: case 0x2A: case 0x2B: return new ColType(Kind.DateTime);
-                case 0x29: return new ColType(Kind.Time);
-                case 0x24: return new ColType(Kind.Guid);
-                case 0x22: case 0xA5: case 0xAD: case 0x25: case 0x2D: return ColType.VarBinary(-1);
+                case 0x6F: return new ColType(Kind.DateTime);
+                case 0x22: case 0xA5: return ColType.VarBinary(-1);
                 default: return ColType.NVarChar(-1);
             }
         }

@@ -1,5 +1,3 @@
-using System;
-using System.Data.SqlClient;
 using Xunit;
 
 namespace Enterprise.Tests
@@ -10,24 +8,11 @@ namespace Enterprise.Tests
         [Fact]
         public void CaseSensitive_CountsFirstNamesBeginningWithSInBothModes()
         {
-            int all = 0, anyCase = 0, lower = 0;
-            using (var cn = new SqlConnection("server=localhost;uid=sa;pwd=;database=pubs"))
-            {
-                cn.Open();
-                using (SqlDataReader r = new SqlCommand("SELECT au_fname FROM authors", cn).ExecuteReader())
-                    while (r.Read())
-                    {
-                        all++;
-                        if (r.GetString(0).StartsWith("s", StringComparison.OrdinalIgnoreCase)) anyCase++;
-                        if (r.GetString(0).StartsWith("s", StringComparison.Ordinal)) lower++;
-                    }
-            }
-            Assert.True(anyCase > lower && lower > 0, "pubs needs first names beginning with 'S' and with 's'");
-
+            // db/pubs.sql: 8 authors; Sabine, Stellan and sol begin with an 's' of either case, sol alone with a lower-case one.
             string output = Program.Run("CaseSensitive").Replace("\r", "");
-            Assert.Equal("Total number of records found: " + all + "\n\n"
-                + "-=-= Apply a filter without case-sensitive constraint -=-=\nTotal number of records found: " + anyCase + "\n\n"
-                + "-=-= Apply a filter with case-sensitive constraint -=-=\nTotal number of records found: " + lower + "\n", output);
+            Assert.Equal("Total number of records found: 8\n\n"
+                + "-=-= Apply a filter without case-sensitive constraint -=-=\nTotal number of records found: 3\n\n"
+                + "-=-= Apply a filter with case-sensitive constraint -=-=\nTotal number of records found: 1\n", output);
         }
 
         [Fact]

@@ -66,15 +66,10 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Ex05_TellsMatchFromNoMatch()
+        public void Ex05_TellsMatchFromNoMatch_AndAsksForAMissingPattern()
         {
             Assert.Contains("정규식 패턴과 일치하는 문자열입니다.", Check("Ex05/Chap04_Ex05.aspx", @"\d+", "abc 123"));
             Assert.Contains("정규식 패턴과 일치하지안는 문자열입니다.", Check("Ex05/Chap04_Ex05.aspx", @"^\d+$", "abc"));
-        }
-
-        [Fact]
-        public void Ex05_EmptyPattern_ShowsTheValidatorMessage()
-        {
             Assert.Contains("정규식을 입력하세요.", Check("Ex05/Chap04_Ex05.aspx", "", "abc"));
         }
 

@@ -128,18 +128,14 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Ex05_SavesAndListsBothUploads()
+        public void Ex05_SavesAndListsBothUploads_ButNotAnEmptyFileField()
         {
             string page = Upload("Chapter08Tests1.txt", "Chapter08Tests2.txt");
             Assert.Contains("FileName : Chapter08Tests1.txt<br>ContentType : text/plain<br>ContentLength : 26<br>", page);
             Assert.Contains("Chapter08Tests1.txt 파일을 저장 하였습니다.", page);
             Assert.Contains("Chapter08Tests2.txt 파일을 저장 하였습니다.", page);
-        }
 
-        [Fact]
-        public void Ex05_AnEmptyFileField_IsNotSaved()
-        {
-            string page = Upload("Chapter08Tests1.txt", "");
+            page = Upload("Chapter08Tests1.txt", "");
             Assert.Contains("Chapter08Tests1.txt 파일을 저장 하였습니다.", page);
             Assert.Contains("<br> 파일을 저장하지 못했습니다.", page);
         }

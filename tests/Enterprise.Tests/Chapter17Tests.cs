@@ -23,13 +23,12 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void ImageUpload_StoresTheFileAndGetImageStreamsItBack()
+        public void ImageUpload_StoresTheFileAndGetImageStreamsItBack_OrNothingForAnUnknownId()
         {
             // 5000 bytes come back in the handler's chunks of 2048, 2048 and 904.
             var image = new byte[5000];
             new Random().NextBytes(image);
             string name = "Chapter17Tests-" + Guid.NewGuid().ToString("N").Substring(0, 8) + ".png";
-            string page;
             using (var browser = Web.Browser())
             {
                 string url = Part + "Chapter17/BLOB/ImageUpload.aspx";
@@ -40,26 +39,17 @@ namespace Enterprise.Tests
                 file.Headers.ContentType = new MediaTypeHeaderValue("image/png");
                 form.Add(file, "fileImage", name);
                 form.Add(new StringContent("업로드"), "btnUpload");
-                page = browser.PostAsync(url, form).Result.Content.ReadAsStringAsync().Result;
-            }
-            Assert.Contains("blank.gif<br>", page);
-            string id = Regex.Match(page, Regex.Escape(name) + @"<br>\s*<img src='../../GetImage\?id=(\d+)'>").Groups[1].Value;
-            Assert.NotEqual("", id);
+                string page = browser.PostAsync(url, form).Result.Content.ReadAsStringAsync().Result;
+                Assert.Contains("blank.gif<br>", page);
+                string id = Regex.Match(page, Regex.Escape(name) + @"<br>\s*<img src='../../GetImage\?id=(\d+)'>").Groups[1].Value;
+                Assert.NotEqual("", id);
 
-            using (var browser = Web.Browser())
-            {
                 HttpResponseMessage response = browser.GetAsync(Part + "GetImage?id=" + id).Result;
                 Assert.Equal("image/png", response.Content.Headers.ContentType.MediaType);
                 Assert.Equal(image, response.Content.ReadAsByteArrayAsync().Result);
-            }
-        }
 
-        [Fact]
-        public void GetImage_SendsNothingForAnUnknownId()
-        {
-            using (var browser = Web.Browser())
-            {
-                HttpResponseMessage response = browser.GetAsync(Part + "GetImage?id=999999").Result;
+                // An unknown id gets an empty answer.
+                response = browser.GetAsync(Part + "GetImage?id=999999").Result;
                 Assert.True(response.IsSuccessStatusCode);
                 Assert.Empty(response.Content.ReadAsByteArrayAsync().Result);
             }

@@ -15,10 +15,7 @@ namespace Enterprise.Tests
         {
             string target = Regex.Match(page, "__doPostBack\\(&#39;(" + targetPattern + ")&#39;").Groups[1].Value;
             Assert.NotEqual("", target);
-            var form = new Dictionary<string, string>(fields ?? new Dictionary<string, string>());
-            form["__EVENTTARGET"] = target;
-            form["__EVENTARGUMENT"] = "";
-            return Web.PostBack(browser, url, page, form);
+            return Web.Click(browser, url, page, target, fields);
         }
 
         /// <summary>Clicks the Select link of the row of the given grid whose first data cell is id.</summary>

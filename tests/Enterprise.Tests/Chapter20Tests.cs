@@ -16,15 +16,15 @@ namespace Enterprise.Tests
     {
         const string Part = Web.Samples + "012_Chapter20/";
 
-        static Dictionary<string, string> Event(string target) =>
-            new Dictionary<string, string> { { "__EVENTTARGET", target }, { "__EVENTARGUMENT", "" } };
-
         /// <summary>The __doPostBack target of the link with that text in the row holding rowText.</summary>
         static string Link(string page, string rowText, string linkText)
         {
             string row = Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*" + Regex.Escape(rowText) + "(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value;
             return Regex.Match(row, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;&#39;\\)\">" + linkText + "<").Groups[1].Value;
         }
+
+        /// <summary>The pager mode chosen in RadioButtonList1: "1" page numbers, "2" previous/next.</summary>
+        static Dictionary<string, string> Mode(string mode) => new Dictionary<string, string> { { "RadioButtonList1", mode } };
 
         static List<string> Ids(string page) =>
             new List<string>(Regex.Matches(page, @"<tr>\s*<td>(\d+)</td><td>\d+</td>").Cast<Match>().Select(m => m.Groups[1].Value));
@@ -175,7 +175,7 @@ namespace Enterprise.Tests
                 string page = Web.Open(browser, url);
                 string edit = Link(page, "시험용 책", "편집");
                 string item = Regex.Match(edit, @"^DataGrid1\$ctl\d+\$").Value;
-                page = Web.PostBack(browser, url, page, Event(edit));
+                page = Web.Click(browser, url, page, edit);
                 Assert.Matches("^\\d+번째 항목의 '편집' 버튼 선택!<br>", page);
                 Assert.Contains("value=\"시험\" name=\"" + item + "txtAuthor\"", page);
 
@@ -185,27 +185,25 @@ namespace Enterprise.Tests
                     { item + "ctl04", "고친 책" }, { item + "txtAuthor", "고친이" }, { item + "txtPrice", "2500" },
                     { item + "txtPage", "20" }, { item + "txtDescription", "새 설명" },
                 };
-                var day = new Dictionary<string, string>(fields) { { "__EVENTTARGET", item + "calPublishDate" }, { "__EVENTARGUMENT", "871" } };
-                page = Web.PostBack(browser, url, page, day);
-                var update = new Dictionary<string, string>(fields) { { "__EVENTTARGET", item + "ctl00" }, { "__EVENTARGUMENT", "" } };
-                page = Web.PostBack(browser, url, page, update);
+                page = Web.Click(browser, url, page, item + "calPublishDate", fields, "871");
+                page = Web.Click(browser, url, page, item + "ctl00", fields);
                 Assert.Matches("^\\d+번째 항목의 '저장' 버튼 선택!<br>", page);
                 Assert.Contains("<td>고친 책</td><td>고친이, 2500원, 20쪽, 2002-05-21<br>새 설명</td>", page);
                 Assert.DoesNotContain("txtAuthor", page);
 
-                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "선택")));
+                page = Web.Click(browser, url, page, Link(page, "고친 책", "선택"));
                 Assert.Matches("^\\d+번째 항목의 '선택' 버튼 선택!<br>", page);
                 Assert.Matches("<tr style=\"background-color:CadetBlue;\">(?:(?!</tr>).)*고친 책", page.Replace("\n", " "));
 
-                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "Any")));
+                page = Web.Click(browser, url, page, Link(page, "고친 책", "Any"));
                 Assert.Matches("^\\d+번째 항목의 'Any' 버튼 선택!<br>", page);
 
-                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "편집")));
-                page = Web.PostBack(browser, url, page, Event(item + "ctl01"));
+                page = Web.Click(browser, url, page, Link(page, "고친 책", "편집"));
+                page = Web.Click(browser, url, page, item + "ctl01");
                 Assert.Matches("^\\d+번째 항목의 '취소' 버튼 선택!<br>", page);
                 Assert.DoesNotContain("txtAuthor", page);
 
-                page = Web.PostBack(browser, url, page, Event(Link(page, "고친 책", "삭제")));
+                page = Web.Click(browser, url, page, Link(page, "고친 책", "삭제"));
                 Assert.Matches("^\\d+번째 항목의 '삭제' 버튼 선택!<br>", page);
                 Assert.DoesNotContain("고친 책", page);
                 Assert.Contains("<td>ASP.NET 입문</td>", page);
@@ -220,16 +218,13 @@ namespace Enterprise.Tests
                 string url = Part + "Ex03/Chap20_Ex03.aspx";
                 string page = Web.Open(browser, url);
                 Assert.Equal(10, Ids(page).Count);
-                var toPage3 = new Dictionary<string, string>(Event(Link(page, "<span>1</span>", "3"))) { { "RadioButtonList1", "1" } };
-                page = Web.PostBack(browser, url, page, toPage3);
+                page = Web.Click(browser, url, page, Link(page, "<span>1</span>", "3"), Mode("1"));
                 Assert.StartsWith("CommandName : Page<br>CommandArgument : 3", page);
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
 
-                var nextPrev = new Dictionary<string, string>(Event("RadioButtonList1_1")) { { "RadioButtonList1", "2" } };
-                page = Web.PostBack(browser, url, page, nextPrev);
+                page = Web.Click(browser, url, page, "RadioButtonList1_1", Mode("2"));
                 Assert.Contains("<span>&gt;</span>", page);
-                var prev = new Dictionary<string, string>(Event(Link(page, "<span>&gt;</span>", "&lt;"))) { { "RadioButtonList1", "2" } };
-                page = Web.PostBack(browser, url, page, prev);
+                page = Web.Click(browser, url, page, Link(page, "<span>&gt;</span>", "&lt;"), Mode("2"));
                 Assert.StartsWith("CommandName : Page<br>CommandArgument : Prev", page);
                 Assert.Equal("11", Ids(page)[0]);
                 Assert.Equal(10, Ids(page).Count);
@@ -245,15 +240,12 @@ namespace Enterprise.Tests
                 string page = Web.Open(browser, url);
                 Assert.Equal(new[] { "1", "2", "3", "4", "5" }, Ids(page));
                 Assert.Contains(">5</a></td>", page); // 23 rows: 5 pages
-                var toPage5 = new Dictionary<string, string>(Event(Link(page, "<span>1</span>", "5"))) { { "RadioButtonList1", "1" } };
-                page = Web.PostBack(browser, url, page, toPage5);
+                page = Web.Click(browser, url, page, Link(page, "<span>1</span>", "5"), Mode("1"));
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
 
-                var nextPrev = new Dictionary<string, string>(Event("RadioButtonList1_1")) { { "RadioButtonList1", "2" } };
-                page = Web.PostBack(browser, url, page, nextPrev);
+                page = Web.Click(browser, url, page, "RadioButtonList1_1", Mode("2"));
                 Assert.Equal(new[] { "21", "22", "23" }, Ids(page));
-                var prev = new Dictionary<string, string>(Event(Link(page, "<span>&gt;</span>", "&lt;"))) { { "RadioButtonList1", "2" } };
-                page = Web.PostBack(browser, url, page, prev);
+                page = Web.Click(browser, url, page, Link(page, "<span>&gt;</span>", "&lt;"), Mode("2"));
                 Assert.Equal(new[] { "16", "17", "18", "19", "20" }, Ids(page));
             }
         }
@@ -268,12 +260,12 @@ namespace Enterprise.Tests
                 string price = Link(page, ">id<", "price"), title = Link(page, ">id<", "title");
                 string Order(string p) => string.Join(",", Regex.Matches(p, @"<tr>\s*<td>(\d+)</td>").Cast<Match>().Select(m => m.Groups[1].Value));
 
-                page = Web.PostBack(browser, url, page, Event(price));
+                page = Web.Click(browser, url, page, price);
                 Assert.Contains("SortField=\"price\" priceDirection=\"asc\"", page);
                 Assert.Equal("5,3,1,2,4", Order(page));
-                page = Web.PostBack(browser, url, page, Event(price));
+                page = Web.Click(browser, url, page, price);
                 Assert.Equal("4,2,1,3,5", Order(page));
-                page = Web.PostBack(browser, url, page, Event(title));
+                page = Web.Click(browser, url, page, title);
                 Assert.Contains("titleDirection=\"asc\"", page);
                 Assert.Equal("2,1,3,4,5", Order(page));
             }
@@ -325,10 +317,10 @@ namespace Enterprise.Tests
             {
                 string url = Part + "Ex11/Chap19_Ex11.aspx";
                 string page = Web.Open(browser, url);
-                Assert.Contains("<td>8</td><td>5</td><td>2002년04월08일</td>", page);
-                string select = Link(page, "<td>8</td><td>5</td>", "선택");
+                Assert.Contains("<td>8</td><td>3</td><td>2002년04월08일</td>", page);
+                string select = Link(page, "<td>8</td><td>3</td>", "선택");
                 Assert.StartsWith("datgrdParent$ctl03$datgrdChild$", select);
-                page = Web.PostBack(browser, url, page, Event(select));
+                page = Web.Click(browser, url, page, select);
                 Assert.StartsWith("선택정보 : datgrdParent의 ID=3, datgrdChild의 인덱스=1, datgrdChild의 ID=8<br>", page);
             }
         }

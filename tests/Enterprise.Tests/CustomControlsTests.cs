@@ -1,4 +1,3 @@
-using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -40,8 +39,7 @@ namespace Enterprise.Tests
             }
             for (int i = 0; i < fields.Length; i += 2)
                 form[fields[i]] = fields[i + 1];
-            HttpResponseMessage response = browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;
-            return Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
+            return Web.PostBack(browser, url, page, form);
         }
 
         static string Attr(string tag, string name)
@@ -94,11 +92,8 @@ namespace Enterprise.Tests
         [Fact]
         public void Ex01_And_ViewLifeCycle_LogEveryStageOfAPostBack()
         {
-            string root = AppDomain.CurrentDomain.BaseDirectory;
-            while (!File.Exists(Path.Combine(root, "Enterprise.sln")))
-                root = Path.GetDirectoryName(root.TrimEnd('/'));
-            string ex01Log = Path.Combine(root, ".run/web/C:/Chap21_Ex01.log");
-            string cycleLog = Path.Combine(root, ".run/web/C:/Chap21_ControlLifeCycle.log");
+            string ex01Log = Path.Combine(Mail.WebDir, "C:", "Chap21_Ex01.log");
+            string cycleLog = Path.Combine(Mail.WebDir, "C:", "Chap21_ControlLifeCycle.log");
             const string postBack = "LoadViewState LoadPostData OnLoad RaisePostDataChangedEvent RaisePostBackEvent OnPreRender SaveViewState RenderContents OnUnload";
 
             using (var browser = Browser())
@@ -116,7 +111,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Ex09_AddsAndSubtracts_ResultIsLostOnOtherPostBacks()
+        public void Ex09_AddsAndSubtracts_ResultIsLostOnOtherPostBacks_Ex13RaisesClick()
         {
             using (var browser = Browser())
             {
@@ -127,6 +122,7 @@ namespace Enterprise.Tests
                 page = Post(browser, Controls, page, "Ex09$ctl00", "2", "Ex09$ctl01", "5", "Ex09$ctl03", "빼기");
                 Assert.Equal("Ex09 SubCalculated : -3<br>", Events(page));
                 page = Post(browser, Controls, page, "Ex13", "IPostBackEventHandler 인터페이스 구현");
+                Assert.Equal("Ex13 Click<br>", Events(page));
                 Assert.Equal("0", Ex09Result(page));
             }
         }
@@ -174,17 +170,6 @@ namespace Enterprise.Tests
 
                 page = Post(browser, Controls, page, "Ex12:Input", "abcd");
                 Assert.Equal("Ex12 TextChanged : abcd<br>", Events(page));
-            }
-        }
-
-        [Fact]
-        public void Ex13_RaisesClick_NothingElseChanges()
-        {
-            using (var browser = Browser())
-            {
-                string page = browser.GetStringAsync(Controls).Result;
-                page = Post(browser, Controls, page, "Ex13", "IPostBackEventHandler 인터페이스 구현");
-                Assert.Equal("Ex13 Click<br>", Events(page));
             }
         }
 

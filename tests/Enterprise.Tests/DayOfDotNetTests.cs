@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Net.Http;
 using System.Text.RegularExpressions;
 using Xunit;
 
@@ -25,15 +24,6 @@ namespace Enterprise.Tests
             return Regex.Match(page, "__doPostBack\\(&#39;([^&]+)&#39;,&#39;&#39;\\)\">" + Regex.Escape(text) + "</a>").Groups[1].Value;
         }
 
-        static string Click(HttpClient browser, string url, string page, string target, string argument = "",
-            Dictionary<string, string> fields = null)
-        {
-            var form = fields ?? new Dictionary<string, string>();
-            form["__EVENTTARGET"] = target;
-            form["__EVENTARGUMENT"] = argument;
-            return Web.PostBack(browser, url, page, form);
-        }
-
         /// <summary>Edits book 1-930001-04-8: picks a day of its calendar, then posts the fields with Update.</summary>
         static string Update(string title, string publisher, DateTime day, string price, string description, string link)
         {
@@ -42,9 +32,9 @@ namespace Enterprise.Tests
                 string url = Part + "EditableDataGrid.aspx";
                 string page = Web.Open(browser, url);
                 string row = Regex.Match(page, "(BookDataGrid\\$ctl\\d+)\\$ctl00&#39;,&#39;&#39;\\)\">Edit</a></td><td>1-930001-04-8<").Groups[1].Value;
-                page = Click(browser, url, page, row + "$ctl00");
-                page = Click(browser, url, page, row + "$ReleaseDate", (day - new DateTime(2000, 1, 1)).Days.ToString());
-                return Click(browser, url, page, Link(page, "Update"), "", new Dictionary<string, string> {
+                page = Web.Click(browser, url, page, row + "$ctl00");
+                page = Web.Click(browser, url, page, row + "$ReleaseDate", argument: (day - new DateTime(2000, 1, 1)).Days.ToString());
+                return Web.Click(browser, url, page, Link(page, "Update"), new Dictionary<string, string> {
                     { row + "$ctl02", title }, { row + "$Publishers", publisher }, { row + "$Price", price },
                     { row + "$Description", description }, { row + "$AmazonLink", link } });
             }
@@ -81,18 +71,18 @@ namespace Enterprise.Tests
                 string url = Part + "EditableDataGrid.aspx";
                 string page = Web.Open(browser, url);
                 string row = Regex.Match(page, "(BookDataGrid\\$ctl\\d+)\\$ctl00&#39;,&#39;&#39;\\)\">Edit</a></td><td>1-930001-03-X<").Groups[1].Value;
-                string edit = Click(browser, url, page, row + "$ctl00");
+                string edit = Web.Click(browser, url, page, row + "$ctl00");
                 Assert.Contains("value=\"Stored Procedures for Busy People\"", edit);
                 Assert.Contains("<option selected=\"selected\" value=\"3\">Tollgate Technical</option>", edit);
                 Assert.Contains(">November 2001<", edit);
                 Assert.Contains("value=\"29.95\"", edit);
 
-                string cancelled = Click(browser, url, edit, Link(edit, "Cancel"), "", new Dictionary<string, string> { { row + "$ctl02", "Not stored" } });
+                string cancelled = Web.Click(browser, url, edit, Link(edit, "Cancel"), new Dictionary<string, string> { { row + "$ctl02", "Not stored" } });
                 Assert.DoesNotContain(">Update</a>", cancelled);
                 Assert.Contains("<td>Stored Procedures for Busy People</td>", cancelled);
 
-                edit = Click(browser, url, cancelled, row + "$ctl00");
-                string failed = Click(browser, url, edit, Link(edit, "Update"), "", new Dictionary<string, string> { { row + "$ctl02", "Not stored" }, { row + "$Price", "abc" } });
+                edit = Web.Click(browser, url, cancelled, row + "$ctl00");
+                string failed = Web.Click(browser, url, edit, Link(edit, "Update"), new Dictionary<string, string> { { row + "$ctl02", "Not stored" }, { row + "$Price", "abc" } });
                 Assert.Contains("System.FormatException", failed);
                 Assert.DoesNotContain("Not stored", Web.Get(url));
             }
@@ -129,16 +119,16 @@ namespace Enterprise.Tests
                 string url = Part + "PagingDataGrid1.aspx";
                 string page = Web.Open(browser, url);
                 Assert.Equal("01-3 02-1", Isbns(page));
-                Assert.Equal("03-X 04-8", Isbns(Click(browser, url, page, Link(page, "2"))));
+                Assert.Equal("03-X 04-8", Isbns(Web.Click(browser, url, page, Link(page, "2"))));
 
-                page = Click(browser, url, page, Link(page, "Price"));
+                page = Web.Click(browser, url, page, Link(page, "Price"));
                 Assert.Equal("03-X 04-8", Isbns(page));
-                page = Click(browser, url, page, Link(page, "Price"));
+                page = Web.Click(browser, url, page, Link(page, "Price"));
                 Assert.Equal("05-6 02-1", Isbns(page));
-                page = Click(browser, url, page, Link(page, "3"));
+                page = Web.Click(browser, url, page, Link(page, "3"));
                 Assert.Equal("03-X", Isbns(page));
                 // Another column starts ascending again, on the page shown.
-                Assert.Equal("05-6", Isbns(Click(browser, url, page, Link(page, "ReleaseDate"))));
+                Assert.Equal("05-6", Isbns(Web.Click(browser, url, page, Link(page, "ReleaseDate"))));
             }
         }
 
@@ -151,9 +141,9 @@ namespace Enterprise.Tests
             {
                 string url = Part + grid;
                 string page = Web.Open(browser, url);
-                page = Click(browser, url, page, Link(page, "Price"));
+                page = Web.Click(browser, url, page, Link(page, "Price"));
                 Assert.Equal("03-X 04-8 01-3 02-1 05-6", Isbns(page));
-                Assert.Equal(secondClick, Isbns(Click(browser, url, page, Link(page, "Price"))));
+                Assert.Equal(secondClick, Isbns(Web.Click(browser, url, page, Link(page, "Price"))));
             }
         }
 

@@ -14,15 +14,7 @@ namespace Enterprise.Tests
     {
         const string Part = Web.Samples + "016_Ex02/";
 
-        static readonly string Log = Path.Combine(Root(), ".run", "web", "C:", "Global_asax_Test.txt");
-
-        static string Root()
-        {
-            string dir = AppDomain.CurrentDomain.BaseDirectory;
-            while (!File.Exists(Path.Combine(dir, "Enterprise.sln")))
-                dir = Path.GetDirectoryName(dir.TrimEnd('/'));
-            return dir;
-        }
+        static readonly string Log = Path.Combine(HandlersModulesTests.LogDir, "Global_asax_Test.txt");
 
         /// <summary>The application is started (Application_Start logged) before a test counts the lines.</summary>
         public Ex02Tests() => Web.Get(Part + "WebForm1.aspx");

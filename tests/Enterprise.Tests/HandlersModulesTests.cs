@@ -20,7 +20,7 @@ namespace Enterprise.Tests
         const string Modules = Web.Samples + "042_HTTPModules/";
         const string ModuleLine = "beginRequest : HTTP 모듈 안에서<br>";
 
-        static readonly string LogDir = FindLogDir(AppDomain.CurrentDomain.BaseDirectory);
+        internal static readonly string LogDir = FindLogDir(AppDomain.CurrentDomain.BaseDirectory);
 
         static string FindLogDir(string dir) =>
             File.Exists(Path.Combine(dir, "Enterprise.sln")) ? Path.Combine(dir, ".run", "web", "C:")
@@ -78,17 +78,10 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Chap14_06_AnswersItsHeading()
+        public void Chap14_06_AnswersItsHeading_BetweenLogEventsLineAndGlobalsEndRequestLine()
         {
-            Assert.Contains("<H3>Chap14_06.ashx : HTTP 핸들러 테스트</H3>", Web.Get(Chapter14 + "Chap14_06.ashx"));
-        }
-
-        [Fact]
-        public void LogEvent_WrapsEachResponseOf008_WithGlobalsEndRequestLine()
-        {
-            string body = Web.Get(Chapter14 + "Chap14_06.ashx");
-            Assert.StartsWith(ModuleLine, body);
-            Assert.EndsWith("LogEvent_EndRequest : Global.aspx 안에서<br>", body);
+            Assert.Equal(ModuleLine + "<H3>Chap14_06.ashx : HTTP 핸들러 테스트</H3>LogEvent_EndRequest : Global.aspx 안에서<br>",
+                Web.Get(Chapter14 + "Chap14_06.ashx"));
         }
 
         static Bitmap Picture(string query, out HttpResponseMessage response)

@@ -27,13 +27,13 @@ namespace Enterprise.Tests
                 smtp.Send(message);
         }
 
-        /// <summary>The text of the dropped message that holds token, once it is there.</summary>
-        public static string WaitForDrop(string token)
+        /// <summary>The text of the dropped message that holds token, once it is there (messages in old left out).</summary>
+        public static string WaitForDrop(string token, ICollection<string> old = null)
         {
             for (int i = 0; i < 40; i++, Thread.Sleep(250))
                 foreach (string file in Directory.GetFiles(Drop, "*.eml"))
                 {
-                    string text = File.ReadAllText(file);
+                    string text = old != null && old.Contains(file) ? "" : File.ReadAllText(file);
                     if (text.Contains(token)) return text;
                 }
             return null;
@@ -59,6 +59,9 @@ namespace Enterprise.Tests
         }
     }
 
+    // GetDropDirectory saves every dropped message's attachments by name, and the webmail tests drop (and delete)
+    // messages with an attachment of the same name: the two never run at once.
+    [Collection("Drop folder")]
     public class QuavoToTests
     {
         const string Part = Web.Samples + "048_QuavoTo/";
@@ -67,12 +70,8 @@ namespace Enterprise.Tests
         {
             HttpClient browser = Web.Browser();
             string form = browser.GetStringAsync(Part + "CDO_Exam/SendMail.aspx").Result;
-            var fields = new Dictionary<string, string>
-            {
-                { "txtTo", to }, { "txtFrom", from }, { "txtSubject", subject }, { "txtBody", body }, { "btnSend", "보내기" }
-            };
-            foreach (Match hidden in Regex.Matches(form, "name=\"(__\\w+)\" id=\"\\w+\" value=\"([^\"]*)\""))
-                fields[hidden.Groups[1].Value] = hidden.Groups[2].Value;
+            Dictionary<string, string> fields = Web.Hidden(form);
+            fields["txtTo"] = to; fields["txtFrom"] = from; fields["txtSubject"] = subject; fields["txtBody"] = body; fields["btnSend"] = "보내기";
             if (method != null) fields["rdobtnlstBodyCreationMethod"] = method;
             return browser.PostAsync(Part + "CDO_Exam/SendMail.aspx", new FormUrlEncodedContent(fields)).Result;
         }
@@ -91,11 +90,7 @@ namespace Enterprise.Tests
         {
             var before = new HashSet<string>(Directory.GetFiles(Mail.Drop));
             Assert.Contains("메일을 전송했습니다.", Web.Get(Part + "UseMailMessage/SendMessage.aspx"));
-            string mail = null;
-            for (int i = 0; i < 40 && mail == null; i++, Thread.Sleep(250))
-                foreach (string file in Directory.GetFiles(Mail.Drop))
-                    if (!before.Contains(file) && File.ReadAllText(file).Contains("MailMessage를 이용한 메일 전송"))
-                        mail = File.ReadAllText(file);
+            string mail = Mail.WaitForDrop("MailMessage를 이용한 메일 전송", before);
             Assert.NotNull(mail);
             Assert.Contains("<webmaster@mail.example>", mail);
         }

@@ -253,7 +253,7 @@ namespace Enterprise.Tests
             Assert.Contains(name, admin.Get("/DesktopDefault.aspx?pageid=31&classId=3"));
             admin.Get(page);
             Assert.Contains("<option selected=\"selected\" value=\"3\">스포츠/레저</option>", admin.Body);
-            Assert.Contains("value=\"공지\" maxlength=\"50\" name=\"ctl00$ctl00$txtBoardSubject01\"", admin.Body);
+            Assert.Contains("value=\"공지\" maxlength=\"50\" name=\"ctl01$ctl00$txtBoardSubject01\"", admin.Body);
 
             string file = Path.Combine(ClubsDir, "clubId_" + clubId, "logo.txt");
             admin.Post(Form("btnFileUpload", "올리기"), new Dictionary<string, (string, byte[])> { ["fileForUpload"] = ("logo.txt", Encoding.UTF8.GetBytes("club file")) });

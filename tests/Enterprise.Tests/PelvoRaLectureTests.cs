@@ -152,21 +152,21 @@ namespace Enterprise.Tests
             var member = new Client().SignIn("member");
             string subject = "e" + Tag();
             var post = Write(member, subject, "처음", "0", new Dictionary<string, (string, byte[])> { ["File1"] = ("a.txt", new byte[] { 97 }) });
-            Func<bool, string, string> edit = (delete, file) =>
+            Func<bool, string, string> edit = (keep, file) =>
             {
                 member.Get(Content + "&group0=" + post.Group + ":" + post.Id);
                 member.Press("btnEdit");
                 member.Get(member.Location);
-                member.Post(new Dictionary<string, string> { [member.Name("txtSubject")] = subject + "!", [member.Name("chkBox")] = delete ? "on" : null,
+                member.Post(new Dictionary<string, string> { [member.Name("txtSubject")] = subject + "!", [member.Name("chkBox")] = keep ? "on" : null,
                     [member.Name("btnWriteAndBefore")] = "x" }, new Dictionary<string, (string, byte[])> { [member.Name("File1")] = (file, new byte[] { 98 }) });
                 Assert.Equal(Content + "&group0=" + post.Group + ":" + post.Id, member.Location);
                 return member.Get(member.Location);
             };
-            string kept = edit(false, "b.txt");
+            string kept = edit(true, "b.txt");
             Assert.Contains(">" + subject + "!</span>", kept);
             Assert.Contains(">a.txt(1)</a>", kept);
             Assert.Contains(">b.txt(1)</a>", kept);
-            string replaced = edit(true, "c.txt");
+            string replaced = edit(false, "c.txt");
             Assert.DoesNotContain("a.txt", replaced);
             Assert.DoesNotContain("b.txt", replaced);
             Assert.Contains(">c.txt(1)</a>", replaced);

@@ -53,9 +53,9 @@ namespace Enterprise.Tests
             using (var cn = new SqlConnection("Server=127.0.0.1;Database=PelvoRa;User ID=sa;Password=;"))
             {
                 cn.Open();
-                var cmd = new SqlCommand("SELECT p.PageID, p.AuthorizedRoles, t.TemplateName FROM Pages p JOIN PageTemplates t ON t.TemplateID = p.TemplateID", cn);
+                var cmd = new SqlCommand("SELECT p.PageID, p.AuthorizedRoles, t.TemplateSrc FROM Pages p JOIN PageTemplates t ON t.TemplateID = p.TemplateID", cn);
                 using (SqlDataReader dr = cmd.ExecuteReader())
-                    while (dr.Read()) pages.Add((dr.GetInt32(0), dr.GetString(1), dr.GetString(2)));
+                    while (dr.Read()) pages.Add((dr.GetInt32(0), dr.GetString(1), System.IO.Path.GetFileNameWithoutExtension(dr.GetString(2))));
             }
             var guest = new Client();
             var admin = new Client().SignIn("admin");

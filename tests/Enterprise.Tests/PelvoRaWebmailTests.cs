@@ -13,6 +13,7 @@ using static Enterprise.Tests.PelvoRa;
 namespace Enterprise.Tests
 {
     /// <summary>PelvoRa webmail (issue 21): WebMail/* with the SMTP stand-in delivering to the portal's inboxes.</summary>
+    [Collection("Drop folder")]
     public class PelvoRaWebmailTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=60", Read = "/DesktopDefault.aspx?pageid=61",
@@ -190,7 +191,7 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["txtPhone"] = "010-1111-2222", ["txtFriendUserID"] = id, ["btnAddAddress"] = "추가" });
             Assert.Matches("<td>가가</td><td>" + id + "</td><td><a href=\"[^\"]*pageid=62&amp;mode=send&amp;to=[^\"]*\">" + mail + "</a></td><td>010-1111-2222</td>", admin.Body);
             Assert.True(admin.Body.IndexOf(">가가<") < admin.Body.IndexOf(">회원<"));
-            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = "ctl00$ctl01$drpdnlstSortMethod", ["drpdnlstSortMethod"] = "FriendUserID" });
+            admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.Name("drpdnlstSortMethod"), ["drpdnlstSortMethod"] = "FriendUserID" });
             Assert.True(admin.Body.IndexOf(">" + id + "<") < admin.Body.IndexOf(">member<"));
 
             admin.PostBack(admin.Link("datgrdAddressBook", "</a></td><td>가가<"));
@@ -200,7 +201,7 @@ namespace Enterprise.Tests
 
             admin.Get(Write);
             Assert.Contains("<option value=\"" + mail + "\">가가</option>", admin.Body);
-            Assert.Contains("document.getElementById(&#39;ctl00_ctl01_txtTo&#39;).value = document.getElementById(&#39;ctl00_ctl01_drpdnlstAddrBookTo&#39;)", admin.Body);
+            Assert.Contains("document.getElementById(&#39;ctl01_ctl01_txtTo&#39;).value = document.getElementById(&#39;ctl01_ctl01_drpdnlstAddrBookTo&#39;)", admin.Body);
 
             admin.Get(Book);
             admin.PostBack(admin.Link("datgrdAddressBook", "</a></td><td>가가<"), "", new Dictionary<string, string> { ["rdobtnlstSelectAction"] = "1" });

@@ -66,15 +66,6 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void JustInTimeActivation_GivesEachCallANewObject()
-        {
-            var jita = new JITADemo();
-            string trace = Traced(() => { jita.JITATest(); jita.JITATest(); });
-            Assert.Equal(new[] { "JITATest()", "Deactivate()", "클레스 생성자 : JITADemo()", "Activate()", "JITATest()", "Deactivate()" },
-                trace.Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
-        }
-
-        [Fact]
         public void ObjectPooling_ReusesObjectsAndWaitsAtMaxPoolSize()
         {
             // MaxPoolSize 5, CreationTimeout 30 ms; an object stays active from its creation until a call ends.

@@ -41,6 +41,16 @@ namespace Enterprise.Tests
             return Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
         }
 
+        /// <summary>Posts the page back as a click on a link or grid command: the postback target plus the given fields.</summary>
+        public static string Click(HttpClient browser, string url, string page, string target,
+            IDictionary<string, string> fields = null, string argument = "")
+        {
+            var form = new Dictionary<string, string>(fields ?? new Dictionary<string, string>());
+            form["__EVENTTARGET"] = target;
+            form["__EVENTARGUMENT"] = argument;
+            return PostBack(browser, url, page, form);
+        }
+
         public static string Get(string url)
         {
             using (var client = Browser())

@@ -92,6 +92,8 @@ Public Class Example2VBTests
                 Assert.StartsWith("No new records found!", b.Click("btnConfirm"))
             Finally
                 Execute(cn, "DELETE FROM tabAuthors WHERE AuthorID = @p0", 6)
+                ' Released here: the stand-in keeps a closed connection's session, with its lock, for reuse.
+                Execute(cn, "SELECT RELEASE_LOCK('tabAuthors')")
             End Try
         End Using
     End Sub

@@ -14,7 +14,6 @@ namespace Chapter18.Ex08
 
 		public ParentChildDS()
 		{
-			this.DataSetName = "ParentChildDS";
 			tableParent = new ParentDataTable();
 			this.Tables.Add(tableParent);
 			tableChild = new ChildDataTable();
@@ -39,7 +38,6 @@ namespace Chapter18.Ex08
 		{
 			DataColumn column = table.Columns.Add("id", typeof(int));
 			column.AutoIncrement = true;
-			column.AllowDBNull = false;
 			column.ReadOnly = true;
 			table.PrimaryKey = new DataColumn[] {column};
 			return column;

@@ -3,7 +3,7 @@
 <head><title>Chap19_Ex06</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:Table id="Table1" runat="server" BorderWidth="1"></asp:Table>
+<asp:Table id="Table1" runat="server"></asp:Table>
 </form>
 </body>
 </html>

@@ -3,7 +3,7 @@
 <head><title>Chap20_Ex03</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:RadioButtonList id="RadioButtonList1" runat="server" AutoPostBack="True" RepeatDirection="Horizontal">
+<asp:RadioButtonList id="RadioButtonList1" runat="server" AutoPostBack="True">
 <asp:ListItem Value="1" Selected="True">숫자</asp:ListItem>
 <asp:ListItem Value="2">이전/다음</asp:ListItem>
 </asp:RadioButtonList>

@@ -11,7 +11,7 @@
 <Columns>
 <asp:ButtonColumn Text="선택" CommandName="Select"></asp:ButtonColumn>
 <asp:BoundColumn DataField="id" HeaderText="ID"></asp:BoundColumn>
-<asp:BoundColumn DataField="quantity" HeaderText="수량"></asp:BoundColumn>
+<asp:BoundColumn DataField="prodId" HeaderText="상품 ID"></asp:BoundColumn>
 <asp:BoundColumn DataField="purchaseDate" HeaderText="구입일"></asp:BoundColumn>
 </Columns>
 </asp:DataGrid></ItemTemplate>

@@ -3,7 +3,7 @@
 <head><title>Chap19_Ex12</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
-<asp:RadioButtonList id="RadioButtonList1" runat="server" RepeatDirection="Horizontal">
+<asp:RadioButtonList id="RadioButtonList1" runat="server">
 <asp:ListItem Value="1" Selected="True">가로</asp:ListItem>
 <asp:ListItem Value="2">세로</asp:ListItem>
 <asp:ListItem Value="3">코드</asp:ListItem>

@@ -1,16 +1,12 @@
 using System;
-using System.Web.UI.WebControls;
 
 namespace CustomControls.TemplatedControls
 {
 	/// <summary>
-	/// Event data of TemplatedListCommandEventHandler: the original command name and argument.
+	/// Event data of TemplatedListCommandEventHandler.
 	/// </summary>
-	public sealed class TemplatedListCommandEventArgs : CommandEventArgs
+	public sealed class TemplatedListCommandEventArgs : EventArgs
 	{
-		public TemplatedListCommandEventArgs(CommandEventArgs originalArgs) : base(originalArgs)
-		{
-		}
 	}
 
 	/// <summary>

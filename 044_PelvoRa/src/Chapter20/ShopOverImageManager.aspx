@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="Form1" method="post" enctype="multipart/form-data" runat="server">
+<form enctype="multipart/form-data" runat="server">
 <asp:DataList id="datlstOverImages" runat="server" RepeatColumns="4">
 <ItemTemplate>
 <a href="javascript:opener.SetOverImage('<%# Container.DataItem %>');window.close();"><img src='/Shop/Images/<%# dirName %>/<%# Container.DataItem %>' border="0"></a><br><%# Container.DataItem %>

@@ -2,7 +2,7 @@
 <html>
 <head><title>회원 정보</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmClubUserDetail" method="post" runat="server">
+<form runat="server">
 <h4><asp:Label id="lblName" runat="server" /> (<asp:Label id="lblUserId" runat="server" />)</h4>
 <asp:DataList id="datlstUserOpenInfo" runat="server">
 <ItemTemplate><%# DataBinder.Eval(Container.DataItem, "infoSubject") %>: <%# HttpUtility.HtmlEncode(DataBinder.Eval(Container.DataItem, "infoContent").ToString()) %></ItemTemplate>

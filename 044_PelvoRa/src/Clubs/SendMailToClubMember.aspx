@@ -9,7 +9,7 @@ function AttachFileUploadCheck() {
 </script>
 </head>
 <body>
-<form id="frmSendMailToClubMember" method="post" enctype="multipart/form-data" runat="server">
+<form enctype="multipart/form-data" runat="server">
 <h4>회원 전체에게 메일 보내기</h4>
 제목 <asp:TextBox id="txtSubject" runat="server" Columns="50" /><br>
 <asp:RadioButtonList id="rdobtnlstFromat" runat="server" RepeatDirection="Horizontal">

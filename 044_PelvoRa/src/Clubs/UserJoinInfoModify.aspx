@@ -2,7 +2,7 @@
 <html>
 <head><title>가입정보 수정</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmUserJoinInfoModify" method="post" runat="server">
+<form runat="server">
 <h4><asp:Label id="lblClubSubject" runat="server" /> 가입정보 수정</h4>
 이름: <asp:Label id="lblUserName" runat="server" /><br>
 공개할 정보: <asp:CheckBoxList id="chkboxlstOpenInfo" runat="server" RepeatDirection="Horizontal" /><br>

@@ -2,7 +2,7 @@
 <html>
 <head><title>가입 승인</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmWaitingUserList" method="post" runat="server">
+<form runat="server">
 <h4>가입 승인을 기다리는 사람</h4>
 <asp:DataGrid id="datgrdWaitingUsers" runat="server" AllowPaging="true" PageSize="10" AutoGenerateColumns="false">
 <Columns>

@@ -45,7 +45,7 @@ namespace PelvoRa.Components
 		}
 
 		/// <summary>
-		/// 회원을 더하고 그의 폴더(userDirRootPath/userDirectory/userId)를 만든다.
+		/// 회원을 더하고 그의 폴더(userDirRootPath/userDirectory/userId)와 메일 첨부 폴더(mail_file)를 만든다.
 		/// -1 이미 있는 ID, -2 이미 있는 주민번호, -3 처리 중 오류, 0 가입됨.
 		/// </summary>
 		public int AddUser(string userId, string name, string email, string password, string joomin, DateTime birthday,
@@ -67,7 +67,7 @@ namespace PelvoRa.Components
 				myCommand.ExecuteNonQuery();
 				returnValue = (int)myCommand.Parameters["RETURN_VALUE"].Value;
 				if (returnValue == 0)
-					Directory.CreateDirectory(Path.Combine(Path.Combine(userDirRootPath, userDirectory), userId));
+					Directory.CreateDirectory(Path.Combine(Path.Combine(Path.Combine(userDirRootPath, userDirectory), userId), "mail_file"));
 			}
 			catch (Exception)
 			{

@@ -14,7 +14,6 @@ namespace PelvoRa.Components
 	{
 		/// <summary>
 		/// 웰컴보드(/Home/Welcome.gif)에 이름을 그려 회원의 폴더에 Welcome.gif로 저장한다 (GetWelcome.aspx와 같은 그림).
-		/// 폴더가 없으면 만든다.
 		/// </summary>
 		public static void MakeWelcomeImage(string name, string userDirFullPath)
 		{
@@ -29,7 +28,6 @@ namespace PelvoRa.Components
 			graph.RotateTransform(12);
 			graph.DrawString(name, new Font("궁서", 12, FontStyle.Bold), new SolidBrush(Color.FromArgb(128, 117, 0)), 68, 8, new StringFormat());
 
-			Directory.CreateDirectory(userDirFullPath);
 			bmpCopy.Save(Path.Combine(userDirFullPath, "Welcome.gif"), ImageFormat.Gif);
 			graph.Dispose();
 			bmpCopy.Dispose();

@@ -22,7 +22,7 @@ function SetOpener(exist)
 </script>
 </head>
 <body>
-<form id="frmDailyPlan" method="post" runat="server">
+<form runat="server">
 <asp:Label id="lblDate" runat="server" /><br>
 <textarea id="txtNote" runat="server" rows="8" cols="40"></textarea>
 <asp:RequiredFieldValidator id="RequiredFieldValidator1" runat="server" ControlToValidate="txtNote" ErrorMessage="일정을 입력하세요." Display="Dynamic" />

@@ -33,7 +33,6 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
 			string badge = GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif");
 			return imageHead + "S_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}
@@ -50,7 +49,6 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
 			string badge = GetImageNameStrByDataRowView(drv, imageHead, strTry, "gif");
 			return imageHead + "S_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}
@@ -67,7 +65,6 @@ namespace PelvoRa.Shop
 
 			string imageHead = "ProdImg";
 			
-			// Without a badge the uploaded .jpg is shown; the composed badge images are .gif.
 			string badge = GetImageNameStrByDataRecord(drv, imageHead, strTry, "gif");
 			return imageHead + "M_" + strTry + badge + (badge == string.Empty ? ".jpg" : ".gif");
 		}

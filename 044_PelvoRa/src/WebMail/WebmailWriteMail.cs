@@ -232,7 +232,6 @@ namespace PelvoRa.WebMail
 				else
 				{
 					string mailAttachPath = GetUserFolder(userDir, username, "mail_file");
-					Directory.CreateDirectory(mailAttachPath);
 					webmailMgr.AddMail(username, txtSubject.Text, "",  message, txtTo.Text, from, txtCC.Text, txtBcc.Text, totalSize, 
 									   DateTime.Now.ToString(), 1, mailAttachCol, attachPath, mailAttachPath);
 				}

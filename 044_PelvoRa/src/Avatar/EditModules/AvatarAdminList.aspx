@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="frmAvatarAdminList" method="post" runat="server">
+<form runat="server">
 <asp:HyperLink id="hyplnkNewItem" runat="server" NavigateUrl="WriteItem.aspx">새 아이템</asp:HyperLink>
 <asp:DataGrid id="datgrdAvatar" runat="server" AllowPaging="true" PageSize="10" AutoGenerateColumns="false" CellPadding="3" Width="100%">
 <Columns>

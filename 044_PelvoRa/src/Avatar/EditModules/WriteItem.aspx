@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="frmWriteItem" method="post" runat="server">
+<form runat="server">
 <table border="0" cellspacing="0" cellpadding="3">
 <tr><td>이름</td><td><asp:TextBox id="txtItemName" runat="server" MaxLength="50" />
 <asp:RequiredFieldValidator id="RequiredFieldValidator1" runat="server" ControlToValidate="txtItemName" ErrorMessage="이름을 입력하세요." Display="Dynamic" /></td></tr>

@@ -5,7 +5,7 @@
 <meta http-equiv="Content-Type" content="text/html; charset=utf-8">
 </head>
 <body>
-<form id="frmEditFragBoard" method="post" runat="server">
+<form runat="server">
 <p>게시판 <asp:DropDownList id="drpdnlstBoardSelect" runat="server" /></p>
 <asp:RadioButtonList id="rdobtnlstFragBoardType" runat="server">
 <asp:ListItem Value="0">제목 (글은 팝업 창에)</asp:ListItem>

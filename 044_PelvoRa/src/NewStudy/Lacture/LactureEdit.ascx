@@ -23,7 +23,7 @@
 	<input type="file" id="File7" runat="server" /><br />
 	<input type="file" id="File8" runat="server" /><br />
 </td></tr>
-<tr><td></td><td><asp:CheckBox id="chkBox" runat="server" Text="전에 올린 첨부 파일 지우기" /></td></tr>
+<tr><td></td><td><asp:CheckBox id="chkBox" runat="server" Checked="true" Text="전에 올린 첨부 파일 남기기" /></td></tr>
 </table>
 <input type="submit" id="btnWriteAndList" runat="server" value="고치고 목록으로" />
 <input type="submit" id="btnWriteAndBefore" runat="server" value="고치고 돌아가기" />

@@ -161,7 +161,7 @@ namespace PelvoRa.NewStudy.Lacture
 				bool deleteOldFile = chkBox.Checked;
 				
 				BoardLactureDB dba = new BoardLactureDB();
-				dba.Modify(_blInfo.BBSTable, bld, Request.Files, !deleteOldFile);
+				dba.Modify(_blInfo.BBSTable, bld, Request.Files, deleteOldFile);
 
 				// htmlencode => html페이지로 출력되야 하므로 html 인코딩 필요 없음
 
@@ -181,7 +181,7 @@ namespace PelvoRa.NewStudy.Lacture
 				bool deleteOldFile = chkBox.Checked;
 				
 				BoardLactureDB dba = new BoardLactureDB();
-				dba.Modify(_blInfo.BBSTable, bld, Request.Files, !deleteOldFile);
+				dba.Modify(_blInfo.BBSTable, bld, Request.Files, deleteOldFile);
 
 				// htmlencode => html페이지로 출력되야 하므로 html 인코딩 필요 없음
 				Response.Redirect((string)ViewState["before"]);

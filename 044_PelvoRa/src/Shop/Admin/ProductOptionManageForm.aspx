@@ -2,7 +2,7 @@
 <html>
 <head><title>옵션 관리</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmProductOptManage" method="post" runat="server">
+<form runat="server">
 <h4>옵션 관리</h4>
 <asp:DropDownList id="drpdnlstSelectOption" runat="server" AutoPostBack="true" />
 <asp:DataGrid id="datgrdOptionDef" runat="server" AutoGenerateColumns="false" CellPadding="3">

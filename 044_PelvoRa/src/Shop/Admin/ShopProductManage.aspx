@@ -2,7 +2,7 @@
 <html>
 <head><title>제품 관리</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmProductManage" method="post" runat="server">
+<form runat="server">
 <h4>제품 관리</h4>
 <asp:DropDownList id="drpdnlstTopCategory" runat="server" AutoPostBack="true" />
 <asp:DropDownList id="drpdnlstIndexCategory" runat="server" AutoPostBack="true" />

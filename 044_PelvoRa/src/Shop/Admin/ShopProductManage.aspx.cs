@@ -269,7 +269,6 @@ namespace PelvoRa.Shop.Admin
 
 		private void datgrdProdList_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e)
 		{
-			// The row has no data item on the post-back command: its ID comes from the grid's keys.
 			int prodId = (int)datgrdProdList.DataKeys[e.Item.ItemIndex];
 	
 			ShopDB db = new ShopDB();

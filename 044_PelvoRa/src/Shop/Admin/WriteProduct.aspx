@@ -2,7 +2,7 @@
 <html>
 <head><title>새 제품</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmWriteProduct" method="post" enctype="multipart/form-data" runat="server">
+<form enctype="multipart/form-data" runat="server">
 <h4>새 제품</h4>
 이름 <asp:TextBox id="txtName" runat="server" MaxLength="40" /><br>
 가격 <asp:TextBox id="txtPrice" runat="server" Columns="10" />원 할인율 <asp:TextBox id="txtDCPercent" runat="server" Columns="3" Text="0" />% <asp:CheckBox id="chkboxAbsence" runat="server" Text="품절" /><br>

@@ -2,7 +2,7 @@
 <html>
 <head><title>게시판 설정</title><meta http-equiv="Content-Type" content="text/html; charset=utf-8"></head>
 <body>
-<form id="frmLactureListEdit" method="post" runat="server">
+<form runat="server">
 <table border="0" cellspacing="0" cellpadding="3">
 <tr><td>제목</td><td><asp:TextBox id="txtSubject" runat="server" MaxLength="50" /></td></tr>
 <tr><td>테이블</td><td><asp:TextBox id="txtDBTable" runat="server" MaxLength="50" /></td></tr>
