@@ -113,9 +113,10 @@ case "${1:-}" in
   stop)
     for p in nginx fastcgi fastcgi-pelvora smtp sqlserver; do stop_pid $p; done
     [ -f "$RUN/mariadb.pid" ] && kill "$(cat "$RUN/mariadb.pid")" 2>/dev/null
+    for _ in $(seq 1 60); do up 3306 || up 1433 || up 25 || up 8080 || up 9080 || up 9044 || exit 0; sleep 0.5; done
     exit 0 ;;
   test)
-    "$0"
+    "$0" || { "$0" stop; exit 1; }
     status=0
     # The WinForms tests need a display: Xvfb gives one.
     xvfb-run -a dotnet test "$ROOT/Enterprise.sln" --no-build --logger "console;verbosity=normal" || status=$?
