@@ -21,7 +21,7 @@ wait_port() { # port, what
   echo "start.sh: $2 did not answer on port $1 (see $RUN/*.log)" >&2; return 1
 }
 
-stop_pid() { [ -f "$RUN/$1.pid" ] && kill "$(cat "$RUN/$1.pid")" 2>/dev/null; rm -f "$RUN/$1.pid"; }
+stop_pid() { [ -f "$RUN/$1.pid" ] && kill "$(cat "$RUN/$1.pid")" 2>/dev/null || true; rm -f "$RUN/$1.pid"; }
 
 start_mariadb() {
   if [ ! -d "$RUN/mariadb/mysql" ]; then
@@ -112,7 +112,7 @@ EOF
 case "${1:-}" in
   stop)
     for p in nginx fastcgi fastcgi-pelvora smtp sqlserver; do stop_pid $p; done
-    [ -f "$RUN/mariadb.pid" ] && kill "$(cat "$RUN/mariadb.pid")" 2>/dev/null
+    [ -f "$RUN/mariadb.pid" ] && kill "$(cat "$RUN/mariadb.pid")" 2>/dev/null || true
     for _ in $(seq 1 60); do up 3306 || up 1433 || up 25 || up 8080 || up 9080 || up 9044 || exit 0; sleep 0.5; done
     exit 0 ;;
   test)

@@ -59,9 +59,6 @@ namespace Enterprise.Tests
         }
     }
 
-    // GetDropDirectory saves every dropped message's attachments by name, and the webmail tests drop (and delete)
-    // messages with an attachment of the same name: the two never run at once.
-    [Collection("Drop folder")]
     public class QuavoToTests
     {
         const string Part = Web.Samples + "048_QuavoTo/";

@@ -13,7 +13,6 @@ using static Enterprise.Tests.PelvoRa;
 namespace Enterprise.Tests
 {
     /// <summary>PelvoRa webmail (issue 21): WebMail/* with the SMTP stand-in delivering to the portal's inboxes.</summary>
-    [Collection("Drop folder")]
     public class PelvoRaWebmailTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=60", Read = "/DesktopDefault.aspx?pageid=61",

@@ -4,6 +4,11 @@ using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
 
+// The tests share the running whole: its databases, its mail drop folder, and web servers whose pages draw text with
+// libgdiplus, whose Pango text drawing is not safe on two threads at once (the server process dies). They run one
+// at a time.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Enterprise.Tests
 {
     /// <summary>Requests pages of the web parts that ./start.sh serves.</summary>
