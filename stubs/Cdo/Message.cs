@@ -1,7 +1,7 @@
 // Stands in for the CDO for Windows 2000 Message object (interop namespace CDO): IMessage/MessageClass with its fields,
 // an HTML body or an MHTML body made from the page at a URL, and Send, which writes the message as MIME into the pickup
 // folder of the local SMTP service (stubs/Smtp). A message of the drop folder is read back into the same class, with
-// its attachments as IBodyPart/IBodyParts.
+// its text body and its attachments as IBodyPart/IBodyParts.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -24,6 +24,7 @@ namespace CDO
 		string To { get; set; }
 		string Subject { get; set; }
 		string HTMLBody { get; set; }
+		string TextBody { get; }
 		IBodyParts Attachments { get; }
 		Configuration Configuration { set; }
 		void CreateMHTMLBody(string URL, CdoMHTMLFlags Flags, string UserName, string Password);
@@ -44,7 +45,7 @@ namespace CDO
 	{
 		static readonly Encoding Latin1 = Encoding.GetEncoding("iso-8859-1");
 
-		string from = "", to = "", subject = "", htmlBody = "", location;
+		string from = "", to = "", subject = "", htmlBody = "", textBody = "", location;
 		BodyPartsClass attachments = new BodyPartsClass();
 		ConfigurationClass configuration = new ConfigurationClass();
 		internal string FilePath;
@@ -53,6 +54,7 @@ namespace CDO
 		public string To { get { return to; } set { to = value; } }
 		public string Subject { get { return subject; } set { subject = value; } }
 		public string HTMLBody { get { return htmlBody; } set { htmlBody = value; location = null; } }
+		public string TextBody { get { return textBody; } }
 		public IBodyParts Attachments { get { return attachments; } }
 		public Configuration Configuration { set { configuration = (ConfigurationClass) value; } }
 
@@ -109,7 +111,8 @@ namespace CDO
 			return value;
 		}
 
-		// Reads a message file: From, To, Subject, the first text/html part as HTMLBody, named parts as attachments.
+		// Reads a message file: From, To, Subject, the first text/html part as HTMLBody, the first text/plain part as TextBody,
+		// named parts as attachments.
 		internal static MessageClass Load(string path)
 		{
 			MessageClass message = new MessageClass();
@@ -145,6 +148,8 @@ namespace CDO
 				attachments.Add(new BodyPartClass(Decode(file), data));
 			else if (type.ToLower().StartsWith("text/html") && htmlBody.Length == 0)
 				htmlBody = Charset(Param(type, "charset")).GetString(data);
+			else if (type.ToLower().StartsWith("text/plain") && textBody.Length == 0)
+				textBody = Charset(Param(type, "charset")).GetString(data);
 		}
 
 		// Splits a MIME entity into its headers (unfolded, decoded; the first of each name) and its body.

@@ -213,7 +213,7 @@ namespace Smtp
 				string mailDir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ConfigurationManager.AppSettings["PortalUserDir"],
 					userDir, userId, "mail_file") + "/";
 				Directory.CreateDirectory(mailDir);
-				int stored = new WebmailDB().AddMail(userId, message.Subject, "", message.HTMLBody, message.To, message.From, "", "",
+				int stored = new WebmailDB().AddMail(userId, message.Subject, message.TextBody, message.HTMLBody, message.To, message.From, "", "",
 					(int) new FileInfo(file).Length, DateTime.Now.ToString(), 0, attached, parts, mailDir);
 				Console.WriteLine(Path.GetFileName(file) + ": " + (stored == 1 ? "stored in the inbox of " : "not stored for ") + userId);
 			}

@@ -12,7 +12,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa webmail (issue 21): WebMail/* with the SMTP stand-in delivering to the portal's inboxes.</summary>
+    /// <summary>PelvoRa webmail: WebMail/* with the SMTP stand-in delivering to the portal's inboxes.</summary>
     public class PelvoRaWebmailTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=60", Read = "/DesktopDefault.aspx?pageid=61",
@@ -24,13 +24,15 @@ namespace Enterprise.Tests
         static string Check(Client client, string text) =>
             Regex.Match(client.Body, "name=\"([^\"]*chkboxCheck)\"(?:(?!chkboxCheck).)*?" + Regex.Escape(text), RegexOptions.Singleline).Groups[1].Value;
 
-        /// <summary>A message handed to the SMTP stand-in as a mail server outside the portal would, once stored.</summary>
-        static void Deliver(string to, string subject, string attachment = null, byte[] data = null)
+        /// <summary>A message handed to the SMTP stand-in as a mail server outside the portal would, once stored; its body is
+        /// HTML, or with <paramref name="plain"/> plain text ("body " and the subject).</summary>
+        static void Deliver(string to, string subject, string attachment = null, byte[] data = null, bool plain = false)
         {
             string log = Path.Combine(Mail.Root, ".run", "smtp.log"), done = "from kim@mail.example to " + to + "\n";
             int before = Regex.Matches(File.ReadAllText(log), Regex.Escape(done)).Count;
             var mime = new StringBuilder("From: Kim <kim@mail.example>\r\nTo: " + to + "\r\nSubject: " + subject + "\r\nMIME-Version: 1.0\r\n"
-                + "Content-Type: multipart/mixed; boundary=\"b\"\r\n\r\n--b\r\nContent-Type: text/html; charset=\"utf-8\"\r\n\r\n<p>" + subject + "</p>\r\n");
+                + "Content-Type: multipart/mixed; boundary=\"b\"\r\n\r\n--b\r\nContent-Type: text/" + (plain ? "plain" : "html") + "; charset=\"utf-8\"\r\n\r\n"
+                + (plain ? "body " + subject : "<p>" + subject + "</p>") + "\r\n");
             if (attachment != null)
                 mime.Append("--b\r\nContent-Type: application/octet-stream\r\nContent-Disposition: attachment; filename=\"" + attachment
                     + "\"\r\nContent-Transfer-Encoding: base64\r\n\r\n" + Convert.ToBase64String(data, Base64FormattingOptions.InsertLineBreaks) + "\r\n");
@@ -113,6 +115,10 @@ namespace Enterprise.Tests
             Assert.Contains("<b>in " + token + "</b>", member.Body);
             Assert.DoesNotContain(token + " ", member.Body);
             Assert.Contains(Directory.GetFiles(Path.Combine(UserDir, "member", "mail_file")), f => File.ReadAllText(f) == "a,b " + token);
+            Deliver("member@" + Domain, "text " + token, plain: true);
+            member.Get(Read);
+            member.PostBack(member.Link("lnkbtnSubject", "text " + token));
+            Assert.Contains("body text " + token, member.Body);
         }
 
         [Fact]
