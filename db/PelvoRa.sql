@@ -5,9 +5,9 @@
 -- `OUT RETURN_VALUE INT` and sets it. Inside a procedure, qualify column names with a table alias where a
 -- parameter has the same name (an unqualified name means the parameter).
 --
--- Layout: first the portal framework (issue 13: portal, tabs, templates, pages, modules and their settings,
+-- Layout: first the portal framework (portal, tabs, templates, pages, modules and their settings,
 -- roles, users, global settings, and the framework's procedures), then one section per feature area, each
--- started with a `-- == issue N: area ==` line, holding that area's tables, rows and procedures (procedures
+-- started with a `-- == area ==` line, holding that area's tables, rows and procedures (procedures
 -- between `DELIMITER //` and `DELIMITER ;`). Pages and modules of an area that the framework section lacks are
 -- added in the area's section with INSERT INTO Pages / Modules / ModuleSettings.
 --
@@ -17,7 +17,7 @@
 -- (Modules, in ModuleOrder, each in its PaneName).
 -- GetLink(name) gives /DesktopDefault.aspx?pageid=<PageID of the page with that PageName>.
 
--- == issue 13: portal framework ==
+-- == portal framework ==
 CREATE TABLE Tabs (
 	TabID		INT NOT NULL PRIMARY KEY,
 	PortalID	INT NOT NULL,
@@ -241,7 +241,7 @@ INSERT INTO Modules VALUES
 	(811, 81, 1, 'ContentPane', '/Shop/ShopSetUpSaleDaltavan.ascx', 0, 'Administrators;'),
 	(821, 82, 1, 'ContentPane', '/Shop/ShopSetUpBothDaltavan.ascx', 0, 'Administrators;');
 
--- LactureList reads the board number from its module setting TableID (boards: issue 15's BBSInfo rows;
+-- LactureList reads the board number from its module setting TableID (boards: the lecture boards' BBSInfo rows;
 -- board 1 = 강좌게시판_*, board 2 = '클럽 공지사항' with the 클럽일반보드_* pages).
 INSERT INTO ModuleSettings VALUES
 	(112, 'TableID', '1'),
@@ -312,7 +312,7 @@ END //
 
 DELIMITER ;
 
--- == issue 15: lecture boards ==
+-- == lecture boards ==
 -- Boards of NewStudy/Lacture (BoardLactureDB): one BBSInfo row per board; each board keeps its posts in the
 -- table BBSTable and their attachments in `<BBSTable>Files`, both made by LactureCreateBoard (UpdateBBSInfo
 -- makes them for a board the administrator adds). A post: ID, its thread (GroupID), its place in the list
@@ -597,7 +597,7 @@ INSERT INTO Lacture01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Em
 INSERT INTO ClubMainAnnouncement01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, Format, RegDate) VALUES
 	(1, 1, 1, 0, '클럽 서비스를 시작합니다', '관리자', 'admin', 'admin@127.0.0.1', '누구나 클럽을 만들 수 있습니다.', 0, '2004-03-01 09:00:00');
 
--- == issue 14: home, sign-in, joining, users, admin settings, announcements, contacts, documents ==
+-- == home, sign-in, joining, users, admin settings, announcements, contacts, documents ==
 -- Users/Roles/GlobalSettings/ModuleSettings are the framework's tables; these procedures read and write them.
 -- The home page's board fragment (module 14) is not output-cached: its popup links call a script the module registers
 -- on the page, which a cached copy of the module would lack. It shows board 1 with popup links.
@@ -753,7 +753,7 @@ END //
 
 DELIMITER ;
 
--- == issue 17: clubs ==
+-- == clubs ==
 -- Clubs (ClubsDB; Clubs/*, Templates/ClubsTemplate01). A club belongs to a class (ClubClasses) and has members
 -- (ClubUsers: Agreement 1 = member, 0 = waiting for the sysop's approval; withdrawing or being expelled deletes the
 -- row), so Club_CheckClubUser returns 1 (member), 0 (waiting) or -1 (not a member). ClubsDB.CreateNewClub makes a
@@ -778,7 +778,7 @@ DELIMITER ;
 --                     blfContent LONGBLOB.
 -- ClubsBoardInfo holds what SP_Club_GET_BOARD_INFO returns (ID, Subject, TableName, Html, DisplayType, Image,
 -- ImageHeadName, CssClassHead, Type, PageName*); Type 0 일반, 1 공지사항, 2 가입인사, 3 탈퇴인사.
--- The club announcements (FragAnnouncements) are the posts of lecture board 2, table ClubMainAnnouncement01 (issue 15).
+-- The club announcements (FragAnnouncements) are the posts of lecture board 2, table ClubMainAnnouncement01 (lecture boards' section).
 CREATE TABLE ClubClasses (
 	ID		INT NOT NULL PRIMARY KEY,
 	Name		VARCHAR(50) NOT NULL,
@@ -1119,7 +1119,7 @@ INSERT INTO Club1_02 (PID, MID, LinkID, TreeID, Subject, Writer, UserID, Email, 
 INSERT INTO ClubMainAnnouncement01 (ID, GroupID, `Order`, TreeID, Subject, Writer, UserID, Email, Content, Format, RegDate) VALUES
 	(101, 101, 101, 0, '새 클럽 "닷넷 개발자 모임"이 열렸습니다', '관리자', 'admin', 'admin@127.0.0.1', '많이 참여해 주세요.', 0, '2004-03-05 12:00:00');
 
--- == issue 19: my page, plans, short messages, avatars ==
+-- == my page, plans, short messages, avatars ==
 -- MyPageDB: a user's plan of a day (DailyPlans: one row per user and day) and the short messages users send each
 -- other (UserMessages; "new" messages are those received today).
 CREATE TABLE DailyPlans (
@@ -1365,7 +1365,7 @@ END //
 
 DELIMITER ;
 
--- == issue 21: webmail ==
+-- == webmail ==
 -- WebmailDB: a user's mails (WebmailMessages; MailBoxType 0 받은 편지함, 1 보낸 편지함, 2 지운 편지함; Viewed once
 -- opened; MailSize in bytes, attachments included), their attachments (WebmailAttachFiles; the file is
 -- /User/UserDir/<UserDirectory>/<UserID>/mail_file/<SavedFileName>), the read receipts of sent mails
@@ -1549,7 +1549,7 @@ END //
 
 DELIMITER ;
 
--- == issue 16: download board ==
+-- == download board ==
 -- DownloadDB. CategoryAspDotNet: the first row (anID -1) is the root, shown as "전체" in the list and left out of the
 -- write/edit lists; a category's anID is its place in those lists, since DownloadWrite/DownloadEdit store and restore
 -- ddlistCategory.SelectedIndex as dnCategory and DownloadList filters on dnCategory=anID. dnLanguage 0..3 (C#.NET,
@@ -1682,7 +1682,7 @@ END //
 
 DELIMITER ;
 
--- == issue 20: shop ==
+-- == shop ==
 -- ShopDB: categories (ShopCategoryTop with their sub-categories ShopCategoryIndex, whose products are listed),
 -- brands, products (prices in whole won; the *ImageGenerated/*ImageTail pairs record the composed badge images
 -- ProdImg{S|M}_NNNNN<kind><tail>.gif that ShopMethods writes; they are cleared when the product or that kind's
@@ -2049,9 +2049,9 @@ END //
 
 DELIMITER ;
 
--- == issue 18: club boards ==
+-- == club boards ==
 -- BoardClubDB's procedures (Clubs/Board/*) over a club board's post table and its `<TableName>Files` (their shape is
--- in issue 17's section). The table name comes from ClubsBoardInfo. A new post starts a thread (MID = its own PID)
+-- in the clubs' section). The table name comes from ClubsBoardInfo. A new post starts a thread (MID = its own PID)
 -- at the top of the list (the highest LinkID + 1); a reply takes its parent's MID, its place (LinkID: the parent and
 -- the rows above it move up one, so the reply is just under its parent) and its depth + 1 (TreeID).
 DELIMITER //

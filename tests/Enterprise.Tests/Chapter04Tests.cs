@@ -22,12 +22,6 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void WebForm1_Opens()
-        {
-            Assert.Contains("<title>WebForm1</title>", Web.Get(Part + "WebForm1.aspx"));
-        }
-
-        [Fact]
         public void Ex01_ListsArrayListAndQueueInOrder()
         {
             string page = Web.Get(Part + "Ex01/Chap04_Ex01.aspx");

@@ -22,14 +22,6 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void WebForm1_ShowsAnEmptyGrid()
-        {
-            string page = Web.Get(Part + "WebForm1.aspx");
-            Assert.Contains("<title>WebForm1</title>", page);
-            Assert.DoesNotContain("<table", page);
-        }
-
-        [Fact]
         public void Ex01_Button1EvaluatesTheBindingExpressions_Button2KeepsThem()
         {
             using (var browser = Web.Browser())

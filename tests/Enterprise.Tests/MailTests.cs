@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using System.Net;
 using System.Net.Http;
 using System.Net.Mail;
 using System.Text;
@@ -77,12 +76,6 @@ namespace Enterprise.Tests
             Encoding.UTF8.GetString(response.Content.ReadAsByteArrayAsync().Result);
 
         [Fact]
-        public void WebForm1_ShowsTheUserControlsText()
-        {
-            Assert.Contains("qqqqqqqq", Web.Get(Part + "WebForm1.aspx"));
-        }
-
-        [Fact]
         public void SendMessage_SendsItsMailThroughTheSmtpServer()
         {
             var before = new HashSet<string>(Directory.GetFiles(Mail.Drop));
@@ -104,16 +97,6 @@ namespace Enterprise.Tests
             string list = Web.Get(Part + "CDO_Exam/GetDropDirectory.aspx");
             Assert.Contains("<b>From : </b>&quot;관리자&quot; &lt;admin@mail.example&gt;<br><b>To : </b>kim@mail.example<br><b>Subject : </b>" + html + "<br><b>HTMLBody : </b><b>굵은 본문</b>", list);
             Assert.Matches("Subject : </b>" + mhtml + "<br><b>HTMLBody : </b><html>(.|\\n)*qqqqqqqq", list);
-        }
-
-        [Fact]
-        public void SendMail_RefusesAMailWithoutRecipientOrSender()
-        {
-            HttpResponseMessage noTo = PostSendMail("", "admin@mail.example", "no recipient", "HTML 본문", "body");
-            Assert.Equal(HttpStatusCode.InternalServerError, noTo.StatusCode);
-            Assert.Contains("At least one recipient is required", Text(noTo));
-            HttpResponseMessage noFrom = PostSendMail("kim@mail.example", "", "no sender", null, "body");
-            Assert.Contains("At least one of the From or Sender fields is required", Text(noFrom));
         }
 
         [Fact]

@@ -191,18 +191,6 @@ namespace Enterprise.Tests
             return body.Substring(start, (end < 0 ? body.IndexOf("</form>", start) : end) - start);
         }
 
-        /// <summary>The page of a control that no page of the portal hosts: a page of the test's own in the control's
-        /// folder, for the time of one request (a new name each time: a page compiled again under the same name counts
-        /// towards the application's restart).</summary>
-        public static string Host(string control, string attributes)
-        {
-            string folder = control.Substring(0, control.LastIndexOf('/') + 1), name = "Host" + Tag() + ".aspx";
-            File.WriteAllText(Src(folder + name), "<%@ Page Language=\"C#\" %>\n<%@ Register TagPrefix=\"t\" TagName=\"Host\" Src=\""
-                + control + "\" %>\n<html><body><t:Host runat=\"server\" " + attributes + " /></body></html>\n");
-            try { return new Client().Get(folder + name); }
-            finally { File.Delete(Src(folder + name)); }
-        }
-
         /// <summary>A resident number (주민번호) with a right check digit, unique enough for a run.</summary>
         public static string[] Joomin(Random random)
         {

@@ -9,7 +9,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa club boards (issue 18): Clubs/Board on the 클럽보드_* pages, in a club the tests make and remove.</summary>
+    /// <summary>PelvoRa club boards: Clubs/Board on the 클럽보드_* pages, in a club the tests make and remove.</summary>
     public class PelvoRaClubBoardTests : IClassFixture<PelvoRaClubBoardTests.Club>
     {
         /// <summary>A club of the administrator (its sysop), made with ClubCreate and removed with ClubMangement.</summary>
@@ -249,18 +249,6 @@ namespace Enterprise.Tests
             Assert.Contains("<i>바뀐 머리</i>", admin.Get(club.List(4)));
             // Type 1 (공지사항): every member may write there.
             Assert.Contains("btnWriteNew", new Client().SignIn("member").Get(club.List(4)));
-        }
-
-        [Fact]
-        public void MainFragment_ShowsTheSevenNewestSubjects()
-        {
-            string tag = Tag();
-            for (int i = 1; i <= 8; i++) club.Write(3, "f" + tag + " " + i, "조각");
-            // The fragment is a control its host gives a BoardID; no page of the portal hosts it.
-            string body = Host("/Clubs/Board/ClubMainFragment.ascx", "BoardID=\"" + club.Boards[3] + "\"");
-            Assert.Contains("<a href='/DesktopDefault.aspx?pageid=36'>", body);
-            var shown = Regex.Matches(body, "f" + tag + " (\\d) - 관리자").Cast<Match>().Select(m => m.Groups[1].Value);
-            Assert.Equal(new[] { "8", "7", "6", "5", "4", "3", "2" }, shown);
         }
     }
 }

@@ -9,7 +9,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa clubs (issue 17): club main, categories, creating, joining, a club's home, members, management.</summary>
+    /// <summary>PelvoRa clubs: club main, categories, creating, joining, a club's home, members, management.</summary>
     public class PelvoRaClubsTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=30";

@@ -4,12 +4,13 @@ using System.Linq;
 using System.Net;
 using System.Text;
 using System.Text.RegularExpressions;
+using System.Threading;
 using Xunit;
 using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa download board (issue 16): NewStudy/DownloadBoard on the 자료실* pages (20 list, 21 write, 22 edit, 23 reviews/votes).</summary>
+    /// <summary>PelvoRa download board: NewStudy/DownloadBoard on the 자료실* pages (20 list, 21 write, 22 edit, 23 reviews/votes).</summary>
     public class PelvoRaDownloadTests
     {
         const string List = "/DesktopDefault.aspx?pageid=20";
@@ -181,15 +182,23 @@ namespace Enterprise.Tests
             member.Get(List);
             Assert.Contains("<option selected=\"selected\" value=\"-1\">전체</option>", member.Body);
 
-            // The fragment lists the seven newest uploads. The list page's copy of it is output-cached for 60 s (module 203's
-            // CacheTime), so it is read on a page of the test's own that hosts it.
-            string body = new Client().Get(List);
+            // The fragment beside the list shows the seven newest uploads. Its copy is output-cached for 60 s (module 203's
+            // CacheTime), so the page is read again until a copy made after the last upload or deletion shows.
+            string body;
+            string[] newest, shown;
+            int count;
+            for (DateTime until = DateTime.Now.AddSeconds(65); ; Thread.Sleep(2000))
+            {
+                body = new Client().Get(List);
+                newest = Regex.Matches(body, ">\\d+</span>. <b>([^<]*)</b>(?:.|\\n)*?<td align=\"right\">(.*?) \\|").Cast<Match>()
+                    .Select(m => m.Groups[1].Value + "|" + m.Groups[2].Value).Take(7).ToArray();
+                shown = Regex.Matches(Pane(body, "RightPane"), "<td>(.*?) - (.*?)</td>").Cast<Match>()
+                    .Select(m => m.Groups[1].Value + "|" + m.Groups[2].Value).ToArray();
+                count = int.Parse(Regex.Match(body, "lblSearchedCount\">(\\d+)").Groups[1].Value);
+                if (shown.Length == Math.Min(7, count) && shown.Take(newest.Length).SequenceEqual(newest) || DateTime.Now > until) break;
+            }
             Assert.Contains("src=\"/NewStudy/images/DownloadTitle.gif\"", Pane(body, "RightPane"));
-            string[] newest = Regex.Matches(body, ">\\d+</span>. <b>([^<]*)</b>(?:.|\\n)*?<td align=\"right\">(.*?) \\|").Cast<Match>()
-                .Select(m => m.Groups[1].Value + "|" + m.Groups[2].Value).Take(7).ToArray();
-            string[] shown = Regex.Matches(Host("/NewStudy/DownloadBoard/DownloadMainFragment.ascx", ""), "<td>(.*?) - (.*?)</td>").Cast<Match>()
-                .Select(m => m.Groups[1].Value + "|" + m.Groups[2].Value).ToArray();
-            Assert.Equal(Math.Min(7, int.Parse(Regex.Match(body, "lblSearchedCount\">(\\d+)").Groups[1].Value)), shown.Length);
+            Assert.Equal(Math.Min(7, count), shown.Length);
             Assert.Equal(newest, shown.Take(newest.Length));
         }
     }

@@ -9,7 +9,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa home, sign-in, joining, admin settings, announcements, contacts, documents (issue 14).</summary>
+    /// <summary>PelvoRa home, sign-in, joining, admin settings, announcements, contacts, documents.</summary>
     public class PelvoRaHomeTests
     {
         const string Home = "/DesktopDefault.aspx", JoinPage = Home + "?pageid=3";

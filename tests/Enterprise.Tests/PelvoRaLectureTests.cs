@@ -9,7 +9,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa lecture boards (issue 15): NewStudy/Lacture, NewStudy/Menu, board 1 on the 강좌게시판_* pages.</summary>
+    /// <summary>PelvoRa lecture boards: NewStudy/Lacture, NewStudy/Menu, board 1 on the 강좌게시판_* pages.</summary>
     public class PelvoRaLectureTests
     {
         const string List = "/DesktopDefault.aspx?pageid=11", Content = "/DesktopDefault.aspx?pageid=12&TableId=1&page=0";

@@ -9,7 +9,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa my page, plans, short messages and avatars (issue 19): MyPage/*, Avatar/*.</summary>
+    /// <summary>PelvoRa my page, plans, short messages and avatars: MyPage/*, Avatar/*.</summary>
     public class PelvoRaMyPageTests
     {
         const string MyPage = "/DesktopDefault.aspx?pageid=70", Messages = "/DesktopDefault.aspx?pageid=71",
@@ -47,7 +47,7 @@ namespace Enterprise.Tests
             Assert.Equal(new[] { "30 /Avatar/ImageSource/Pos30/item1.gif", "41 /Avatar/ImageSource/Pos40/item1.gif",
                 "50 /Avatar/ImageSource/Pos60/item1.gif", "51 /Avatar/ImageSource/Pos50/item1.gif" }, Layers(member.Body));
             Assert.Contains("onclick=\"window.location.href=&#39;" + AvatarPage + "&#39;\"", member.Body);
-            // Mail counts of the three boxes and the space, from issue 21's webmail data (20 MB: MailLimitSize).
+            // Mail counts of the three boxes and the space, from the webmail data (20 MB: MailLimitSize).
             Assert.Equal(3, Regex.Matches(member.Body, "안 읽은 메일 \\d+ / 전체 \\d+").Count);
             Match space = Regex.Match(member.Body, "사용 (\\d+)KB<br>남음 (\\d+)KB<br>전체 20480KB");
             Assert.Equal(20480, int.Parse(space.Groups[1].Value) + int.Parse(space.Groups[2].Value));

@@ -10,7 +10,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>The PelvoRa portal framework (issue 13): pages, templates, modules, sign-in, roles, cache.</summary>
+    /// <summary>The PelvoRa portal framework: pages, templates, modules, sign-in, roles, cache.</summary>
     public class PelvoRaPortalTests
     {
         const string Desktop = "Mozilla/5.0 (X11; Linux x86_64; rv:100.0) Gecko/20100101 Firefox/100.0";

@@ -13,7 +13,7 @@ using static Enterprise.Tests.PelvoRa;
 
 namespace Enterprise.Tests
 {
-    /// <summary>PelvoRa shop (issue 20): the Shop modules on the 쇼핑 pages (50-53), the badge set-up modules (81, 82), Shop/Admin.</summary>
+    /// <summary>PelvoRa shop: the Shop modules on the 쇼핑 pages (50-53), the badge set-up modules (81, 82), Shop/Admin.</summary>
     public class PelvoRaShopTests
     {
         const string Main = "/DesktopDefault.aspx?pageid=50", List = "/DesktopDefault.aspx?pageid=51&indexId=";

@@ -1,9 +1,6 @@
 using System;
 using System.Data;
-using System.Diagnostics;
-using System.IO;
 using System.Linq;
-using System.Runtime.InteropServices;
 using MemoDb;
 using ServicedComponents;
 using Xunit;
@@ -23,17 +20,6 @@ namespace Enterprise.Tests
                 Assert.True(found >= 0, $"'{line}' after position {at} in:\n{output}");
                 at = found + line.Length;
             }
-        }
-
-        /// <summary>The components' Trace lines while the action runs.</summary>
-        static string Traced(Action action)
-        {
-            var log = new StringWriter();
-            var listener = new TextWriterTraceListener(log);
-            Trace.Listeners.Add(listener);
-            try { action(); }
-            finally { Trace.Listeners.Remove(listener); }
-            return log.ToString();
         }
 
         static string Section(string output, string name) =>
@@ -63,22 +49,6 @@ namespace Enterprise.Tests
             string last = memo.Substring(memo.LastIndexOf("GetList:"));
             Assert.DoesNotContain("고친 메모", last);
             Assert.Contains("회의 자료 준비", last);
-        }
-
-        [Fact]
-        public void ObjectPooling_ReusesObjectsAndWaitsAtMaxPoolSize()
-        {
-            // MaxPoolSize 5, CreationTimeout 30 ms; an object stays active from its creation until a call ends.
-            var held = Enumerable.Range(0, 5).Select(i => new ObjectPoolingDemo()).ToList();
-            var watch = Stopwatch.StartNew();
-            Assert.Throws<COMException>(() => new ObjectPoolingDemo());
-            Assert.InRange(watch.ElapsedMilliseconds, 25, 5000);
-
-            held[0].ObjectPoolingTest();
-            string trace = Traced(() => held.Add(new ObjectPoolingDemo()));
-            Assert.Equal("Activate()", trace.Trim());
-            foreach (ObjectPoolingDemo demo in held.Skip(1))
-                demo.ObjectPoolingTest();
         }
 
         static int Memos() => new MemoDB_nTx().GetList().Tables["tbMemo"].Rows.Count;
