@@ -37,7 +37,16 @@ namespace Chapter04.Ex05
 
 		private void Button1_Click(object sender, System.EventArgs e)
 		{
-			Regex regEx = new Regex(txtExpr.Text);
+			Regex regEx;
+			try
+			{
+				regEx = new Regex(txtExpr.Text);
+			}
+			catch(ArgumentException)
+			{
+				Label1.Text = "올바르지 않은 정규식 패턴입니다.";
+				return;
+			}
 			Match match = regEx.Match(txtString.Text);
 
 			if(match.Success)
