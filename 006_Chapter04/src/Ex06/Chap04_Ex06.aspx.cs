@@ -37,7 +37,16 @@ namespace Chapter04.Ex06
 
 		private void Button1_Click(object sender, System.EventArgs e)
 		{
-			Regex r = new Regex(txtExpr.Text);
+			Regex r;
+			try
+			{
+				r = new Regex(txtExpr.Text);
+			}
+			catch(ArgumentException)
+			{
+				Label1.Text = "잘못된 정규식 패턴입니다.";
+				return;
+			}
 			MatchCollection mc = r.Matches(txtString.Text);
 			
 			if(mc.Count > 0)
