@@ -56,11 +56,11 @@ namespace Chapter08.Ex05
 				strResult += "ContentType : " + Server.HtmlEncode(myFile.ContentType) + "<br>";
 				strResult += "ContentLength : " + myFile.ContentLength + "<br>";
 
-				// FileName의 끝에서부터 첫 번째 \을 찾고 짤라서
+				// FileName의 끝에서부터 첫 번째 \ 또는 /을 찾고 짤라서
 				// 순수한 파일명만을 구한다.
 				string strResultFilePath = myFile.FileName;
 				strResultFilePath = strResultFilePath.Substring(
-									 strResultFilePath.LastIndexOf("\\") + 1);
+									 strResultFilePath.LastIndexOfAny(new char[] { '\\', '/' }) + 1);
 
 				/*
 				 * myFile.SaveAs는 실제 물리 경로를 요구하고 있으므로 Request.MapPath를 이용해
@@ -68,6 +68,10 @@ namespace Chapter08.Ex05
 				 */
 				try	// try ~ catch 예외처리
 				{
+					// 서버에서 실행될 수 있는 형식의 파일은 저장하지 않는다.
+					if (!IsSafeFileName(strResultFilePath))
+						throw new InvalidOperationException();
+
 					// MapPath 메서드로 가상 디렉터리가 되어버린 현재 폴더를 실제 경로로 바꾸고
 					// 뒤에 파일명을 붙여서 파일명을 완성한 뒤 저장시킨다.
 					myFile.SaveAs(Request.MapPath(Request.ApplicationPath
@@ -86,6 +90,14 @@ namespace Chapter08.Ex05
 
 			// 결과값 Response
 			Label1.Text = strResult;
+		}
+
+		private static bool IsSafeFileName(string fileName)
+		{
+			string ext = System.IO.Path.GetExtension(fileName.TrimEnd('.', ' ')).ToLower();
+			string[] serverFileTypes = { ".aspx", ".asmx", ".ashx", ".asax", ".ascx", ".axd", ".asp", ".asa", ".config",
+										 ".master", ".svc", ".rem", ".soap", ".cshtml", ".vbhtml", ".shtml", ".shtm", ".stm", ".cer" };
+			return Array.IndexOf(serverFileTypes, ext) < 0;
 		}
 	}
 }
