@@ -53,7 +53,7 @@ namespace Chapter08
 			string nValue = cookie_rm == null ? null : cookie_rm["mc_ba"];
 		
 			// 쿠키 삭제
-			Response.Cookies["cookie_a"].Expires = System.DateTime.MinValue;
+			Response.Cookies["cookie_a"].Expires = System.DateTime.Now.AddDays(-1);
 			Response.Cookies["cookie_a"].Value = null;
 
 			// 세션 객체에 자신 객체 저장하기
