@@ -236,6 +236,9 @@ namespace Chapter18.Ex05
 
 		private void btnInsert_Click(object sender, System.EventArgs e)
 		{
+			if (DataGrid1.SelectedIndex < 0)
+				return;
+
 			String sqlStr = "insert into tbADO_TUT_3_CHILD (parentId, stringValue) " + 
 				"values (@parentId, @stringValue)";
 			String connStr = ConfigurationSettings.AppSettings["SqlConnectionString"];
@@ -259,6 +262,7 @@ namespace Chapter18.Ex05
 			//Save the new row to the database
 			da1.Update(ds, "Child");
 			//Rebinding DataGrid to the DataSet
+			ds = GetDsParentChild();
 			BindChild(ds);
 		}
 
