@@ -191,6 +191,9 @@ namespace Chapter18.Ex07
 
 		private void btnInsert_Click(object sender, System.EventArgs e)
 		{
+			if (DataGrid1.SelectedIndex < 0)
+				return;
+
 			System.Data.SqlClient.SqlConnection con = 
 				new System.Data.SqlClient.SqlConnection(
 				System.Configuration.ConfigurationSettings.AppSettings["SqlConnectionString"]);
@@ -209,6 +212,7 @@ namespace Chapter18.Ex07
 
 			adapter.Update(ds, "Child");
 
+			ds = GetDsParentChild();
 			BindChild(ds);
 		}
 	}
