@@ -190,6 +190,9 @@ namespace Chapter18.Ex08
 
 		private void btnInsert_Click(object sender, System.EventArgs e)
 		{
+			if (DataGrid1.SelectedIndex < 0)
+				return;
+
 			System.Data.SqlClient.SqlConnection con = 
 				new System.Data.SqlClient.SqlConnection(
 				System.Configuration.ConfigurationSettings.AppSettings["SqlConnectionString"]);
@@ -212,6 +215,7 @@ namespace Chapter18.Ex08
 
 			adapter.Update(ds, "Child");
 
+			ds = GetDsParentChild();
 			BindChild(ds);
 		}
 	}
