@@ -30,10 +30,12 @@ namespace Chapter19.Ex03
 			// reset the selection.
 			if( !IsPostBack )
 			{
-				DropDownList1.DataSource = GetDataReader();
+				SqlDataReader reader = GetDataReader();
+				DropDownList1.DataSource = reader;
 				DropDownList1.DataTextField = "item";
 				DropDownList1.DataValueField = "id";
 				DropDownList1.DataBind();
+				reader.Close();
 
 				// Inserted after DataBind, because binding replaces the item list and an earlier
 				// insert would be lost.
@@ -98,6 +100,7 @@ namespace Chapter19.Ex03
 			{
 				returnValue.Add(dr["item"]);
 			}
+			dr.Close();
 
 			return returnValue;
 		}
@@ -117,6 +120,7 @@ namespace Chapter19.Ex03
 				dr[1] = reader["item"];
 				dt.Rows.Add(dr);
 			}
+			reader.Close();
 
 			return dt.DefaultView;
 		}
