@@ -33,43 +33,61 @@ namespace Chapter19.Ex04
 			// posted choices are kept.
 			if( !IsPostBack )
 			{
-				ListBox1.DataSource = GetData();
+				SqlDataReader items = GetData();
+				ListBox1.DataSource = items;
 				ListBox1.DataTextField = "item";
 				ListBox1.DataValueField = "id";
 				ListBox1.DataBind();
+				items.Close();
 
 				// 데이터베이스의 데이터로부터 ListBox에 대한 아이템의 선택 상태를 설정한다.
 				SqlDataReader dr = GetDataSelected(PARAM_LISTBOX);
-				while( dr.Read() )
+				try
 				{
-					// FindByValue compares strings, so itemId is converted with ToString to match
-					// the bound id values.
-					ListItem li = ListBox1.Items.FindByValue(dr["itemId"].ToString());
+					while( dr.Read() )
+					{
+						// FindByValue compares strings, so itemId is converted with ToString to match
+						// the bound id values.
+						ListItem li = ListBox1.Items.FindByValue(dr["itemId"].ToString());
 
-					// A saved itemId with no matching list item stops the page instead of being
-					// skipped.
-					if( li == null )
-						throw new Exception("테이터베이스의 선택 정보에 오류가 있습니다.");
+						// A saved itemId with no matching list item stops the page instead of being
+						// skipped.
+						if( li == null )
+							throw new Exception("테이터베이스의 선택 정보에 오류가 있습니다.");
 
-					li.Selected = true;
+						li.Selected = true;
+					}
+				}
+				finally
+				{
+					dr.Close();
 				}
 
 
-				CheckBoxList1.DataSource = GetData();
+				items = GetData();
+				CheckBoxList1.DataSource = items;
 				CheckBoxList1.DataTextField = "item";
 				CheckBoxList1.DataValueField = "id";
 				CheckBoxList1.DataBind();
+				items.Close();
 
 				// 데이터베이스의 데이터로부터 CheckBoxList에 대한 아이템의 선택 상태를 설정한다.
 				dr = GetDataSelected(PARAM_CHECKBOXLIST);
-				while( dr.Read() )
+				try
 				{
-					ListItem li = CheckBoxList1.Items.FindByValue(dr["itemId"].ToString());
+					while( dr.Read() )
+					{
+						ListItem li = CheckBoxList1.Items.FindByValue(dr["itemId"].ToString());
 
-					if( li == null )
-						throw new Exception("테이터베이스의 선택 정보에 오류가 있습니다.");
+						if( li == null )
+							throw new Exception("테이터베이스의 선택 정보에 오류가 있습니다.");
 
-					li.Selected = true;
+						li.Selected = true;
+					}
+				}
+				finally
+				{
+					dr.Close();
 				}
 			}
 		}
