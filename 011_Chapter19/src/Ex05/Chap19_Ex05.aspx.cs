@@ -24,8 +24,11 @@ namespace Chapter19.Ex05
 		/// </summary>
 		private void Page_Load(object sender, System.EventArgs e)
 		{
-			Repeater1.DataSource = GetData();
-			Repeater1.DataBind();
+			using (SqlDataReader reader = GetData())
+			{
+				Repeater1.DataSource = reader;
+				Repeater1.DataBind();
+			}
 		}
 
 		/// <summary>
