@@ -69,6 +69,7 @@ namespace Chapter19.Ex06
 
 				Table1.Rows.Add(newRow);
 			}
+			dr.Close();
 
 			// 마지막 행에 합계를 표시하도록 한다.
 			newRow = new TableRow();
