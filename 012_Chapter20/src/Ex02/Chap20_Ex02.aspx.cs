@@ -21,8 +21,11 @@ namespace Chapter20.Ex02
 
 		private void BindData ()
 		{
-			DataGrid1.DataSource = GetData();
-			DataGrid1.DataBind();
+			using (SqlDataReader dataReader = GetData())
+			{
+				DataGrid1.DataSource = dataReader;
+				DataGrid1.DataBind();
+			}
 		}
 
 		private SqlDataReader GetData()
