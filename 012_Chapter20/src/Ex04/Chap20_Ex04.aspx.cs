@@ -28,8 +28,11 @@ namespace Chapter20.Ex04
 		private void BindGrid (int pageIndex) 
 		{
 			DataGrid1.VirtualItemCount = GetRecordCount();
-			DataGrid1.DataSource = CreateDataSource (pageIndex);
-			DataGrid1.DataBind();
+			using (SqlDataReader dataReader = CreateDataSource (pageIndex))
+			{
+				DataGrid1.DataSource = dataReader;
+				DataGrid1.DataBind();
+			}
 		}
 
 		private SqlDataReader CreateDataSource(int pageIndex) 
