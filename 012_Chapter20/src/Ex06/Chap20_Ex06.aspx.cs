@@ -20,8 +20,16 @@ namespace Chapter20.Ex06
 
 		private void BindData ()
 		{
-			DataGrid1.DataSource = GetData();
-			DataGrid1.DataBind();
+			SqlDataReader dataReader = GetData();
+			try
+			{
+				DataGrid1.DataSource = dataReader;
+				DataGrid1.DataBind();
+			}
+			finally
+			{
+				dataReader.Close();
+			}
 		}
 
 		private SqlDataReader GetData()
