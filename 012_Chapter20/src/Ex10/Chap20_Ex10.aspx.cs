@@ -24,8 +24,16 @@ namespace Chapter20.Ex10
         {
                 if (!IsPostBack)
                 {
-                        DataGrid1.DataSource = GetData();
-                        DataGrid1.DataBind();
+                        SqlDataReader dataReader = GetData();
+                        try
+                        {
+                                DataGrid1.DataSource = dataReader;
+                                DataGrid1.DataBind();
+                        }
+                        finally
+                        {
+                                dataReader.Close();
+                        }
                 }
         }
         
@@ -127,8 +135,16 @@ namespace Chapter20.Ex10
 
         private void Button2_Click(object sender, System.EventArgs e)
         {
-                DataGrid1.DataSource = GetData();
-                DataGrid1.DataBind();
+                SqlDataReader dataReader = GetData();
+                try
+                {
+                        DataGrid1.DataSource = dataReader;
+                        DataGrid1.DataBind();
+                }
+                finally
+                {
+                        dataReader.Close();
+                }
         }
 	}
 }
