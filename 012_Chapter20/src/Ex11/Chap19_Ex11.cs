@@ -16,8 +16,10 @@ namespace Chapter20.Ex11 {
 	
 		private void Page_Load(object sender, System.EventArgs e) {
 			if (!IsPostBack) {
-				datgrdParent.DataSource=GetParentData();
-				datgrdParent.DataBind();
+				using (SqlDataReader sdr=GetParentData()) {
+					datgrdParent.DataSource=sdr;
+					datgrdParent.DataBind();
+				}
 			}
 		}
 		private SqlDataReader GetParentData() {
@@ -54,8 +56,10 @@ namespace Chapter20.Ex11 {
 				if (e.Item.ItemType==ListItemType.AlternatingItem)
 					datgrdChildRef.HeaderStyle.BackColor=Color.YellowGreen;
 				int prodId=(int)datgrdParentRef.DataKeys[e.Item.ItemIndex];
-				datgrdChildRef.DataSource=GetChildData(prodId);
-				datgrdChildRef.DataBind();
+				using (SqlDataReader sdr=GetChildData(prodId)) {
+					datgrdChildRef.DataSource=sdr;
+					datgrdChildRef.DataBind();
+				}
 			}
 		}
 		private void dgChild_ItemDataBound(object sender, System.Web.UI.WebControls.DataGridItemEventArgs e) {
