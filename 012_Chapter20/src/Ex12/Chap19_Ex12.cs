@@ -23,8 +23,10 @@ namespace Chapter20.Ex12 {
 				tmpCol.ItemTemplate=LoadTemplate("TemplateHorizontal.ascx");
 				tmpCol.HeaderTemplate=LoadTemplate("TemplateHorizontalHeader.ascx");
 				
-				DataGrid1.DataSource=GetData();
-				DataGrid1.DataBind();
+				using (SqlDataReader sdr=GetData()) {
+					DataGrid1.DataSource=sdr;
+					DataGrid1.DataBind();
+				}
 			}
 		}
 		private SqlDataReader GetData() {
@@ -76,8 +78,10 @@ namespace Chapter20.Ex12 {
 			tmpCol.ItemTemplate=itemTemp;
 			tmpCol.HeaderTemplate=headerTemp;
 			
-			DataGrid1.DataSource=GetData();
-			DataGrid1.DataBind();
+			using (SqlDataReader sdr=GetData()) {
+				DataGrid1.DataSource=sdr;
+				DataGrid1.DataBind();
+			}
 		}		
     }
 }
