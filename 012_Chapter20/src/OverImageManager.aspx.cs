@@ -27,7 +27,7 @@ namespace Chapter20 {
 		private void btnImageUpload_Click(object sender, System.EventArgs e) {
 			string filePath=fileOverImage.PostedFile.FileName;
 			if (filePath.Trim()!=String.Empty) {
-				filePath=filePath.Substring(filePath.LastIndexOf("\\")+1);
+				filePath=filePath.Substring(filePath.LastIndexOfAny(new char[]{'\\','/'})+1);
 				filePath=filePath.ToLower();
 				if (filePath.Substring(filePath.Length-4)==".jpg" || filePath.Substring(filePath.Length-4)==".gif") {
 					fileOverImage.PostedFile.SaveAs(MapPath("./Image/Sale/")+filePath);
