@@ -52,7 +52,7 @@ namespace CustomControls.Ex05 {
 
 			// FontSize.NotSet means no size was given, so the style is left out.
 			if(fontSize != FontSize.NotSet)
-				writer.AddStyleAttribute(HtmlTextWriterStyle.FontSize, fontSize.ToString());
+				writer.AddStyleAttribute(HtmlTextWriterStyle.FontSize, new FontUnit(fontSize).ToString());
 
 			if(!fontColor.IsEmpty)
 				writer.AddStyleAttribute(HtmlTextWriterStyle.Color, 
