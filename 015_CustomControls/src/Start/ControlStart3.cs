@@ -74,7 +74,7 @@ namespace CustomControls.Start
 				writer.AddStyleAttribute(HtmlTextWriterStyle.FontStyle, "italic");
 			// NotSet is skipped so that no size is written unless one was assigned.
 			if (fontSize != FontSize.NotSet)
-				writer.AddStyleAttribute(HtmlTextWriterStyle.FontSize, fontSize.ToString());
+				writer.AddStyleAttribute(HtmlTextWriterStyle.FontSize, new FontUnit(fontSize).ToString());
 			// An unassigned Color is Color.Empty. ToHtml gives a name for named colors and a
 			// #RRGGBB value for others.
 			if (!fontColor.IsEmpty)
