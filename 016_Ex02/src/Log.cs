@@ -14,16 +14,21 @@ namespace Ex02
 		public Log()
 		{
 		}
+		private static readonly object logLock = new object();
+
 		public static void WriteLog(string logName, string message)
 		{
-			FileStream logFile = File.OpenWrite(@"C:\Global_asax_Test.txt");
-			// OpenWrite keeps existing content, so seeking to the end appends instead of
-			// overwriting from the start.
-			logFile.Seek(0,SeekOrigin.End);
-			StreamWriter logWriter = new StreamWriter(logFile,Encoding.Default);
+			lock (logLock)
+			{
+				FileStream logFile = File.OpenWrite(@"C:\Global_asax_Test.txt");
+				// OpenWrite keeps existing content, so seeking to the end appends instead of
+				// overwriting from the start.
+				logFile.Seek(0,SeekOrigin.End);
+				StreamWriter logWriter = new StreamWriter(logFile,Encoding.Default);
 
-			logWriter.WriteLine(DateTime.Now.ToString() + "\t" + logName + " : " + message);
-			logWriter.Close();
+				logWriter.WriteLine(DateTime.Now.ToString() + "\t" + logName + " : " + message);
+				logWriter.Close();
+			}
 		}
 
 	}
