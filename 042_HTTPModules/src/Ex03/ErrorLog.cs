@@ -31,7 +31,7 @@ namespace HTTPModules.Ex03 {
 
             // Built from the application root, e.g. "/app" + "/" +
             // "ErrorReport.aspx?SourcePage=/app/x.aspx".
-            ErrStr = _application.Request.ApplicationPath + "/" + ErrStr;
+            ErrStr = _application.Request.ApplicationPath.TrimEnd('/') + "/" + ErrStr;
             ErrStr += "?SourcePage=" + _application.Request.FilePath;
 
             // The error is logged before the redirect, so the redirect never runs without a log
