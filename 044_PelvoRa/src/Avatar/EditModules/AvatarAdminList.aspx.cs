@@ -102,22 +102,28 @@ namespace PelvoRa.Avatar.EditModules
 				AvatarDB avatarDB = new AvatarDB();
 				
 				DropDownList drpPosition = (DropDownList)e.Item.Cells[1].FindControl("drpdnlstPosition");
-				drpPosition.DataSource = avatarDB.GetPositions();
+				SqlDataReader listItems = avatarDB.GetPositions();
+				drpPosition.DataSource = listItems;
 				drpPosition.DataTextField = "Description";
 				drpPosition.DataValueField = "PositionID";
 				drpPosition.DataBind();
+				listItems.Close();
 
 				CheckBoxList chkboxlstDependPosition = (CheckBoxList)e.Item.Cells[1].FindControl("chkboxlstDependPosition");
-				chkboxlstDependPosition.DataSource = avatarDB.GetPositions();
+				listItems = avatarDB.GetPositions();
+				chkboxlstDependPosition.DataSource = listItems;
 				chkboxlstDependPosition.DataTextField = "Description";
 				chkboxlstDependPosition.DataValueField = "PositionID";
 				chkboxlstDependPosition.DataBind();
+				listItems.Close();
 
 				DropDownList drpCategory = (DropDownList)e.Item.Cells[1].FindControl("drpdnlstCategory");
-				drpCategory.DataSource = avatarDB.GetCategory();
+				listItems = avatarDB.GetCategory();
+				drpCategory.DataSource = listItems;
 				drpCategory.DataTextField = "Subject";
 				drpCategory.DataValueField = "ID";
 				drpCategory.DataBind();
+				listItems.Close();
 
 				//Bind Existed Item's data to editable fields
 				DataView Items = (DataView)((DataGrid)sender).DataSource;
@@ -160,6 +166,7 @@ namespace PelvoRa.Avatar.EditModules
 						if(dependitem.Value==dependpositions["PositionID"].ToString())
 							dependitem.Selected  = true;
 				}
+				dependpositions.Close();
 
 				RadioButtonList rdobtnlstFrontLayerPos = (RadioButtonList)e.Item.Cells[1].FindControl("rdobtnlstFrontLayerPos");
 				RadioButtonList rdobtnlstBackLayerPos = (RadioButtonList)e.Item.Cells[1].FindControl("rdobtnlstBackLayerPos");
@@ -177,6 +184,7 @@ namespace PelvoRa.Avatar.EditModules
 					else
 						rdobtnlstFrontLayerPos.SelectedIndex = layernum%10;
 				}
+				imagepositions.Close();
 			}
 		}
 		
