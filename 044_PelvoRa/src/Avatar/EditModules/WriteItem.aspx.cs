@@ -67,7 +67,7 @@ namespace PelvoRa.Avatar.EditModules
 				drpdnlstCategory.DataBind();
 			
 				// Kept in ViewState so the path survives the postback of the update click.
-				ViewState["ReturnUri"] = Request.UrlReferrer.AbsolutePath;
+				ViewState["ReturnUri"] = (Request.UrlReferrer != null) ? Request.UrlReferrer.AbsolutePath : Request.Url.AbsolutePath;
 			}
 		}
 
