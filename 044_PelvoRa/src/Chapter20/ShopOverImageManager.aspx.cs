@@ -62,7 +62,7 @@ namespace Chapter20
 			string ServerFileName = fileOverImage.PostedFile.FileName;
 			if (ServerFileName.Trim() != string.Empty)
 			{
-				ServerFileName = ServerFileName.Substring(ServerFileName.LastIndexOf("\\")+1);
+				ServerFileName = ServerFileName.Substring(ServerFileName.LastIndexOfAny(new char[] {'\\', '/'})+1);
 				ServerFileName = ServerFileName.ToLower();
 				if (ServerFileName.EndsWith(".jpg") || ServerFileName.EndsWith(".gif"))
 				{
