@@ -56,7 +56,11 @@ namespace PelvoRa.Clubs.Board
 			}
 			
 			SqlDataReader reader = blBoard.GetContent(_blInfo.BBSTable,_pid);
-			reader.Read();
+			if (!reader.Read())
+			{
+				reader.Close();
+				return;
+			}
 			
 			if (reader.GetByte(6)==0)  //글 내용보기방식이 TEXT파일일경우
 				lblContent.Text = Server.HtmlEncode(reader.GetString(3)).Replace("\n","<br>");   //텍스트로 출력
@@ -135,6 +139,7 @@ namespace PelvoRa.Clubs.Board
 
 			//파일을 표시하는 부분
 			#region 파일 목록 그리기
+			reader.Close();
 			reader = blBoard.GetFileInfo(_blInfo.BBSTable,_pid);
 			while(reader.Read())
 			{
@@ -148,6 +153,7 @@ namespace PelvoRa.Clubs.Board
 				plachdrFiles.Controls.Add(hypFile);
 				plachdrFiles.Controls.Add(new LiteralControl("&nbsp;&nbsp;"));
 			}
+			reader.Close();
 			#endregion
 
 			string querys = ClubsUtil.GetGenParam();
