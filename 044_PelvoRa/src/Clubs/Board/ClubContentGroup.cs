@@ -116,7 +116,7 @@ namespace PelvoRa.Clubs.Board
 				dr = dt.NewRow();
 				dr[0] = rs.GetInt64(0);
 				dr[1] = rs.GetString(1);
-				dr[2] = rs.GetString(2);
+				dr[2] = HttpUtility.HtmlEncode(rs.GetString(2));
 				dr[3] = rs.GetInt32(3);
 				dr[4] = rs.GetDateTime(4).ToString("yyyy년 MM월 dd일");
 
@@ -127,7 +127,7 @@ namespace PelvoRa.Clubs.Board
 
 				email = rs.GetString(5);
 				if(email != null && email != string.Empty)
-					dr[2] = "<a href=\"mailto:" + email + "\">" + dr[2] + "</a>";
+					dr[2] = "<a href=\"mailto:" + HttpUtility.HtmlEncode(email) + "\">" + dr[2] + "</a>";
 
 				space = "";
 				for(j=0; j<rs.GetInt32(6); j++)
@@ -136,6 +136,7 @@ namespace PelvoRa.Clubs.Board
 				
 				dt.Rows.Add(dr);
 			}
+			rs.Close();
 
 			
 
