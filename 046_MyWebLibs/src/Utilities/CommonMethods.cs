@@ -85,6 +85,12 @@ namespace MyWebLibs.Utilities
 			return a;
 		}
 
+		// 이 사이트 안의 주소("/"로 시작하고 "//"나 "/\"로 시작하지 않음)인지
+		public static bool IsLocalUrl(string url)
+		{
+			return url != null && url.StartsWith("/") && !url.StartsWith("//") && !url.StartsWith("/\\");
+		}
+
 		// 클라이언트 int 값
 		public static int RequestInt(string str1, string str2, int intDefault)
 		{

@@ -90,6 +90,7 @@ namespace PelvoRa.Clubs.Board
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				exprResult.Close();
 
 				ViewState["before"] = CommonMethods.RequestStr(Request.Params["before"], "").Replace("^", "=").Replace("$", "&");
 				StateBag sb = ViewState;
@@ -117,6 +118,7 @@ namespace PelvoRa.Clubs.Board
 				// 아바타 관련 속성
 				chkboxUseAvatar.Checked = gnds.GetBoolean(10);
 				rdobtnlstAvatarExp.SelectedIndex = ((int)gnds.GetByte(11));
+				gnds.Close();
 				
 				Form.Enctype = "multipart/form-data";
 			}
@@ -175,7 +177,11 @@ namespace PelvoRa.Clubs.Board
 				BoardClubDB db =new BoardClubDB();
 				db.Modify(_blInfo.BBSTable, data, Request.Files, bitOption);
 
-				Response.Redirect((string)ViewState["before"]);
+				string before = (string)ViewState["before"];
+				if(CommonMethods.IsLocalUrl(before))
+					Response.Redirect(before);
+				else
+					Response.Redirect(GetLink(_blInfo.BBSPageNameList)  +"&" + (string)ViewState["genParam"]);
 			}
 		}
 
