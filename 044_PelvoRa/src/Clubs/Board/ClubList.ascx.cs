@@ -153,13 +153,13 @@ namespace PelvoRa.Clubs.Board
 				dr[0] = slReader.GetInt64(0);
 				dr[1] = numbering--;
 				dr[2] = slReader.GetString(1);
-				dr[3] = slReader.GetString(2);
+				dr[3] = HttpUtility.HtmlEncode(slReader.GetString(2));
 				dr[4] = slReader.GetInt32(3);
 				dr[5] = slReader.GetDateTime(4).ToString("yyyy년 MM월 dd일");
 				dtDT = slReader.GetDateTime(4);
 				string emailto = slReader.GetString(5);
 				if( ( emailto != null ) && !(emailto.Equals( string.Empty )) )
-					dr[3] = "<a href=\"mailto:" + emailto + "\">"+dr[3]+"</a>";
+					dr[3] = "<a href=\"mailto:" + HttpUtility.HtmlEncode(emailto) + "\">"+dr[3]+"</a>";
 
 				dr[7] = dtDT >= DateTime.Now.AddDays(-1);
 				// Thread Space Character Setting
@@ -172,6 +172,7 @@ namespace PelvoRa.Clubs.Board
 
 				dt.Rows.Add(dr);
 			}
+			slReader.Close();
 
 			DataView myDataView = new DataView(dt);
 			return myDataView;
