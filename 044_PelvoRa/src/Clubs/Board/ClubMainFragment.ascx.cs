@@ -61,15 +61,22 @@ namespace PelvoRa.Clubs.Board
 			BoardClubDB bl = new BoardClubDB();
 			SqlDataReader dataReader = bl.GetSqlRecentSubject(_blInfo.BBSTable, 7);
 			
-			while (dataReader.Read())
+			try
 			{
-				dr = dt.NewRow();
-				int threadSpaceCount = (int) dataReader["TreeID"];
-				string space = "";
-				for (int i = 0; i < threadSpaceCount; i++) space += "&nbsp;&nbsp;";
-				dr[0] = space + dataReader["Subject"].ToString();
-				dr[1] = dataReader["Writer"].ToString();
-				dt.Rows.Add(dr);
+				while (dataReader.Read())
+				{
+					dr = dt.NewRow();
+					int threadSpaceCount = (int) dataReader["TreeID"];
+					string space = "";
+					for (int i = 0; i < threadSpaceCount; i++) space += "&nbsp;&nbsp;";
+					dr[0] = space + dataReader["Subject"].ToString();
+					dr[1] = dataReader["Writer"].ToString();
+					dt.Rows.Add(dr);
+				}
+			}
+			finally
+			{
+				dataReader.Close();
 			}
 
 			
