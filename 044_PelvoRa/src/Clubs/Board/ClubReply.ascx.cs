@@ -88,6 +88,7 @@ namespace PelvoRa.Clubs.Board
 				pnlOrg.Attributes["style"] = "display:none;";
 				aOrg.Attributes["href"] = "javascript:_BelvoTro_TogleOrg('" + pnlOrg.ClientID + "');";
 				txtSubject.Text = "[Re]" + slReader.GetString(1);
+				slReader.Close();
 				Form.Enctype = "multipart/form-data";
 				
 				AvatarDB avatarDB = new AvatarDB();
@@ -96,6 +97,7 @@ namespace PelvoRa.Clubs.Board
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				slReader2.Close();
 				rdobtnlstAvatarExp.SelectedIndex = 0;
 	
 
@@ -155,6 +157,7 @@ namespace PelvoRa.Clubs.Board
 				bl.UserID      = Page.User.Identity.Name;
 				bl.Writer      = slReader["Name"].ToString();
 				bl.Email       = slReader["Email"].ToString();
+				slReader.Close();
 			}
 			else
 			{
@@ -187,7 +190,10 @@ namespace PelvoRa.Clubs.Board
 			BoardClubDB bldb = new BoardClubDB();
 
 			bldb.InsertReply(_blInfo.BBSTable, bl, Request.Files);
-			Response.Redirect((string) this.ViewState["before"]);
+			string before = (string) this.ViewState["before"];
+			if (!CommonMethods.IsLocalUrl(before))
+				before = GetLink(_blInfo.BBSPageNameList) + "&" + (string) this.ViewState["genParam"];
+			Response.Redirect(before);
 		}
 
 	}
