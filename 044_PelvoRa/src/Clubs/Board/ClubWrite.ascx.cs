@@ -62,6 +62,7 @@ namespace PelvoRa.Clubs.Board
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				reader.Close();
 				rdobtnlstAvatarExp.SelectedIndex = 0;
             }
 
@@ -121,6 +122,7 @@ namespace PelvoRa.Clubs.Board
 					data.UserID			= Page.User.Identity.Name;
 					data.Writer			= usersReader["Name"].ToString();
 					data.Email			= usersReader["Email"].ToString();
+					usersReader.Close();
 					data.UseAvatar		= chkboxUseAvatar.Checked;
 					data.AvatarExpression = Convert.ToByte(rdobtnlstAvatarExp.SelectedItem.Value);
 				}
