@@ -18,10 +18,12 @@ namespace PelvoRa.Clubs.Board
 			string Table = Request.Params["Table"].ToString();
 
 			BoardClubDB db = new BoardClubDB();
-			SqlDataReader reader = db.GetContent(Table, PID);
-			reader.Read();
+			using (SqlDataReader reader = db.GetContent(Table, PID))
+			{
+				reader.Read();
 
-			lblContent.Text = ConvertToDBLink(reader.GetString(3), PID, Table);
+				lblContent.Text = ConvertToDBLink(reader.GetString(3), PID, Table);
+			}
 		}
 
 		private string ConvertToDBLink(string content, int PID, string tableName)
