@@ -34,6 +34,7 @@ namespace PelvoRa.Clubs
 				drpdnlstClass.DataTextField = "Name";
 				drpdnlstClass.DataValueField = "ID";
 				drpdnlstClass.DataBind();
+				reader.Close();
 			}
 		}
 
