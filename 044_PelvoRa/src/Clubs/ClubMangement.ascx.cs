@@ -67,6 +67,7 @@ namespace PelvoRa.Clubs
 				drpdnlstClass.DataTextField = "Name";
 				drpdnlstClass.DataValueField = "ID";
 				drpdnlstClass.DataBind();
+				reader.Close();
 				foreach ( ListItem items in drpdnlstClass.Items )
 				{
 					if ( Convert.ToInt32(items.Value) == clubInfo.classId )
@@ -104,6 +105,7 @@ namespace PelvoRa.Clubs
 				txtBoardSubject05.Text = reader2["Subject"].ToString();
 				rdobtnlstBoardType05.SelectedIndex = (byte)reader2["Type"];
 				boardIdList.Add("txtBoardSubject05", (int) reader2["ID"]);
+				reader2.Close();
 
 				ViewState["boardIdList"] = boardIdList;
 
@@ -222,10 +224,19 @@ namespace PelvoRa.Clubs
 				return;
 			}
 			
-			int fileIndex = newImage.LastIndexOf("\\");
-			if ( fileIndex > 0 )
+			int fileIndex = newImage.LastIndexOfAny(new char[] {'\\', '/'});
+			if ( fileIndex >= 0 )
 			{
 				newImage = newImage.Substring(fileIndex + 1);
+			}
+
+			// 서버가 실행하는 형식의 파일은 올릴 수 없다.
+			string[] serverFileTypes = { ".aspx", ".asmx", ".ashx", ".asax", ".ascx", ".axd", ".asp", ".asa", ".config",
+				".master", ".svc", ".rem", ".soap", ".cshtml", ".vbhtml", ".shtml", ".shtm", ".stm", ".cer" };
+			if ( Array.IndexOf(serverFileTypes, Path.GetExtension(newImage.TrimEnd('.', ' ')).ToLower()) >= 0 )
+			{
+				CommonMethods.PrintMsgBack("업로드할 수 없는 파일 형식입니다.");
+				return;
 			}
 
 			foreach ( ListItem item in lstboxClubFiles.Items )
