@@ -140,6 +140,7 @@ namespace PelvoRa.Clubs
 			_drpdnlstMenuList.DataTextField = "Subject";
 			_drpdnlstMenuList.DataValueField = "ID";
 			_drpdnlstMenuList.DataBind();
+			dr.Close();
 
 			//첫번째에 선택 안함 표시
 			_drpdnlstMenuList.Items.Insert(0, new ListItem("-- 게시판 선택 --", "0"));
@@ -192,7 +193,7 @@ namespace PelvoRa.Clubs
 
                 //스킨 심볼 영역 구성
 				htSymboleSubstance.Add(CLUB_ID, _clubId.ToString());
-				htSymboleSubstance.Add(CLUB_DIR, _clubDir);
+				htSymboleSubstance.Add(CLUB_DIR, "/Clubs/ClubsDir/clubId_" + _clubId);
 				htSymboleSubstance.Add(CLUB_SUBJECT, Server.HtmlEncode(_subject));
 
 				htSymboleSubstance.Add(CLUB_SYSOP_ID, Server.HtmlEncode(_sysopId));
@@ -327,9 +328,9 @@ namespace PelvoRa.Clubs
 			{
 				//로고 이미지
 				case CLUB_LOGO:					
-					string strLogoFile = _clubDir + "ClubLogo.jpg";
+					string strLogoFile = Path.Combine(_clubDir, "ClubLogo.jpg");
 					if(File.Exists(strLogoFile))
-						AddLiteralControlToPage("<img src='" + _clubDir + "ClubLogo.jpg'>");
+						AddLiteralControlToPage("<img src='/Clubs/ClubsDir/clubId_" + _clubId.ToString() + "/ClubLogo.jpg'>");
 					else
 						AddLiteralControlToPage("<img src='/Clubs/Images/ClubLogo.jpg'>");
 					return ;
