@@ -69,6 +69,7 @@ namespace PelvoRa.Clubs
 			datlstUserOpenInfo.DataBind();
 
 			txtSelfIntroduction.Text = drUserInfo["SelfIntroduction"].ToString();
+			drUserInfo.Close();
 		}
 
 		#region Web Form 디자이너에서 생성한 코드
