@@ -81,9 +81,10 @@ namespace PelvoRa.Clubs
             RealizeSymbols(mc, _boardSkin);
 
             ClubsDB objClbDB = new ClubsDB();
+            SqlDataReader dr = null;
             try
             {
-                SqlDataReader dr = objClbDB.GetBoardBySortOrder(_clubId, _boardSoroOrder - 1);
+                dr = objClbDB.GetBoardBySortOrder(_clubId, _boardSoroOrder - 1);
                 dr.Read();
                 _boardTableName = dr["TableName"].ToString();
                 _boardId = (int)dr["id"];
@@ -92,9 +93,14 @@ namespace PelvoRa.Clubs
             catch
             {
             }
+            finally
+            {
+                if (dr != null)
+                    dr.Close();
+            }
 
             _clubDir = "clubId_" + _clubId;
-            _clubDir = Page.MapPath("/Clubs/ClubsDir/" + _clubDir);
+            _clubDir = "/Clubs/ClubsDir/" + _clubDir;
             htSymboleSubstance.Add(CLUB_DIR, _clubDir);
 
             _boardRowTemplate = GetPortion(_boardSkin, BOARD_LAYOUT_ROW_OPEN, BOARD_LAYOUT_ROW_CLOSE, mc);
@@ -153,6 +159,7 @@ namespace PelvoRa.Clubs
 
                 dt.Rows.Add(dr);
             }
+            dr2.Close();
 
             DataView objDataView = new DataView(dt);
             return objDataView;
