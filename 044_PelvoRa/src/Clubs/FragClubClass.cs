@@ -23,8 +23,15 @@ namespace PelvoRa.Clubs
 
             ClubsDB objClbDB = new ClubsDB();
             SqlDataReader myReader = objClbDB.GetClubsClass();
-            datlstClubClass.DataSource = myReader;
-            datlstClubClass.DataBind();
+            try
+            {
+                datlstClubClass.DataSource = myReader;
+                datlstClubClass.DataBind();
+            }
+            finally
+            {
+                myReader.Close();
+            }
 		}
 
 		#region 웹 폼 디자이너에서 생성한 코드
