@@ -31,13 +31,20 @@ namespace PelvoRa.Clubs
             {
                 ClubsDB objClbDB = new ClubsDB();
                 SqlDataReader dr = objClbDB.GetClubUserInfo(_clubId, _userId);
-                if(dr.Read())
+                try
                 {
-                    lblName.Text = dr["Name"].ToString();
-                    txtSelfintroduction.Text = dr["SelfIntroduction"].ToString();
+                    if(dr.Read())
+                    {
+                        lblName.Text = dr["Name"].ToString();
+                        txtSelfintroduction.Text = dr["SelfIntroduction"].ToString();
+                    }
+                    else
+                        CommonMethods.PrintMsgAndClose("클럽회원이 아닙니다.");
                 }
-                else
-                    CommonMethods.PrintMsgAndClose("클럽회원이 아닙니다.");
+                finally
+                {
+                    dr.Close();
+                }
             }
 		}
 
