@@ -36,13 +36,7 @@ namespace PelvoRa.Clubs
 
             if( IsPostBack == false )
             {
-                ClubsDB objClbDB = new ClubsDB();
-
-                SqlDataReader dr = objClbDB.GetClub(_clubId); // 클럽정보읽음
-                dr.Read();
-
-                // SysopID 필드의 값을 읽습니다.
-                string strClubSysopID = dr["SysopID"].ToString();
+                string strClubSysopID = GetClubSysopID();
 
                 // 시삽만 들어올수 있다.
                 if(strClubSysopID != Page.User.Identity.Name)
@@ -55,6 +49,7 @@ namespace PelvoRa.Clubs
                     rdobtnlstAvatarExp.DataTextField = "Description";
                     rdobtnlstAvatarExp.DataValueField = "ID";
                     rdobtnlstAvatarExp.DataBind();
+                    drExpression.Close();
 
                     btnFileAttach.Attributes["onclick"] = "AttachFileUploadCheck()";
 
@@ -118,8 +113,8 @@ namespace PelvoRa.Clubs
                     return;
                 }
 
-                int slashIndex = strFileName.LastIndexOf("\\");
-                if(slashIndex > 0)
+                int slashIndex = strFileName.LastIndexOfAny(new char[] {'\\', '/'});
+                if(slashIndex >= 0)
                     strFileName = strFileName.Substring(slashIndex + 1);
 
                 foreach(ListItem li in lstboxAttached.Items)
@@ -182,6 +177,12 @@ namespace PelvoRa.Clubs
 
         private void btnSend_Click(object sender, System.EventArgs e)
         {           
+            if(GetClubSysopID() != Page.User.Identity.Name)
+            {
+                CommonMethods.PrintMsgAndClose("시삽만 이용할 수있는 페이지 입니다.");
+                return;
+            }
+
             // 메세지명은 HtmlEncoding 되어진다.
             string strBody;
             if(rdobtnlstFromat.SelectedIndex == 0)
@@ -247,6 +248,19 @@ namespace PelvoRa.Clubs
 
                 System.Web.Mail.SmtpMail.Send(mailMessage);
             }
+        }
+
+        private string GetClubSysopID()
+        {
+            ClubsDB objClbDB = new ClubsDB();
+
+            SqlDataReader dr = objClbDB.GetClub(_clubId); // 클럽정보읽음
+            dr.Read();
+
+            // SysopID 필드의 값을 읽습니다.
+            string strClubSysopID = dr["SysopID"].ToString();
+            dr.Close();
+            return strClubSysopID;
         }
 
         private string AddAvatarToMailBody(int expression)
