@@ -41,6 +41,7 @@ namespace PelvoRa.Clubs
 
 				if (reader.Read())
 				{
+					reader.Close();
 					CommonMethods.PrintMsgAndClose("이미 가입하셨습니다.");
 				}
 				else
