@@ -31,6 +31,8 @@ namespace PelvoRa.Clubs
 		{
 			_clubId = CommonMethods.RequestInt(Request.Params["clubId"], -1);
 			_openerUri = CommonMethods.RequestStr(Request.Params["openerUri"], "").Replace("^","=").Replace("$","&");
+			if (!CommonMethods.IsLocalUrl(_openerUri))
+				_openerUri = "";
 
 			// 페이지 로드 시에 다음 코드를 실행하여 페이지를 초기화합니다.
 			if (!IsPostBack)
@@ -75,6 +77,8 @@ namespace PelvoRa.Clubs
 				}
 				// 자기 소개
 				txtSelfIntroduction.Text = reader["SelfIntroduction"].ToString();
+
+				reader.Close();
 			}
 		}
 
