@@ -28,7 +28,7 @@ namespace PelvoRa.Clubs
 			int result = clubsDB.WithdrawalFromClub(clubId, this.Page.User.Identity.Name);
 			if (result == 1)
 				// 특정창 지정
-				if (openerUri != string.Empty)		
+				if (CommonMethods.IsLocalUrl(openerUri))		
 					CommonMethods.PrintMsgRedirectTarget("클럽에서 탈퇴했습니다.", openerUri, "_self");
 				else
 					CommonMethods.PrintMsgBack("클럽에서 탈퇴했습니다.");
