@@ -408,6 +408,7 @@ namespace PelvoRa.Components {
 			{
 				string err = ex.Message;
 				myTrans.Rollback();
+				throw;
 			}
 			finally
 			{
@@ -464,8 +465,9 @@ namespace PelvoRa.Components {
 			oCon.Open();
 			SqlDataReader oReader1 = oCmd1File.ExecuteReader();
 			oReader1.Read();
-			// DB에 저장된 파일들까지 모두 셈해서 저장
-			nFileCount += oReader1.GetInt32(0); 
+			// 기존 파일을 보존하는 경우 DB에 저장된 파일들까지 셈해서 저장
+			if(bPreserve)
+				nFileCount += oReader1.GetInt32(0);
 			oReader1.Close();
 			
 			SqlParameter  oParmFC = new SqlParameter("@FILECOUNT", SqlDbType.TinyInt, 1);
@@ -526,6 +528,7 @@ namespace PelvoRa.Components {
 			{
 				string err = ex.Message;
 				myTrans.Rollback();
+				throw;
 			}
 			finally
 			{
@@ -636,6 +639,7 @@ namespace PelvoRa.Components {
 			{
 				string err = ex.Message;
 				myTrans.Rollback();
+				throw;
 			}
 			finally
 			{
