@@ -40,7 +40,7 @@ namespace PelvoRa.Components
 
 			//Execute the Command
 			myConnection.Open();
-			SqlDataReader dr = myCommand.ExecuteReader();
+			SqlDataReader dr = myCommand.ExecuteReader(CommandBehavior.CloseConnection);
 
 			return(dr);
 		}
@@ -91,7 +91,12 @@ namespace PelvoRa.Components
 			//Execute the Command
 			myConnection.Open();
 			SqlDataReader dr = myCommand.ExecuteReader();
-			dr.Read();
+			if (!dr.Read())
+			{
+				dr.Close();
+				myConnection.Close();
+				return(null);
+			}
 			BoardLactureInfo info = new BoardLactureInfo();
 			// Each cast needs the column to be non-null and of exactly this type. A DBNull value
 			// throws InvalidCastException.
@@ -454,6 +459,7 @@ namespace PelvoRa.Components
 			{
 				string s=Err.Message;
 				sqltran.Rollback();
+				throw;
 			}
 			finally
 			{
@@ -494,14 +500,15 @@ namespace PelvoRa.Components
 			}
 
 			// The ID is a number and goes straight into the text. Existing attachments are counted
-			// before the transaction starts, and this count is added to the new uploads.
+			// before the transaction starts, and when bPreserve is true this count is added to the new uploads.
 			string sql="select count(*) from " + FilesTableName(tableName) + " where blfPID="+oData.ID.ToString();
 			SqlCommand sqlCom=new SqlCommand(sql, myConnection);
 			myConnection.Open();
 			SqlDataReader dr=sqlCom.ExecuteReader();
 			dr.Read();
 			// For example, 2 new uploads and 3 stored files give a @FILECOUNT of 5.
-			fileCount += dr.GetInt32(0);  // add the original file count
+			if (bPreserve)
+				fileCount += dr.GetInt32(0);  // add the original file count
 			dr.Close();
 			myCommand.Parameters.Add(new SqlParameter("@FILECOUNT", SqlDbType.TinyInt, 1)).Value = fileCount;
 
@@ -561,6 +568,7 @@ namespace PelvoRa.Components
 			{
 				string s=Err.Message;
 				sqltran.Rollback();
+				throw;
 			}
 			finally
 			{
@@ -645,14 +653,15 @@ namespace PelvoRa.Components
 			{
 				string s=Err.Message;
 				sqltran.Rollback();
+				throw;
 			}
 			finally
 			{
 				myConnection.Close();
 			}
 
-			// The return value is read even when the transaction was rolled back, so it holds
-			// whatever the procedure set before the failure.
+			// The return value is read only after the transaction has committed, so it holds
+			// the ID of the stored reply.
 			return(Convert.ToInt32(myCommand.Parameters["RETURN_VALUE"].Value));
 		}
 
