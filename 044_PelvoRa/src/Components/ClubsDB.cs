@@ -681,7 +681,7 @@ namespace PelvoRa.Components
                     MyCommand2.Parameters.Add(new SqlParameter("@PageNameWrite", SqlDbType.NVarChar, 50)).Value = pageNameWrite;
                     MyCommand2.Parameters.Add(new SqlParameter("@PageNameEdit", SqlDbType.NVarChar, 50)).Value = pageNameEdit;
                     MyCommand2.Parameters.Add(new SqlParameter("@PageNameReply", SqlDbType.NVarChar, 50)).Value = pageNameReply;
-                    MyCommand2.Parameters.Add(new SqlParameter("@PageNameContent", SqlDbType.NVarChar, 12)).Value = pageNameContent;
+                    MyCommand2.Parameters.Add(new SqlParameter("@PageNameContent", SqlDbType.NVarChar, 50)).Value = pageNameContent;
                     // The sort order runs from 0 to 4, while the table suffixes run from "01" to
                     // "05". GetBoardBySortOrder looks a board up by this 0-based value.
                     MyCommand2.Parameters.Add(new SqlParameter("@SortOrder", SqlDbType.Int)).Value = i;
