@@ -78,6 +78,7 @@ namespace PelvoRa.Home
 				
 				DataBind();
 			}
+			dataReader.Close();
 
 			// Module Editing
 			DesktopModuleTitle1.EditUrl = "/Home/Admin/EditFragBoard.aspx?mcKey=" + this.CacheKey;
@@ -146,6 +147,7 @@ namespace PelvoRa.Home
 
 				dTable.Rows.Add(dRow);
 			}
+			dataReader.Close();
 
 			DataView dataView = new DataView(dTable);
 			return dataView;
