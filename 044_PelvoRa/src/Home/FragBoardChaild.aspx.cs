@@ -30,7 +30,7 @@ namespace PelvoRa.Home
 
 			if (dataReader.Read())
 			{
-				tdSubject.InnerHtml = dataReader["subject"].ToString();
+				tdSubject.InnerHtml = Server.HtmlEncode( dataReader["subject"].ToString() );
 				if (dataReader.GetByte(6) == 0)
 					tdContent.InnerHtml = Server.HtmlEncode( dataReader["content"].ToString() ).Replace("\n", "<br>");
 				else
@@ -41,6 +41,7 @@ namespace PelvoRa.Home
 					tdContent.Controls.Add(lcontrol);
 				}
 			}
+			dataReader.Close();
 		}
 
 		private bool IsBoardTable(string tableName)
