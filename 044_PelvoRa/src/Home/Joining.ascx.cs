@@ -82,7 +82,6 @@ namespace PelvoRa.Home
 					txtPhone.Text		= myReader["Phone"].ToString();
 					txtAddress1.Text	= myReader["Address1"].ToString();
 					txtAddress2.Text	= myReader["Address2"].ToString();
-					ViewState["password"] = myReader["Password"].ToString();
 
 					if (myReader["Birthday"] != DBNull.Value)
 					{
@@ -102,6 +101,7 @@ namespace PelvoRa.Home
 					string [] aZip = myReader["ZipNumber"].ToString().Split('-');
 					txtZip1.Text = aZip[0];
 					txtZip2.Text = aZip[1];
+					myReader.Close();
 
 					txtUserID.Text = this.Page.User.Identity.Name;
 					btnUserIDDupCheck.Visible = false;
@@ -240,16 +240,28 @@ namespace PelvoRa.Home
 
 				string strJoomin = this.txtJoomin1.Text + "-" + this.txtJoomin2.Text;
 				string strZipNumber = txtZip1.Text.Trim() + "-" + txtZip2.Text.Trim();
-				DateTime myDate = new DateTime(Convert.ToInt32(drpdnlstYear.SelectedItem.Value), 
-					                           Convert.ToInt32(drpdnlstMonth.SelectedItem.Value),  
-					                           Convert.ToInt32(drpdnlstDay.SelectedItem.Value));
+				int nYear = Convert.ToInt32(drpdnlstYear.SelectedItem.Value);
+				int nMonth = Convert.ToInt32(drpdnlstMonth.SelectedItem.Value);
+				int nDay = Convert.ToInt32(drpdnlstDay.SelectedItem.Value);
+				if (nDay > DateTime.DaysInMonth(nYear, nMonth))
+				{
+					CommonMethods.PrintMsgBack("입력하신 정보가 올바르지 않습니다..");
+					return;
+				}
+				DateTime myDate = new DateTime(nYear, nMonth, nDay);
 
 				if (Request.IsAuthenticated) // 정보 변경
 				{			
 					string strPassword;
 					// 비밀번호에 아무것도 기록하지 않은 경우 그대로 둔다는 의미로 해석한다.
 					if (txtPassword.Text.Trim() == String.Empty) 
-						strPassword = ViewState["password"].ToString();
+					{
+						UsersDB curUser = new UsersDB();
+						System.Data.SqlClient.SqlDataReader pwReader = curUser.GetSingleUser(this.Page.User.Identity.Name);
+						pwReader.Read();
+						strPassword = pwReader["Password"].ToString();
+						pwReader.Close();
+					}
 					else
 						strPassword = txtPassword.Text;
 
