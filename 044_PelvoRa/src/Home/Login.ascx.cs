@@ -58,12 +58,13 @@ namespace PelvoRa.Home
 				myReader.Read();
 				string strName = myReader["Name"].ToString();
 				string strDirectory = myReader["UserDirectory"].ToString();
+				myReader.Close();
 
 				string strPath = MapPath("/User/UserDir/" + strDirectory + "/" + txtLoginID.Text);
 				PortalUtil.MakeWelcomeImage(strName, strPath);
 				FormsAuthentication.SetAuthCookie(txtLoginID.Text, false);
 				string strUrl = Request.QueryString["ReturnUrl"];
-				if (strUrl == null)
+				if (!CommonMethods.IsLocalUrl(strUrl))
 					strUrl = "/";
 				Response.Redirect(strUrl.Replace("$", "&"));
 			}
