@@ -87,6 +87,7 @@ namespace PelvoRa.Home
 				reader.Read();
 				string name = reader["Name"].ToString();
 				string userDirName = reader["UserDirectory"].ToString();
+				reader.Close();
 				userDirName = MapPath("/User/UserDir/" + userDirName + "/" + txtLoginID1.Value);
 				PortalUtil.MakeWelcomeImage(name, userDirName);
 				FormsAuthentication.RedirectFromLoginPage(txtLoginID1.Value,false);
