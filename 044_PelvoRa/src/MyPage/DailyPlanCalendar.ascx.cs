@@ -37,14 +37,21 @@ namespace PelvoRa.MyPage
 			rtDate.Initialize();
 			rtNote.Initialize();
 
-			while(reader.Read())
+			try
 			{
-				rtDate[i] = reader.GetDateTime(1);
-				if(!reader.IsDBNull(2))
-					rtNote[i] = reader.GetString(2);
-				else
-					rtNote[i] = null;
-				i++;
+				while(reader.Read())
+				{
+					rtDate[i] = reader.GetDateTime(1);
+					if(!reader.IsDBNull(2))
+						rtNote[i] = reader.GetString(2);
+					else
+						rtNote[i] = null;
+					i++;
+				}
+			}
+			finally
+			{
+				reader.Close();
 			}
 		}
 
