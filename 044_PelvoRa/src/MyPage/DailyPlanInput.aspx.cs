@@ -41,7 +41,7 @@ namespace PelvoRa.MyPage
 				lblDate.Text = dDate.ToString("yyyy년 MM월 dd일 ");
 
 				ViewState["inputDate"] = dDate;
-				ViewState["identity"] = identity;
+				ViewState["identity"] = identity.Replace("\\","\\\\").Replace("\"","\\\"").Replace("</","<\\/").Replace("\r"," ").Replace("\n"," ");
 
 				string loginID = this.Page.User.Identity.Name;
 
@@ -53,6 +53,7 @@ namespace PelvoRa.MyPage
 					txtNote.Value = reader["rtNote"].ToString();
 					btnDelete.Visible = true;
 				}
+				reader.Close();
 
 			}
 		}
