@@ -104,6 +104,8 @@ namespace PelvoRa.MyPage
 				
 				DataBind();
 
+				clubsReader.Close();
+
 			}
 		}
 		#region Web Form 디자이너에서 생성한 코드
