@@ -30,17 +30,20 @@ namespace PelvoRa.MyPage {
 			items = avatarDB.GetItemsWhereCategory(3);
 			datlstSaleAvatar1.DataSource = items;
 			datlstSaleAvatar1.DataBind();
+			items.Close();
 
 			
 
 			items = avatarDB.GetItemsWhereCategory(4);
 			datlstSaleAvatar2.DataSource = items;
 			datlstSaleAvatar2.DataBind();
+			items.Close();
 
 			items = avatarDB.GetItemsWhereCategory(1); // default
 			while(items.Read()) {
 				Page.RegisterArrayDeclaration("aDefaultItemsID", items["ID"].ToString());
 			}
+			items.Close();
 
 			CommonMethods.RegisterOnloadFunction(Page, "SetupSlidLayer()");
 
