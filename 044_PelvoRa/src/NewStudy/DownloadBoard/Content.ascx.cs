@@ -93,7 +93,7 @@ function _BelvoTro_DownloadDeleteConfirm(id)
 				_VoteCount = value.VoteCount;
 				_CommentCount = value.CommentCount;
 				// '\n'을 "<br>"로 필환 하지 않으면 그대로 한줄로 표시.
-				_Description = value.Description.Replace("\n","<br>");
+				_Description = Server.HtmlEncode(value.Description).Replace("\n","<br>");
 				_RegDate = value.RegDate;
 				_DownloadCount = value.DownloadCount;
 			}
