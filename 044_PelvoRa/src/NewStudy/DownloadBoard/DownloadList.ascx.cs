@@ -40,15 +40,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 				drpdnlstPagePerCount.SelectedIndex = ppr;
 				drpdnlstSort.SelectedIndex = sort;
 				txtSearchWord.Text = word;
-				//원 자료 데이터 테이블을 채운다.
-				BindData();
-
-				//게시물이 몇개인지 체크해 페이지 리스트 갯수를 만든다.
-				ArrayList pages = new ArrayList();
-				for (int i = 0; i < DownloadGrid.PageCount; i++)
-					pages.Add(i);
-				drpdnlstPage.DataSource = pages;
-				drpdnlstPage.DataBind();
+				DownloadGrid.PageSize = Convert.ToInt32(drpdnlstPagePerCount.SelectedItem.Value);
 				//게시물 카테고리 리스트를 채운다.
 				//Cache에서 CategoryAspDotNetDataSet.
 				DataSet ds = (DataSet)GetObjectFromCache("CategoryAspDotNetDS");
@@ -64,6 +56,16 @@ namespace PelvoRa.NewStudy.DownloadBoard
 				drpdnlstCategory.DataBind();
 				//SelectedIndex 복원
 				drpdnlstCategory.SelectedIndex = category;
+				btnSearch_Click(btnSearch, EventArgs.Empty);
+				//원 자료 데이터 테이블을 채운다.
+				BindData();
+
+				//게시물이 몇개인지 체크해 페이지 리스트 갯수를 만든다.
+				ArrayList pages = new ArrayList();
+				for (int i = 0; i < DownloadGrid.PageCount; i++)
+					pages.Add(i);
+				drpdnlstPage.DataSource = pages;
+				drpdnlstPage.DataBind();
 			}
 			else
 				HttpContext.Current.Items["DownloadList"] = this;
