@@ -31,7 +31,8 @@ namespace PelvoRa.NewStudy.DownloadBoard
 			//Subjet 최신 게시물 7개를 조회하여 이 DataTable에 담는다 <= 성능위해 DataReader 사용
 			DataRow drw;
 			PelvoRa.Components.DownloadDB DownloadDB = new PelvoRa.Components.DownloadDB();
-			System.Data.SqlClient.SqlDataReader sdr = DownloadDB.GetSqlRecentSubject(7);
+			using (System.Data.SqlClient.SqlDataReader sdr = DownloadDB.GetSqlRecentSubject(7))
+			{
 				while (sdr.Read())
 				{
 					drw = dtlble.NewRow();
@@ -39,6 +40,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 					drw[1] = sdr["dnWriterName"].ToString();
 					dtlble.Rows.Add(drw);
 				}
+			}
 			//연시 리스트 팝퓰레이트 시키는 곳으로 리턴해준다.
 			DataView dtvProducts = new DataView(dtlble);
 			return dtvProducts;
