@@ -97,6 +97,7 @@ namespace PelvoRa.NewStudy.DownloadBoard
 				dt.Rows.Add (dr);
 
 			}
+			dbr.Close ();
 
 			return new DataView (dt);
 		}
