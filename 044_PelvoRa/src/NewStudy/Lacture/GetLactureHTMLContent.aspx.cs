@@ -24,8 +24,15 @@ namespace PelvoRa.NewStudy.Lacture
 			string tableName = Request.Params["Table"].ToString();
 			BoardLactureDB boardDB = new BoardLactureDB();
 			SqlDataReader ssdr = boardDB.GetContent(tableName,id);
-			ssdr.Read();
-			PlaceHolder1.Controls.Add(new LiteralControl(ConvertToDBLink(ssdr.GetString(3),id,tableName)));
+			try
+			{
+				ssdr.Read();
+				PlaceHolder1.Controls.Add(new LiteralControl(ConvertToDBLink(ssdr.GetString(3),id,tableName)));
+			}
+			finally
+			{
+				ssdr.Close();
+			}
 		}
 		private string ConvertToDBLink(string content,int ID,string tableName){
 			//content의 $$foo.gif$$를 정규표현식으로 "GetLactureImage.ashx?ID=...&Table=...&FileName=foo.gif&bypass=true" 형식으로 변환
