@@ -94,6 +94,8 @@ namespace PelvoRa.NewStudy.Lacture
 			else
 				isEditable = false;
 
+			dr.Close();
+
 			if(isEditable)
 			{
                 _groupId = ((LactureContentGroup)Parent.Parent.Parent).GroupInfo.GroupID;
@@ -137,6 +139,7 @@ namespace PelvoRa.NewStudy.Lacture
 				plachdrFiles.Controls.Add(tmp);
 				plachdrFiles.Controls.Add(new LiteralControl("&nbsp;&nbsp;"));
 			}
+			fileList.Close();
 
 			string genParam = LactureUtil.GetGenParam();
 			
