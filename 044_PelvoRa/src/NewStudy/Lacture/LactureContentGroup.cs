@@ -135,6 +135,7 @@ namespace PelvoRa.NewStudy.Lacture
 
 				dt.Rows.Add(dr);
 			}
+			sdr.Close();
 			
 			DataView dv = new DataView(dt);
 			return dv;
