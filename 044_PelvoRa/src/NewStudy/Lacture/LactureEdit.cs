@@ -68,6 +68,7 @@ namespace PelvoRa.NewStudy.Lacture
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				avatarReader.Close();
 
 				/// <summary>
 				/// ViewState에 돌아갈 페이지의 uri 파라메터 정보를 설정하고
@@ -86,23 +87,30 @@ namespace PelvoRa.NewStudy.Lacture
 				dba = new BoardLactureDB();
 				dr = dba.GetContent(_blInfo.BBSTable, id );
 
-				dr.Read();
-				bool isEditable;
-				if(PortalSecurity.IsInRoles(_blInfo.BBSRoles))
-					isEditable = true;
-				else if(_blInfo.BBSType == 0 && dr["UserID"].ToString().Trim() == this.Page.User.Identity.Name)
-					isEditable = true;
-				else
-					isEditable = false;
+				try
+				{
+					dr.Read();
+					bool isEditable;
+					if(PortalSecurity.IsInRoles(_blInfo.BBSRoles))
+						isEditable = true;
+					else if(_blInfo.BBSType == 0 && dr["UserID"].ToString().Trim() == this.Page.User.Identity.Name)
+						isEditable = true;
+					else
+						isEditable = false;
 
-				if(!isEditable)
-					CommonMethods.PrintMsgBack("수정할 수 있는 권한이 없습니다.");
+					if(!isEditable)
+						CommonMethods.PrintMsgBack("수정할 수 있는 권한이 없습니다.");
 
-				txtContent.Text			= dr.GetString(3);
-				txtSubject.Text			= dr.GetString(1);
-				rdobtnFormat.SelectedIndex	= dr.GetByte(6);
-				chkboxUseAvatar.Checked = dr.GetBoolean(10);
-				rdobtnlstAvatarExp.SelectedIndex = dr.GetByte(11);
+					txtContent.Text			= dr.GetString(3);
+					txtSubject.Text			= dr.GetString(1);
+					rdobtnFormat.SelectedIndex	= dr.GetByte(6);
+					chkboxUseAvatar.Checked = dr.GetBoolean(10);
+					rdobtnlstAvatarExp.SelectedIndex = dr.GetByte(11);
+				}
+				finally
+				{
+					dr.Close();
+				}
 				
 				/// <remarks>파일을 브라우저로 클라이언트에서 전송하기 위해 필요함</remarks>
 				Form.Enctype			= "multipart/form-data";
@@ -184,7 +192,13 @@ namespace PelvoRa.NewStudy.Lacture
 				dba.Modify(_blInfo.BBSTable, bld, Request.Files, deleteOldFile);
 
 				// htmlencode => html페이지로 출력되야 하므로 html 인코딩 필요 없음
-				Response.Redirect((string)ViewState["before"]);
+				string before = (string)ViewState["before"];
+				if(CommonMethods.IsLocalUrl(before))
+					Response.Redirect(before);
+				else
+					Response.Redirect(
+						GetLink(_blInfo.BBSPageNameList) 
+						+ "&" + (string)ViewState["genParam"]);
 			}
 		}
 
