@@ -259,7 +259,7 @@ namespace PelvoRa.NewStudy.Lacture
 				dr[0] = reader.GetInt64(0);
 				dr[1] = itemCount--;
 				dr[2] = reader.GetString(1);
-				dr[3] = reader.GetString(2);
+				dr[3] = HttpUtility.HtmlEncode(reader.GetString(2));
 				dr[4] = reader.GetInt32(3);
 				dr[5] = reader.GetDateTime(4).ToString("yyyy년 MM월 dd일");
 				DateTime toDay = reader.GetDateTime(4);
@@ -270,7 +270,7 @@ namespace PelvoRa.NewStudy.Lacture
 				//writer편집
 				string email = reader.GetString(5);
 				if (email != null && email != string.Empty)
-					dr[3] = "<a href=\"mailto:" + email + "\">" + dr[3] + "</a>";
+					dr[3] = "<a href=\"mailto:" + HttpUtility.HtmlEncode(email) + "\">" + dr[3] + "</a>";
 
 				//게시물의 들여쓰기를 표시하는 부분.. 답변의 들여쓰기는 Write에서 지정하니 주의요망...
 				string str = "";
@@ -281,6 +281,7 @@ namespace PelvoRa.NewStudy.Lacture
 
 				dt.Rows.Add(dr);
 			}
+			reader.Close();
 			DataView dv = new DataView(dt);
 			
 			return dv;
