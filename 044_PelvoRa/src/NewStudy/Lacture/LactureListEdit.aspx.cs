@@ -33,7 +33,8 @@ namespace PelvoRa.NewStudy.Lacture
 		{
 			// 여기에 사용자 코드를 배치하여 페이지를 초기화합니다.
 			if (!IsPostBack){
-				this.hyplnkCancel.NavigateUrl = Page.Request.UrlReferrer.ToString() ;
+				if (Page.Request.UrlReferrer != null)
+					this.hyplnkCancel.NavigateUrl = Page.Request.UrlReferrer.ToString() ;
 				int moduleID = Convert.ToInt32(Request.Params["moduleId"]);
 
 				Hashtable moduleSettings = PortalSettings.GetModuleSettings(moduleID);
@@ -69,6 +70,7 @@ namespace PelvoRa.NewStudy.Lacture
 							ck.Selected = true;
 						chkboxlstRoles.Items.Add(ck);
 					}
+					sqlDataReaderRoles.Close();
 				}
 				else 
 					tableID = -1;
