@@ -100,6 +100,7 @@ namespace PelvoRa.NewStudy.Lacture
 
 				//set orginal content
 				txtSubject.Text = "[Re]" + reader.GetString(1);
+				reader.Close();
 
 				//enctype
 				Form.Enctype = "multipart/form-data";
@@ -112,6 +113,7 @@ namespace PelvoRa.NewStudy.Lacture
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				avatarReader.Close();
 				rdobtnlstAvatarExp.SelectedIndex = 0;
 
 			}
@@ -174,6 +176,7 @@ namespace PelvoRa.NewStudy.Lacture
 				data.UserID = Page.User.Identity.Name;
 				data.Writer = details["Name"].ToString();
 				data.Email = details["Email"].ToString();
+				details.Close();
 			}
 			else
 			{
@@ -215,7 +218,11 @@ namespace PelvoRa.NewStudy.Lacture
 			
 			BoardLactureDB db = new BoardLactureDB();
 			db.InsertReply(_blInfo.BBSTable, data, Request.Files);
-			Response.Redirect((string)ViewState["before"]);
+			string before = (string)ViewState["before"];
+			if (CommonMethods.IsLocalUrl(before))
+				Response.Redirect(before);
+			else
+				Response.Redirect(GetLink(_blInfo.BBSPageNameList) + "&" + (string)ViewState["genParam"]);
 		}
 		#endregion
 	}
