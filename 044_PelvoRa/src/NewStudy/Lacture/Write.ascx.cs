@@ -72,6 +72,7 @@ namespace PelvoRa.NewStudy.Lacture
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind ();
+				dbr.Close ();
 				rdobtnlstAvatarExp.SelectedIndex = 0;
 			}
 
@@ -152,6 +153,7 @@ namespace PelvoRa.NewStudy.Lacture
 					bblData.UserID = this.Page.User.Identity.Name;
 					bblData.Writer = dbr ["Name"].ToString ();
 					bblData.Email = dbr ["Email"].ToString ();
+					dbr.Close ();
 					bblData.UseAvatar = chkboxUseAvatar.Checked;
 					bblData.AvatarExpression = Convert.ToByte (rdobtnlstAvatarExp.SelectedItem.Value);
 				}
