@@ -41,7 +41,7 @@ namespace PelvoRa.Shop.Admin
 				drpdnlstSelectOption.Items.Insert (0, new ListItem ("--- 선택하세요 ---" , "0"));
 			}
 
-			if (_optionTypeId != -1)
+			if (!IsPostBack && _optionTypeId != -1)
 			{
 				foreach (ListItem li in drpdnlstSelectOption.Items)
 				{
@@ -79,6 +79,8 @@ namespace PelvoRa.Shop.Admin
 
 				dt.Rows.Add (dr);
 			}
+
+			dbr.Close ();
 
 			DataView dv = new DataView (dt);
 			datgrdOptionDef.DataSource = dv;
@@ -247,6 +249,8 @@ namespace PelvoRa.Shop.Admin
 					dt.Rows.Add (dr);
 				}
 
+				dbr.Close ();
+
 				DataView dv = new DataView (dt);
 
 				dv[datgrdOptionDef.SelectedIndex]["Inc3Order"] = (int) dv[datgrdOptionDef.SelectedIndex]["Inc3Order"] - 3;
@@ -294,6 +298,8 @@ namespace PelvoRa.Shop.Admin
 
 					dt.Rows.Add (dr);
 				}
+
+				dbr.Close ();
 
 				DataView dv = new DataView (dt);
 
