@@ -35,7 +35,7 @@ namespace PelvoRa.Shop.Admin
 			{
 				// The referring page is kept so that after a save the user returns to the same
 				// list.
-				ViewState["returnUri"] = Request.UrlReferrer.AbsoluteUri;
+				ViewState["returnUri"] = (Request.UrlReferrer != null) ? Request.UrlReferrer.AbsoluteUri : Request.Url.AbsoluteUri;
 
 				ShopDB db = new ShopDB();
 				drpdnlstBrand.DataSource = db.GetBrandList();
@@ -75,10 +75,12 @@ namespace PelvoRa.Shop.Admin
 			// Price and discount are checked here the same way as in the grid update: not a number
 			// or a discount over 100 stops the save.
 			int tmpDCPercent;
+			int tmpWeight;
 			try
 			{
 				tmpPrice = Convert.ToInt32(txtPrice.Text);
 				tmpDCPercent = Convert.ToInt32(txtDCPercent.Text);
+				tmpWeight = Convert.ToInt32(txtWeight.Text);
 			}
 			catch
 			{
@@ -96,7 +98,7 @@ namespace PelvoRa.Shop.Admin
 			int indexId = CommonMethods.RequestInt(Request.Params["indexId"], -1);
 			ShopDB db = new ShopDB();
 
-			int result = db.AddProduct(indexId, txtName.Text, txtDescription.Text, tmpPrice, tmpDCPercent, chkboxAbsence.Checked, fileImageS.PostedFile, fileImageM.PostedFile, fileImageL.PostedFile, Convert.ToInt32(drpdnlstBrand.SelectedItem.Value), Convert.ToInt32(txtWeight.Text), txtStone.Text);
+			int result = db.AddProduct(indexId, txtName.Text, txtDescription.Text, tmpPrice, tmpDCPercent, chkboxAbsence.Checked, fileImageS.PostedFile, fileImageM.PostedFile, fileImageL.PostedFile, Convert.ToInt32(drpdnlstBrand.SelectedItem.Value), tmpWeight, txtStone.Text);
 
 			switch(result)
 			{
