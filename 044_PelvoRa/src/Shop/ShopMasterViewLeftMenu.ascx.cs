@@ -71,6 +71,7 @@ namespace PelvoRa.Shop
 
 				dt.Rows.Add(dr);
 			}
+			sdr.Close();
 
 			DataView dv = new DataView(dt);
 
@@ -95,6 +96,7 @@ namespace PelvoRa.Shop
 
 				dt.Rows.Add(dr);
 			}
+			sdr.Close();
 
 			DataView dv = new DataView(dt);
 
@@ -138,7 +140,6 @@ namespace PelvoRa.Shop
 				// Header and footer rows carry no data item, so only item rows bind their nested
 				// subcategory repeater.
 				int topId = (int)((DataRowView)e.Item.DataItem)["ID"];
-				SqlDataReader sdr = _db.GetCategoryIndexList(topId);
 					
 				Repeater reptCategoryIndex = (Repeater)e.Item.FindControl("reptCategoryIndex");
 				reptCategoryIndex.DataSource = CreateIndexDataSource(topId);
