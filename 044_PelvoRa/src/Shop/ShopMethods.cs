@@ -531,7 +531,7 @@ namespace PelvoRa.Shop
 
 				ocLit = new System.Web.UI.WebControls.Literal(); ocLit.Text = "&nbsp;"; ocDest.Controls.Add(ocLit);
 				
-				ValPageNo = StartPageNo-1;
+				ValPageNo = StartPageNo-2;
 				ocLit = new System.Web.UI.WebControls.Literal(); ocLit.Text = "["; ocDest.Controls.Add(ocLit);
 				ocHL = new System.Web.UI.WebControls.HyperLink(); ocHL.Text = "<font color=\"red\">◁</font>"; ocHL.NavigateUrl = strUrl + strGrade + strPage + "=" + ValPageNo; ocDest.Controls.Add(ocHL);
 				ocLit = new System.Web.UI.WebControls.Literal(); ocLit.Text = "]"; ocDest.Controls.Add(ocLit);
