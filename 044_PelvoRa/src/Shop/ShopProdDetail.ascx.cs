@@ -51,10 +51,13 @@ namespace PelvoRa.Shop
         lblWeight.Text = dr["Weight"].ToString();
         lblStone.Text = dr["Stone"].ToString();
         imgProduct.ImageUrl = "/Shop/Images/Products/" + ShopMethods.GetImageMNameByIDataRecord(dr);
+        dr.Close();
 
 
-        reptOptions.DataSource = shopDB.GetProductOptList(_prodId);
+        SqlDataReader options = shopDB.GetProductOptList(_prodId);
+        reptOptions.DataSource = options;
         reptOptions.DataBind();
+        options.Close();
 
         for (int i = 1; i <= 20; i++)
           drpdnlstQuantity.Items.Add(new ListItem(i + "개", i.ToString()));
@@ -117,10 +120,12 @@ function AddNewReview(newReview)
         int optionId = (int)((IDataRecord)e.Item.DataItem)["OptionId"];
         ShopDB shopDB = new ShopDB();
         DropDownList drpdnOptionDefList = (DropDownList)e.Item.FindControl("drpdnOptionDefList");
-        drpdnOptionDefList.DataSource = shopDB.GetProductOptionDefList(optionId);
+        SqlDataReader optionDefs = shopDB.GetProductOptionDefList(optionId);
+        drpdnOptionDefList.DataSource = optionDefs;
         drpdnOptionDefList.DataTextField = "Text";
         drpdnOptionDefList.DataValueField = "ID";
         drpdnOptionDefList.DataBind();
+        optionDefs.Close();
       }
     }
     private void lnkbtnWriteReview_Click(object sender, System.EventArgs e)
