@@ -272,7 +272,7 @@ namespace PelvoRa.Shop
 
         int overPosX = (int)(overXY[0]*scaleVal);
         int overPosY = (int)(overXY[1]*scaleVal);
-        gr.TranslateTransform(overPosX, overPosY, MatrixOrder.Prepend);
+        gr.TranslateTransform(overPosX, overPosY, MatrixOrder.Append);
 
         // 알파블랜딩(0 <= alpha=overAlpha/100 <= 1)
         ColorMatrix objColorMatrix = new ColorMatrix();
