@@ -51,7 +51,7 @@ namespace PelvoRa.Templates
 			if (PortalSecurity.IsInRoles(_PortalSettings.ActivePage.AuthorizedRoles) == false)
 			{
 				if ( PortalSecurity.IsInRole("Users") == false )
-					Response.Redirect(GetLink("로그인")+"&ReturnUrl="+Request.RawUrl);
+					Response.Redirect(GetLink("로그인")+"&ReturnUrl="+Request.RawUrl.Replace("&","$"));
 				else
 					Response.Redirect("~/Admin/AccessDenied.aspx");
 			}
