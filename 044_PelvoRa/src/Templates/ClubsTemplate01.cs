@@ -44,6 +44,7 @@ namespace PelvoRa.Templates
 					drpdnlstMyClubs.DataValueField="ClubID";
 					drpdnlstMyClubs.DataTextField="Subject";
 					drpdnlstMyClubs.DataBind();
+					r.Close();
 					// Index 0 is a placeholder, so club entries start at index 1.
 					drpdnlstMyClubs.Items.Insert(0,new ListItem("---- 내가 가입한 클럽 ----",""));
 					// dlIdx1 carries the selected index across the redirect in
