@@ -48,12 +48,19 @@ namespace PelvoRa
 				// 공지사항 정보
 				DocumentDB dDB = new DocumentDB();
 				System.Data.SqlClient.SqlDataReader dataReader = dDB.GetDocumentContent(documentId);
-				dataReader.Read();
+				try
+				{
+					dataReader.Read();
 
-				// 첨부파일에 대한 정보
-				Response.AppendHeader("content-disposition", "filename=" + (string)dataReader["FileName"]);
-				Response.ContentType = (string)dataReader["ContentType"];
-				Response.OutputStream.Write((byte[])dataReader["Content"], 0, (int)dataReader["ContentSize"]);
+					// 첨부파일에 대한 정보
+					Response.AppendHeader("content-disposition", "filename=" + (string)dataReader["FileName"]);
+					Response.ContentType = (string)dataReader["ContentType"];
+					Response.OutputStream.Write((byte[])dataReader["Content"], 0, (int)dataReader["ContentSize"]);
+				}
+				finally
+				{
+					dataReader.Close();
+				}
 				Response.End();
 			}
 		}
