@@ -173,6 +173,7 @@ namespace PelvoRa.WebMail
 					TextBox txtEditFriendUserID				= (TextBox)e.Item.Cells[2].FindControl("txtSelFriendUserID");
 					txtEditFriendUserID.Text					= reader["FriendUserID"].ToString();
 				}
+				reader.Close();
 			}
 		}
 
