@@ -135,9 +135,9 @@ namespace PelvoRa.WebMail
 				dataRow[2]=((bool)rowCollection[i]["FileAttach"])? "attach.gif":"attach-blink.gif";
 
 				if ((bool)rowCollection[i]["Viewed"]==false)
-					dataRow[3] = "<b>" + rowCollection[i]["Subject"].ToString() + "</b>";
+					dataRow[3] = "<b>" + Server.HtmlEncode(rowCollection[i]["Subject"].ToString()) + "</b>";
 				else
-					dataRow[3] = rowCollection[i]["Subject"].ToString();
+					dataRow[3] = Server.HtmlEncode(rowCollection[i]["Subject"].ToString());
 
 
 				string from=rowCollection[i]["From"].ToString();
@@ -219,11 +219,11 @@ namespace PelvoRa.WebMail
 				SqlDataReader reader = mailDB.GetMailContent(id);
 				if (reader.Read())
 				{
-					lblSubject.Text=(string)reader["Subject"];
+					lblSubject.Text=Server.HtmlEncode((string)reader["Subject"]);
 					string from=(string)reader["From"];
 
 					hyplnkFrom.Text= Server.HtmlEncode(from);
-					hyplnkFrom.NavigateUrl=GetLink("메일쓰기") + "&mode=send&to=" + Server.UrlEncode(hyplnkFrom.Text);
+					hyplnkFrom.NavigateUrl=GetLink("메일쓰기") + "&mode=send&to=" + Server.UrlEncode(from);
 				
 					string name=string.Empty;
 					int index=from.IndexOf("<");
@@ -237,10 +237,10 @@ namespace PelvoRa.WebMail
 
 					string htmlContent = (string)reader["HtmlBody"];
 					if (htmlContent.Trim()==string.Empty)
-						htmlContent=((string)reader["TextBody"]).Replace("\n","<br>");
+						htmlContent=Server.HtmlEncode((string)reader["TextBody"]).Replace("\n","<br>");
 					lblContent.Text=htmlContent;
 
-					lblTo.Text=((string)reader["To"]).Replace(";",",");
+					lblTo.Text=Server.HtmlEncode(((string)reader["To"]).Replace(";",","));
 				}
 				mailDB.UserMailViewed(id);
 			
@@ -265,6 +265,7 @@ namespace PelvoRa.WebMail
 
 				repeatFiles.DataSource=new DataView(fileTable);
 				repeatFiles.DataBind();
+				reader.Close();
 
 			}
 
@@ -332,8 +333,8 @@ namespace PelvoRa.WebMail
 
 		private void btnReplyMail_ServerClick(object sender, System.EventArgs e)
 		{
-			string subject=Server.UrlEncode(lblSubject.Text);
-			string toAddress=Server.UrlEncode(hyplnkFrom.Text);
+			string subject=Server.UrlEncode(Server.HtmlDecode(lblSubject.Text));
+			string toAddress=Server.UrlEncode(Server.HtmlDecode(hyplnkFrom.Text));
 			Response.Redirect(GetLink("메일쓰기") + "&mode=reply&to=" + toAddress + "&subject=" + subject);
 		}
 
