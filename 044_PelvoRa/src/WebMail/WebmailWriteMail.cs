@@ -58,6 +58,7 @@ namespace PelvoRa.WebMail
 				rdobtnlstAvatarExp.DataTextField = "Description";
 				rdobtnlstAvatarExp.DataValueField = "ID";
 				rdobtnlstAvatarExp.DataBind();
+				dr.Close();
 
 				//주소록을 드롭다운 리스트에 바인드
 				PelvoRa.Components.WebmailDB webmailMgr = new PelvoRa.Components.WebmailDB();
@@ -370,7 +371,7 @@ namespace PelvoRa.WebMail
 					{
 						try
 						{
-							currAttachSize += Convert.ToInt32(li.Value);
+							currAttachSize += Convert.ToInt32(GetFileSize(li.Value));
 						}
 						catch
 						{
