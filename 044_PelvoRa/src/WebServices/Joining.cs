@@ -60,10 +60,11 @@ namespace PelvoRa.WebServices
 
 			System.Collections.ArrayList retVal = new ArrayList();
 
-			SqlDataReader reader = joining.GetZipAddress(dongName);
-
-			while(reader.Read())
-				retVal.Add(reader.GetString(0) + "$" + reader.GetString(1));
+			using(SqlDataReader reader = joining.GetZipAddress(dongName))
+			{
+				while(reader.Read())
+					retVal.Add(reader.GetString(0) + "$" + reader.GetString(1));
+			}
 
 			return (string[])retVal.ToArray(typeof(string));	
 		}
