@@ -56,6 +56,7 @@ function MyValidationSummaryOnSubmit() {
 			if(DetermineRenderUplevel() && !Page.IsClientScriptBlockRegistered("MyValidationSummryScript")) 
 			{
 				Page.RegisterClientScriptBlock("MyValidationSummryScript", this.MyValidationSummryScript); 
+				Page.RegisterOnSubmitStatement("MyValidationSummryScript", "MyValidationSummaryOnSubmit();");
 			}
 		}
 
