@@ -322,7 +322,7 @@ namespace MyWebLibs.ServerControls
 				_pagerFirst1.Attributes["href"] = Page.GetPostBackClientHyperlink(this, "first");
 				// With no First definition in the skin, the link keeps the plain text "First".
 				if (s1 != null)
-					_pagerFirst1.InnerText = s1;
+					_pagerFirst1.InnerHtml = s1;
 			}
 			if (_enablePager2)
 			{
@@ -330,7 +330,7 @@ namespace MyWebLibs.ServerControls
 				_pagerFirst2.InnerText = "First";
 				_pagerFirst2.Attributes["href"] = Page.GetPostBackClientHyperlink(this, "first");
 				if (s1 != null)
-					_pagerFirst2.InnerText = s1;
+					_pagerFirst2.InnerHtml = s1;
 			}
 
 			//Last 버튼
@@ -852,7 +852,7 @@ namespace MyWebLibs.ServerControls
 		private ArrayList _pagerPageList2 = new ArrayList();
 		private Control _pagerPrev2 = null;
 		private Control _pagerNext2 = null;
-		private string _pagerPageButtonDef = null;
+		private string _pagerPageButtonDef = PAGE_BUTTON;
 		private string _pagerSelectedPageButtonPront = null;
 		private string _pagerSelectedPageButtonBack = null;
 		/// <summary>
