@@ -28,7 +28,10 @@ namespace PelvoRa.Clubs {
 			ClubsDB objClub = new ClubsDB();
 			SqlDataReader sdrClubUserInfo =
 				objClub.GetClubUserInfo(clubId, userId);
-			sdrClubUserInfo.Read();
+			if(!sdrClubUserInfo.Read()) {
+				sdrClubUserInfo.Close();
+				return;
+			}
 
 			// 읽어오는 값 씌우기:
 			lblName.Text = HttpUtility.HtmlEncode(sdrClubUserInfo["Name"].ToString());
