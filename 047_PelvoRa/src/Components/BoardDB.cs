@@ -122,9 +122,9 @@ namespace PelvoRa.Components
 			catch (Exception ex)
 			{
 				string strErrMsg = ex.Message;
-				// A failure is rolled back and not rethrown, so the caller sees only the returned
-				// code, or an exception if no return value was set.
+				// A failure is rolled back and rethrown to the caller.
 				tran.Rollback();
+				throw;
 			}
 			finally
 			{
@@ -277,9 +277,10 @@ namespace PelvoRa.Components
 			catch (Exception ex)
 			{
 				string strErrMsg = ex.Message;
-				// Errors are swallowed after rollback; the caller gets no sign that the edit
+				// Errors are rethrown after rollback, so the caller knows that the edit
 				// failed.
 				tran.Rollback();
+				throw;
 			}
 			finally  
 			{
@@ -389,9 +390,9 @@ namespace PelvoRa.Components
 			catch (Exception ex)
 			{
 				string strErrMsg = ex.Message;
-				// On failure the exception is swallowed, and the value returned below may be
-				// unset.
+				// On failure the work is rolled back and the exception is rethrown.
 				tran.Rollback();
+				throw;
 			}
 			finally 
 			{
@@ -496,9 +497,10 @@ namespace PelvoRa.Components
 			catch (Exception ex)
 			{
 				string strErrMsg = ex.Message;
-				// Errors are swallowed after rollback; the caller cannot tell that the post was
+				// Errors are rethrown after rollback, so the caller can tell that the post was
 				// not saved.
 				tran.Rollback();
+				throw;
 			}
 			finally
 			{
