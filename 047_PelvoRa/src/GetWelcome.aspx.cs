@@ -12,17 +12,23 @@ namespace PelvoRa
 			string userName = CommonMethods.RequestStr(Request.Params["userName"],"");	
 			try
 			{
-				Bitmap originalImg = new Bitmap(Page.MapPath("/Home/Welcome.gif"));				
-				Bitmap printImg = new Bitmap(originalImg.Size.Width,originalImg.Size.Height);
-				Graphics gr = Graphics.FromImage(printImg);
-				gr.DrawImageUnscaled(originalImg, 0, 0, originalImg.Size.Width, originalImg.Size.Height);
-				gr.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit;				
-				gr.RotateTransform(-20);
-				gr.DrawString(userName, new Font("궁서", 12, FontStyle.Bold), new SolidBrush(Color.FromArgb(214, 209, 154)), 46, 62, new StringFormat());				
-				gr.ResetTransform();
-				gr.RotateTransform(12);
-				gr.DrawString(userName, new Font("궁서", 12, FontStyle.Bold), new SolidBrush(Color.FromArgb(128, 117, 0)), 68, 8, new StringFormat());
-				printImg.Save(this.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif);
+				using (Bitmap originalImg = new Bitmap(Page.MapPath("/Home/Welcome.gif")))
+				using (Bitmap printImg = new Bitmap(originalImg.Size.Width,originalImg.Size.Height))
+				using (Graphics gr = Graphics.FromImage(printImg))
+				using (Font font = new Font("궁서", 12, FontStyle.Bold))
+				using (SolidBrush brush1 = new SolidBrush(Color.FromArgb(214, 209, 154)))
+				using (SolidBrush brush2 = new SolidBrush(Color.FromArgb(128, 117, 0)))
+				using (StringFormat format = new StringFormat())
+				{
+					gr.DrawImageUnscaled(originalImg, 0, 0, originalImg.Size.Width, originalImg.Size.Height);
+					gr.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit;
+					gr.RotateTransform(-20);
+					gr.DrawString(userName, font, brush1, 46, 62, format);
+					gr.ResetTransform();
+					gr.RotateTransform(12);
+					gr.DrawString(userName, font, brush2, 68, 8, format);
+					printImg.Save(this.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif);
+				}
 			}
 			catch(Exception)
 			{
