@@ -17,6 +17,9 @@ namespace QuavoTo.CDO_Exam
     /// </summary>
     public class CdoGetDropDirectory : System.Web.UI.Page
     {
+        static readonly string[] ServerFileTypes = { ".aspx", ".asmx", ".ashx", ".asax", ".ascx", ".axd", ".asp", ".asa", ".config",
+            ".master", ".svc", ".rem", ".soap", ".cshtml", ".vbhtml", ".shtml", ".shtm", ".stm", ".cer" };
+
         #region ● 폼 디자이너에서 생성한 코드
 
 
@@ -58,7 +61,9 @@ namespace QuavoTo.CDO_Exam
                     attachfolder = MapPath(attachfolder);
                     
                     // 추출한 첨부파일 스트림을 파일로 저장합니다.
-                    filestm.SaveToFile(attachfolder + Path.GetFileName(item.FileName), SaveOptionsEnum.adSaveCreateOverWrite);
+                    // 서버가 실행하는 형식의 파일은 저장하지 않습니다.
+                    if (Array.IndexOf(ServerFileTypes, Path.GetExtension(item.FileName.TrimEnd('.', ' ')).ToLower()) < 0)
+                        filestm.SaveToFile(attachfolder + Path.GetFileName(item.FileName), SaveOptionsEnum.adSaveCreateOverWrite);
                     
                     // 파일 정보 표시
                     Response.Write("<b>첨부 파일 저장 : </b>" + Server.HtmlEncode(item.FileName) + " (" + filestm.Size + ")<br>");
