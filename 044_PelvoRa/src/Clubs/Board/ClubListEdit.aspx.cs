@@ -36,7 +36,8 @@ namespace PelvoRa.Clubs.Board
 		{
 			if(!IsPostBack)
 			{
-				hyplnkCancel.NavigateUrl = Request.UrlReferrer.ToString();
+				if (Request.UrlReferrer != null)
+					hyplnkCancel.NavigateUrl = Request.UrlReferrer.ToString();
 
 				int moduleId = Convert.ToInt32(Request.Params["moduleId"]);
 				int tableId = CommonMethods.RequestInt(Request.Params["TableId"],-1);
