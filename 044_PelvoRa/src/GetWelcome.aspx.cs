@@ -19,17 +19,23 @@ namespace PelvoRa
 			string strUserName = MyWebLibs.Utilities.CommonMethods.RequestStr(Request.Params["userName"],"");
 			try
 			{
-				Bitmap bmp		= new Bitmap(Page.MapPath("/Home/Welcome.gif"));
-				Bitmap bmpCopy	= new Bitmap(bmp.Size.Width,bmp.Size.Height);
-				Graphics graph	= Graphics.FromImage(bmpCopy);
-				graph.DrawImageUnscaled(bmp, 0, 0, bmp.Size.Width, bmp.Size.Height);
-				graph.TextRenderingHint = TextRenderingHint.AntiAlias;
-				graph.RotateTransform(-20);
-				graph.DrawString(strUserName,new Font("궁서",12,FontStyle.Bold), new SolidBrush(Color.FromArgb(214, 209, 154)),46,62,new StringFormat());
-				graph.ResetTransform();
-				graph.RotateTransform(12);
-				graph.DrawString(strUserName,new Font("궁서",12,FontStyle.Bold), new SolidBrush(Color.FromArgb(128, 117, 0)),68,8,new StringFormat());
-				bmpCopy.Save(Response.OutputStream,ImageFormat.Gif);
+				using (Bitmap bmp		= new Bitmap(Page.MapPath("/Home/Welcome.gif")))
+				using (Bitmap bmpCopy	= new Bitmap(bmp.Size.Width,bmp.Size.Height))
+				using (Graphics graph	= Graphics.FromImage(bmpCopy))
+				using (Font font		= new Font("궁서",12,FontStyle.Bold))
+				using (SolidBrush brush1	= new SolidBrush(Color.FromArgb(214, 209, 154)))
+				using (SolidBrush brush2	= new SolidBrush(Color.FromArgb(128, 117, 0)))
+				using (StringFormat format	= new StringFormat())
+				{
+					graph.DrawImageUnscaled(bmp, 0, 0, bmp.Size.Width, bmp.Size.Height);
+					graph.TextRenderingHint = TextRenderingHint.AntiAlias;
+					graph.RotateTransform(-20);
+					graph.DrawString(strUserName,font,brush1,46,62,format);
+					graph.ResetTransform();
+					graph.RotateTransform(12);
+					graph.DrawString(strUserName,font,brush2,68,8,format);
+					bmpCopy.Save(Response.OutputStream,ImageFormat.Gif);
+				}
 			}
 			catch(Exception ex)
 			{
