@@ -44,7 +44,7 @@ namespace Chapter04.Ex06
 			}
 			catch(ArgumentException)
 			{
-				Label1.Text = "잘못된 정규식 패턴입니다.";
+				Label1.Text = "올바르지 않은 정규식 패턴입니다.";
 				return;
 			}
 			MatchCollection mc = r.Matches(txtString.Text);
