@@ -60,20 +60,22 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Ex05_TellsMatchFromNoMatch_AndAsksForAMissingPattern()
+        public void Ex05_TellsMatchFromNoMatch_AsksForAMissingPattern_AndRefusesAWrongOne()
         {
             Assert.Contains("정규식 패턴과 일치하는 문자열입니다.", Check("Ex05/Chap04_Ex05.aspx", @"\d+", "abc 123"));
             Assert.Contains("정규식 패턴과 일치하지안는 문자열입니다.", Check("Ex05/Chap04_Ex05.aspx", @"^\d+$", "abc"));
             Assert.Contains("정규식을 입력하세요.", Check("Ex05/Chap04_Ex05.aspx", "", "abc"));
+            Assert.Contains("올바르지 않은 정규식 패턴입니다.", Check("Ex05/Chap04_Ex05.aspx", "(abc", "abc"));
         }
 
         [Fact]
-        public void Ex06_ListsEveryMatchTwice_OrNone()
+        public void Ex06_ListsEveryMatchTwice_OrNone_AndRefusesAWrongPattern()
         {
             string page = Check("Ex06/Chap04_Ex06.aspx", @"\d+", "abc 123 de 45");
             Assert.Equal(2, Regex.Matches(page, "위치:4&nbsp;&nbsp;&nbsp;검색된문자열:123<br>").Count);
             Assert.Equal(2, Regex.Matches(page, "위치:11&nbsp;&nbsp;&nbsp;검색된문자열:45<br>").Count);
             Assert.Contains("정규식 패턴과 일치하지안는 문자열입니다.", Check("Ex06/Chap04_Ex06.aspx", "x", "abc"));
+            Assert.Contains("올바르지 않은 정규식 패턴입니다.", Check("Ex06/Chap04_Ex06.aspx", "(abc", "abc"));
         }
 
         [Fact]
