@@ -124,21 +124,30 @@ namespace Enterprise.Tests
                 page = Click(browser, url, page, @"DataGrid2\$ctl\d+\$ctl01(?=&#39;,&#39;&#39;\)"">삭제</a></td><td>\d+</td><td>2</td><td>" + changed + "<)");
                 Assert.DoesNotContain(changed, Grid(page, "DataGrid2"));
                 Assert.DoesNotContain(changed, ChildrenOfParent2(url));
+
+                // Inserted after the deleted row, the new row gets an id past the grid's highest; it is deleted by that id.
+                page = Web.PostBack(browser, url, page,
+                    new Dictionary<string, string> { { "txtNewValue", text }, { "btnInsert", "추가" } });
+                page = Click(browser, url, page, @"DataGrid2\$ctl\d+\$ctl01(?=&#39;,&#39;&#39;\)"">삭제</a></td><td>\d+</td><td>2</td><td>" + text + "<)");
+                Assert.DoesNotContain(text, ChildrenOfParent2(url));
             }
         }
 
-        [Fact]
-        public void Ex05_InsertWithoutASelectedParentFailsAndStoresNothing()
+        [Theory]
+        [InlineData("Ex05")]
+        [InlineData("Ex07")]
+        [InlineData("Ex08")]
+        public void InsertWithoutASelectedParent_StoresNothing(string ex)
         {
-            string text = "Ex05 " + Guid.NewGuid().ToString("N").Substring(0, 8);
+            string text = ex + " " + Guid.NewGuid().ToString("N").Substring(0, 8);
             using (var browser = Web.Browser())
             {
-                string url = Part + "Ex05/Chap18_Ex05.aspx";
+                string url = Part + ex + "/Chap18_" + ex + ".aspx";
                 var form = Web.Hidden(Web.Open(browser, url));
                 form["txtNewValue"] = text;
                 form["btnInsert"] = "추가";
                 HttpResponseMessage response = browser.PostAsync(url, new FormUrlEncodedContent(form)).Result;
-                Assert.False(response.IsSuccessStatusCode);
+                Assert.True(response.IsSuccessStatusCode);
             }
             Assert.DoesNotContain(text, Web.Get(Part + "Ex03/Chap18_Ex03.aspx"));
         }
