@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.Net.Http;
 using System.Net.Http.Headers;
@@ -184,7 +185,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Ex99Cookie_SetsTheCookiesAndASession_OnEveryVisit()
+        public void Ex99Cookie_SetsTheCookiesAndASession_AndDeletesCookieA_OnEveryVisit()
         {
             using (var browser = Web.Browser())
             {
@@ -194,6 +195,8 @@ namespace Enterprise.Tests
                     Assert.True(response.IsSuccessStatusCode);
                     string cookies = string.Join("\n", response.Headers.GetValues("Set-Cookie"));
                     Assert.Contains("cookie_a=; path=/", cookies);
+                    // cookie_a is deleted again: it expires in the past.
+                    Assert.True(DateTime.Parse(Regex.Match(cookies, "cookie_a=; path=/; expires=([^\n]*)").Groups[1].Value) < DateTime.Now);
                     Assert.Contains("cookie_b=cookie_b Value", cookies);
                     Assert.Contains("multi_cookie_b=mc_ba=multi_cookie_b Sub a&mc_bb=multi_cookie_b Sub b", cookies);
                     if (visit == 0)
