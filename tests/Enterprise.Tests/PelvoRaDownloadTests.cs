@@ -67,6 +67,9 @@ namespace Enterprise.Tests
             // The page size chosen (10) stays.
             search("-1", "w" + tag);
             Assert.Equal(ids, Ids(guest));
+            // Coming back to the list with the search in its address (as an upload's links do) shows that search.
+            guest.Get(List + "&ppr=1&category=4&sort=3&word=w" + tag);
+            Assert.Equal(ids, Ids(guest));
 
             member.Get(List);
             foreach (int id in ids.Reverse()) Delete(member, id);
@@ -83,7 +86,7 @@ namespace Enterprise.Tests
             guest.Get(List);
             string item = Item(guest, id);
             Assert.Contains("<b>u" + tag + "</b>", item);
-            Assert.Contains("첫 줄<br><b>둘째</b>", item);
+            Assert.Contains("첫 줄<br>&lt;b&gt;둘째&lt;/b&gt;", item);
             Assert.Contains("회원 |", item);
             Assert.Contains("VB.NET | 고급자 | <img src='/NewStudy/images/Rate0.gif'", item);
             Assert.Contains("내려받기 0", item);
