@@ -71,7 +71,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Joining_RefusesATakenIDOrResidentNumber_AndAWrongCheckDigit()
+        public void Joining_RefusesATakenIDOrResidentNumber_AWrongCheckDigit_AndADayTheMonthLacks()
         {
             var random = new Random();
             string[] joomin = Joomin(random);
@@ -87,6 +87,13 @@ namespace Enterprise.Tests
             browser.Get(JoinPage);
             joomin[1] = joomin[1].Substring(0, 6) + (joomin[1][6] - '0' + 1) % 10;
             browser.Post(JoinForm("t" + random.Next(1000000, 9999999), joomin));
+            Assert.Contains("alert('입력하신 정보가 올바르지 않습니다..')", browser.Body);
+
+            browser.Get(JoinPage);
+            var february30 = JoinForm("t" + random.Next(1000000, 9999999), Joomin(random));
+            february30["drpdnlstMonth"] = "2";
+            february30["drpdnlstDay"] = "30";
+            browser.Post(february30);
             Assert.Contains("alert('입력하신 정보가 올바르지 않습니다..')", browser.Body);
         }
 

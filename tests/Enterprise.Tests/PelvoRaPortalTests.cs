@@ -111,6 +111,11 @@ namespace Enterprise.Tests
             guest.Get(guest.Location);
             Assert.Equal(HttpStatusCode.OK, guest.Status);
             Assert.Contains("class=\"MyPageTemplate01\"", guest.Body);
+
+            // The administrators' page (AdminTemplate01) keeps the whole address too.
+            guest = new Client();
+            guest.Get("/DesktopDefault.aspx?pageid=80&x=1");
+            Assert.Equal(LoginPage + "&ReturnUrl=/DesktopDefault.aspx?pageid=80$x=1", guest.Location);
         }
 
         [Fact]
