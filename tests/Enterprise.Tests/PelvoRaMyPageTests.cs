@@ -210,6 +210,8 @@ namespace Enterprise.Tests
             Assert.Contains("기본 몸 (위치 30, 분류 1, 0원)", admin.Body);
 
             // Add: the new item at 머리장식 (80), depending on 머리 (40), front image at layer 3, back image at layer 2.
+            admin.Get("/Avatar/EditModules/WriteItem.aspx");
+            Assert.Equal(HttpStatusCode.OK, admin.Status);   // opened without a referrer, as from a bookmark
             admin.Get("/Avatar/EditModules/WriteItem.aspx", AdminList);
             Assert.Contains("enctype=\"multipart/form-data\"", admin.Body);
             admin.Post(new Dictionary<string, string> { ["txtItemName"] = name, ["drpdnlstPosition"] = "80", ["drpdnlstCategory"] = "4",

@@ -196,7 +196,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void WriteProduct_RefusesABadPriceAndAnImageThatIsNoJpeg()
+        public void WriteProduct_RefusesABadPriceOrWeightAndAnImageThatIsNoJpeg()
         {
             var admin = new Client().SignIn("admin");
             string name = "x" + Tag();
@@ -205,7 +205,15 @@ namespace Enterprise.Tests
             admin.Post(form);
             Assert.Contains("alert('입력하신 가격정보가 올바르지 안습니다.');", admin.Body);
 
+            // Opened without a referrer (from a bookmark), and with no weight.
             form["txtPrice"] = "50000";
+            form["txtWeight"] = "";
+            admin.Get("/Shop/Admin/WriteProduct.aspx?bypass=true&indexId=3&topId=1");
+            Assert.Equal(HttpStatusCode.OK, admin.Status);
+            admin.Post(form);
+            Assert.Contains("alert('입력하신 가격정보가 올바르지 안습니다.');", admin.Body);
+
+            form["txtWeight"] = "1";
             form["txtDCPercent"] = "101";
             admin.Get("/Shop/Admin/WriteProduct.aspx?bypass=true&indexId=3&topId=1", Manage);
             admin.Post(form);
@@ -243,6 +251,12 @@ namespace Enterprise.Tests
             admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("선택", 1) });
             admin.Post(new Dictionary<string, string> { ["__EVENTTARGET"] = admin.LinkText("삭제") });
             Assert.Equal(new[] { "기본 포장", "선물 포장" }, values());
+
+            // Opened with an option in its address, another option is still picked.
+            admin.Get("/Shop/Admin/ProductOptionManageForm.aspx?optId=2");
+            admin.Post(new Dictionary<string, string> { ["drpdnlstSelectOption"] = "1", ["__EVENTTARGET"] = "drpdnlstSelectOption" });
+            Assert.Equal(HttpStatusCode.OK, admin.Status);
+            Assert.Contains("<option selected=\"selected\" value=\"1\">", admin.Body);
         }
 
         [Fact]
