@@ -167,7 +167,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Edit_KeepsOrReplacesTheFiles_AndTheAvatarExpression()
+        public void Edit_KeepsOrReplacesTheFiles_AndTheAvatarExpression_AndCountsTheFilesLeft()
         {
             string subject = "e" + Tag();
             var post = club.Write(3, subject, "처음", "0", new Dictionary<string, (string, byte[])> { ["File1"] = ("a.txt", new byte[] { 97 }) }, "3");
@@ -179,7 +179,7 @@ namespace Enterprise.Tests
                 admin.Get(admin.Location);
                 Assert.Contains("value=\"3\" checked=\"checked\"", admin.Body);
                 admin.Post(new Dictionary<string, string> { [admin.Name("txtSubject")] = subject + "!", [admin.Name("chkBox")] = keep ? "on" : null,
-                    [admin.Name("btnWriteAndBefore")] = "x" }, new Dictionary<string, (string, byte[])> { ["File1"] = (file, new byte[] { 98 }) });
+                    [admin.Name("btnWriteAndBefore")] = "x" }, file == null ? null : new Dictionary<string, (string, byte[])> { ["File1"] = (file, new byte[] { 98 }) });
                 Assert.Equal(club.Content(3) + "&group0=" + post.Mid + ":" + post.Pid, admin.Location);
                 return admin.Get(admin.Location);
             };
@@ -191,6 +191,9 @@ namespace Enterprise.Tests
             Assert.DoesNotContain("a.txt", replaced);
             Assert.DoesNotContain("b.txt", replaced);
             Assert.Contains(">c.txt(1)</a>", replaced);
+            // Replaced by no file, the post has none, and the list shows no file mark.
+            edit(false, null);
+            Assert.DoesNotContain("file.gif", Regex.Match(admin.Get(club.List(3)), Regex.Escape(subject) + "!<.*?</tr>", RegexOptions.Singleline).Value);
         }
 
         [Fact]

@@ -241,7 +241,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void ClubManagement_SavesSettingsAndBoards_KeepsFiles_AndRemovesTheClub()
+        public void ClubManagement_SavesSettingsAndBoards_KeepsFilesAndTheLogo_AndRemovesTheClub()
         {
             var admin = new Client().SignIn("admin");
             string name;
@@ -262,6 +262,9 @@ namespace Enterprise.Tests
             admin.Post(Form("lstboxClubFiles", Regex.Match(admin.Body, "<option value=\"([^\"]*)\">logo.txt").Groups[1].Value, "btnFileDelete", "지우기"));
             Assert.DoesNotContain("logo.txt", admin.Body);
             Assert.False(File.Exists(file));
+            // A file named ClubLogo.jpg is the logo on the club's home page.
+            admin.Post(Form("btnFileUpload", "올리기"), new Dictionary<string, (string, byte[])> { ["fileForUpload"] = ("ClubLogo.jpg", new byte[] { 1 }) });
+            Assert.Contains("<img src='/Clubs/ClubsDir/clubId_" + clubId + "/ClubLogo.jpg'>", admin.Get("/DesktopDefault.aspx?pageid=33&clubId=" + clubId));
 
             RemoveClub(admin, clubId);
             Assert.False(Directory.Exists(Path.GetDirectoryName(file)));

@@ -147,7 +147,7 @@ namespace Enterprise.Tests
         }
 
         [Fact]
-        public void Edit_KeepsOrDeletesTheOldFiles_AndOnlyTheWriterMayEdit()
+        public void Edit_KeepsOrDeletesTheOldFiles_CountsTheFilesLeft_AndOnlyTheWriterMayEdit()
         {
             var member = new Client().SignIn("member");
             string subject = "e" + Tag();
@@ -158,7 +158,7 @@ namespace Enterprise.Tests
                 member.Press("btnEdit");
                 member.Get(member.Location);
                 member.Post(new Dictionary<string, string> { [member.Name("txtSubject")] = subject + "!", [member.Name("chkBox")] = keep ? "on" : null,
-                    [member.Name("btnWriteAndBefore")] = "x" }, new Dictionary<string, (string, byte[])> { [member.Name("File1")] = (file, new byte[] { 98 }) });
+                    [member.Name("btnWriteAndBefore")] = "x" }, file == null ? null : new Dictionary<string, (string, byte[])> { [member.Name("File1")] = (file, new byte[] { 98 }) });
                 Assert.Equal(Content + "&group0=" + post.Group + ":" + post.Id, member.Location);
                 return member.Get(member.Location);
             };
@@ -170,6 +170,9 @@ namespace Enterprise.Tests
             Assert.DoesNotContain("a.txt", replaced);
             Assert.DoesNotContain("b.txt", replaced);
             Assert.Contains(">c.txt(1)</a>", replaced);
+            // Replaced by no file, the post has none, and the list shows no file mark.
+            edit(false, null);
+            Assert.DoesNotContain("file.gif", Regex.Match(member.Get(List), Regex.Escape(subject) + "!<.*?</tr>", RegexOptions.Singleline).Value);
 
             // Another writer's post: the edit button is off, and the edit page sends the member back.
             var admins = Write(new Client().SignIn("admin"), "x" + Tag(), "관리자 글");
