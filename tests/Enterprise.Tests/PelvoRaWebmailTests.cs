@@ -214,7 +214,7 @@ namespace Enterprise.Tests
             Assert.Contains(">회원<", admin.Body);
         }
         [Fact]
-        public void OverTheQuota_AttachingIsRefused_AndTheSentCopyIsNotKept_ButTheMailGoes()
+        public void OverTheQuota_AttachingIsRefused_AndTheSentCopyIsNotKept_ButTheMailGoes_AttachmentsThatFitAreTaken()
         {
             // A user of their own, joined through the site, whose inbox a 14.5 MB attachment (19.8 MB as mail) fills to 300 KB
             // short of MailLimitSize (20 MB).
@@ -234,6 +234,11 @@ namespace Enterprise.Tests
             user.Get(Write);
             user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, new Dictionary<string, (string, byte[])> { ["fileAttach"] = ("a.bin", new byte[300 * 1024]) });
             Assert.Equal("할당된 사용량을 초과하였습니다.", user.Alert);
+            // Two attachments that fit in the space left together are both taken.
+            user.Get(Write);
+            foreach (string name in new[] { "a.bin", "b.bin" })
+                user.Post(new Dictionary<string, string> { ["btnFileAttach"] = "붙이기" }, new Dictionary<string, (string, byte[])> { ["fileAttach"] = (name, new byte[40 * 1024]) });
+            Assert.Contains(">b.bin</option>", user.Body);
             user.Get(Write);
             user.Post(new Dictionary<string, string> { ["txtTo"] = "kim@mail.example", ["txtSubject"] = "quota " + id, ["txtMessage"] = new string('m', 300 * 1024),
                 ["chkboxSaveSentBox"] = "on", ["btnSend"] = "보내기" });
