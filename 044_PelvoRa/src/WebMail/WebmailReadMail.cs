@@ -111,9 +111,9 @@ namespace PelvoRa.WebMail
 			DataRowCollection rowCollection=dataSet.Tables[0].Rows;
 			int rowCount=rowCollection.Count;
 
-			int pageGoodSize=datgrdMailList.PageSize;
+			int pageSize=datgrdMailList.PageSize;
 			int currentPage=datgrdMailList.CurrentPageIndex;
-			while (pageGoodSize*currentPage >= rowCount)
+			while (pageSize*currentPage >= rowCount)
 			{
 				currentPage--;
 			}
@@ -122,9 +122,9 @@ namespace PelvoRa.WebMail
 			datgrdMailList.CurrentPageIndex=currentPage;
 			datgrdMailList.VirtualItemCount=rowCount;
 
-			int cnt=rowCount - pageGoodSize*currentPage;
-			int start = currentPage*pageGoodSize;
-			int end = (start + pageGoodSize) <= rowCount ? (start + pageGoodSize) : rowCount;
+			int cnt=rowCount - pageSize*currentPage;
+			int start = currentPage*pageSize;
+			int end = (start + pageSize) <= rowCount ? (start + pageSize) : rowCount;
 
 
 			for(int i=start; i < end; i++)

@@ -251,18 +251,18 @@ namespace MyWebLibs.Daltavan
 				int overPosX = (int)(overXY[0] * imgScaleRatio);
 				int overPosY = (int)(overXY[1] * imgScaleRatio);
 				g.TranslateTransform(overPosX, overPosY, Drawing2D.MatrixOrder.Append);
-				ColorMatrix cmapp		= new ColorMatrix();
-				cmapp.Matrix00			= 1.0f; cmapp.Matrix11			= 1.0f;	cmapp.Matrix22			= 1.0f;
+				ColorMatrix cmatrix		= new ColorMatrix();
+				cmatrix.Matrix00			= 1.0f; cmatrix.Matrix11			= 1.0f;	cmatrix.Matrix22			= 1.0f;
 				// Alpha percent becomes the alpha multiplier, so 100 keeps the overlay as is and 0
 				// hides it.
-				cmapp.Matrix33			= (Single)overAlpha/100;
-				cmapp.Matrix44			= 1.0f;
-				ImageAttributes iappot	= new ImageAttributes();
-				iappot.SetColorMatrix(cmapp);
+				cmatrix.Matrix33			= (Single)overAlpha/100;
+				cmatrix.Matrix44			= 1.0f;
+				ImageAttributes ia	= new ImageAttributes();
+				ia.SetColorMatrix(cmatrix);
 				Color temporaryColorKey = Color.FromArgb(255, 255, 255);
 				Color colorToBeTransparent = Color.FromArgb(255, 255, 255);
 				// Pure white pixels of the overlay are keyed out as transparent.
-				iappot.SetColorKey(temporaryColorKey,colorToBeTransparent);
+				ia.SetColorKey(temporaryColorKey,colorToBeTransparent);
 				
 				// Rotation is prepended, so it turns about the overlay's own origin before the
 				// offset is applied.
@@ -270,7 +270,7 @@ namespace MyWebLibs.Daltavan
 				g.CompositingMode = Drawing2D.CompositingMode.SourceOver;
 				Rectangle overRect = new Rectangle(0,0, overImage.Width, overImage.Height);
 				
-				g.DrawImage(overImage, overRect, 0,0, overImage.Width, overImage.Height, GraphicsUnit.Pixel, iappot);
+				g.DrawImage(overImage, overRect, 0,0, overImage.Width, overImage.Height, GraphicsUnit.Pixel, ia);
 				
 					/**overImage WorkEnd**/
 					/**append string   WorkBegin**/
@@ -326,10 +326,10 @@ namespace MyWebLibs.Daltavan
 					g.RotateTransform((float)stringRotate);
 					// Reuses the colour matrix and white key, so white caption pixels also drop
 					// out.
-					cmapp.Matrix33	= (Single)stringAlpha/100;
-					iappot.SetColorMatrix(cmapp);
+					cmatrix.Matrix33	= (Single)stringAlpha/100;
+					ia.SetColorMatrix(cmatrix);
 					overRect		= new Rectangle(0,0, stringBitmap.Width, stringBitmap.Height);
-					g.DrawImage(stringBitmap, overRect, 0,0, stringBitmap.Width, stringBitmap.Height, GraphicsUnit.Pixel, iappot);
+					g.DrawImage(stringBitmap, overRect, 0,0, stringBitmap.Width, stringBitmap.Height, GraphicsUnit.Pixel, ia);
 
 					stringGraphics.Dispose();
 					stringBitmap.Dispose();

@@ -107,18 +107,18 @@ namespace PelvoRa.Clubs.Board
 				ViewState["pid"] = pid;
 
 				
-				PelvoRa.Components.BoardClubDB kbs = new PelvoRa.Components.BoardClubDB();
-				SqlDataReader gnds =  kbs.GetContent(_blInfo.BBSTable, pid);
-				gnds.Read();
+				PelvoRa.Components.BoardClubDB boardDB = new PelvoRa.Components.BoardClubDB();
+				SqlDataReader reader =  boardDB.GetContent(_blInfo.BBSTable, pid);
+				reader.Read();
 
-				txtContent.Text = gnds.GetString(3);
-				txtSubject.Text = gnds.GetString(1);
-				rdobtnFormat.SelectedIndex = ((int)gnds.GetByte(6));
+				txtContent.Text = reader.GetString(3);
+				txtSubject.Text = reader.GetString(1);
+				rdobtnFormat.SelectedIndex = ((int)reader.GetByte(6));
 
 				// 아바타 관련 속성
-				chkboxUseAvatar.Checked = gnds.GetBoolean(10);
-				rdobtnlstAvatarExp.SelectedIndex = ((int)gnds.GetByte(11));
-				gnds.Close();
+				chkboxUseAvatar.Checked = reader.GetBoolean(10);
+				rdobtnlstAvatarExp.SelectedIndex = ((int)reader.GetByte(11));
+				reader.Close();
 				
 				Form.Enctype = "multipart/form-data";
 			}

@@ -25,9 +25,9 @@ namespace PelvoRa.NewStudy.DownloadBoard
 		private System.Collections.ICollection CtrateDataSource()
 		{
 			//인식시킬 DataTable
-			DataTable dtlble = new DataTable();
-			dtlble.Columns.Add(new DataColumn("Subject",typeof(System.String)));
-			dtlble.Columns.Add(new DataColumn("Writer",typeof(System.String)));
+			DataTable dt = new DataTable();
+			dt.Columns.Add(new DataColumn("Subject",typeof(System.String)));
+			dt.Columns.Add(new DataColumn("Writer",typeof(System.String)));
 			//Subjet 최신 게시물 7개를 조회하여 이 DataTable에 담는다 <= 성능위해 DataReader 사용
 			DataRow drw;
 			PelvoRa.Components.DownloadDB DownloadDB = new PelvoRa.Components.DownloadDB();
@@ -35,15 +35,15 @@ namespace PelvoRa.NewStudy.DownloadBoard
 			{
 				while (sdr.Read())
 				{
-					drw = dtlble.NewRow();
+					drw = dt.NewRow();
 					drw[0] = sdr["dnSubject"].ToString();
 					drw[1] = sdr["dnWriterName"].ToString();
-					dtlble.Rows.Add(drw);
+					dt.Rows.Add(drw);
 				}
 			}
 			//연시 리스트 팝퓰레이트 시키는 곳으로 리턴해준다.
-			DataView dtvProducts = new DataView(dtlble);
-			return dtvProducts;
+			DataView dv = new DataView(dt);
+			return dv;
 		}
 
 		#region 웹 폼 디자이너에서 생성한 코드

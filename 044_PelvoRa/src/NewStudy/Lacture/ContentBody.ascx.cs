@@ -25,8 +25,8 @@ namespace PelvoRa.NewStudy.Lacture
 			int tableId = CommonMethods.RequestInt(Request.Params["TableId"],-1);
 			_blInfo = (BoardLactureInfo)GetObjectFromCache("BoardLactureTableInfo"+tableId );
 			if(_blInfo==null){
-				BoardLactureDB bubDB = new BoardLactureDB();
-				_blInfo = bubDB.GetBoardInfo(tableId);
+				BoardLactureDB boardDB = new BoardLactureDB();
+				_blInfo = boardDB.GetBoardInfo(tableId);
 				SetObjectToCache("BoardLactureTableInfo"+tableId,_blInfo,30);
 			}
 			pnlHeader.Style["text-align"]="center";

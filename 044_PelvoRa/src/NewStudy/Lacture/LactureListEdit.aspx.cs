@@ -43,24 +43,24 @@ namespace PelvoRa.NewStudy.Lacture
 				if (moduleSettings["TableID"] != null){
 					tableID = Convert.ToInt32(moduleSettings["TableID"]);
 					BoardLactureDB boardDB = new BoardLactureDB();
-					BoardLactureInfo bubInfo = boardDB.GetBoardInfo(tableID);
-					txtDBTable.Text = bubInfo.BBSTable;
-					txtSubject.Text = bubInfo.BBSSubject;
-					txtHtml.Text = bubInfo.BBSHtml;
-					txtImagePath.Text = bubInfo.BBSImage;
-					rdobtnlstSubjectDiepMethod.SelectedIndex = (int)bubInfo.BBSDisplayType;
-					rdobtnlstType.SelectedIndex = (int)bubInfo.BBSType;
-					txtListPage.Text = bubInfo.BBSPageNameList;
-					txtContetPage.Text = bubInfo.BBSPageNameContent;
-					txtWritePage.Text=bubInfo.BBSPageNameWrite;
-					txtEditPage.Text = bubInfo.BBSPageNameEdit;
-					txtReplyPage.Text = bubInfo.BBSPageNameReply;
+					BoardLactureInfo boardInfo = boardDB.GetBoardInfo(tableID);
+					txtDBTable.Text = boardInfo.BBSTable;
+					txtSubject.Text = boardInfo.BBSSubject;
+					txtHtml.Text = boardInfo.BBSHtml;
+					txtImagePath.Text = boardInfo.BBSImage;
+					rdobtnlstSubjectDiepMethod.SelectedIndex = (int)boardInfo.BBSDisplayType;
+					rdobtnlstType.SelectedIndex = (int)boardInfo.BBSType;
+					txtListPage.Text = boardInfo.BBSPageNameList;
+					txtContetPage.Text = boardInfo.BBSPageNameContent;
+					txtWritePage.Text=boardInfo.BBSPageNameWrite;
+					txtEditPage.Text = boardInfo.BBSPageNameEdit;
+					txtReplyPage.Text = boardInfo.BBSPageNameReply;
 
 					PortalSettings portalSettings = (PortalSettings) Context.Items["PortalSettings"];
 					AdminDB adminDB = new AdminDB();
 					SqlDataReader sqlDataReaderRoles =adminDB.GetPortalRoles(portalSettings.PortalId);
 					this.chkboxlstRoles.Items.Clear();
-					string dbVal = bubInfo.BBSRoles;
+					string dbVal = boardInfo.BBSRoles;
 					string[] arrCheckBoxVal= dbVal.Split(new Char[]{';'});
 					while(sqlDataReaderRoles.Read()){
 						ListItem ck = new ListItem();
