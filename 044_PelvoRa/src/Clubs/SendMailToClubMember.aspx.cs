@@ -126,13 +126,13 @@ namespace PelvoRa.Clubs
                     }
                 }
 
-                string strVanFileDir = "/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/";
-                string strVanVirFileDir = MapPath(strVanFileDir);
+                string strVirFileDir = "/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/";
+                string strRealFileDir = MapPath(strVirFileDir);
 
-                if(!System.IO.Directory.Exists(strVanVirFileDir))
-                    System.IO.Directory.CreateDirectory(strVanVirFileDir);
+                if(!System.IO.Directory.Exists(strRealFileDir))
+                    System.IO.Directory.CreateDirectory(strRealFileDir);
 
-                string[] strFiles = System.IO.Directory.GetFiles(strVanVirFileDir);
+                string[] strFiles = System.IO.Directory.GetFiles(strRealFileDir);
                 foreach(string strFile in strFiles)
                 {
                     if(DateTime.Now.AddDays(-1) > System.IO.File.GetLastWriteTime(strFile))
@@ -155,7 +155,7 @@ namespace PelvoRa.Clubs
 
                 lblUploadedSize.Text = ((fileAttach.PostedFile.ContentLength + iExtraSize)/1024).ToString();
 
-                fileAttach.PostedFile.SaveAs(strVanVirFileDir + strFileName);
+                fileAttach.PostedFile.SaveAs(strRealFileDir + strFileName);
                 lstboxAttached.Items.Add(new ListItem(strFileName, fileAttach.PostedFile.ContentLength.ToString()));
             }
         }
@@ -167,9 +167,9 @@ namespace PelvoRa.Clubs
                 string strUserId = Page.User.Identity.Name;
                 string strUserDir = Request.Cookies["usersInfo"]["UserDir"].ToString();
 
-                string strVanVirFileDir = MapPath("/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/");
+                string strRealFileDir = MapPath("/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/");
 
-                System.IO.File.Delete(strVanVirFileDir + lstboxAttached.SelectedItem.Text);
+                System.IO.File.Delete(strRealFileDir + lstboxAttached.SelectedItem.Text);
 
                 lstboxAttached.Items.RemoveAt(lstboxAttached.SelectedIndex);
             }
@@ -228,14 +228,14 @@ namespace PelvoRa.Clubs
                 mailMessage.BodyFormat = System.Web.Mail.MailFormat.Html;
 
 
-                string strVanFileDir = "/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/";
-                string strVanVirFileDir = MapPath(strVanFileDir);
+                string strVirFileDir = "/User/UserDir/" + strUserDir + "/" + strUserId + "/temp_file/";
+                string strRealFileDir = MapPath(strVirFileDir);
                 string strSentAttachFiles = string.Empty;
 
                 for(int i = 1; i < lstboxAttached.Items.Count ; i ++)
                 {
                     string strFileName = lstboxAttached.Items[i].Text;
-                    mailMessage.Attachments.Add(new System.Web.Mail.MailAttachment(strVanVirFileDir + strFileName));
+                    mailMessage.Attachments.Add(new System.Web.Mail.MailAttachment(strRealFileDir + strFileName));
 
                     if(strSentAttachFiles == string.Empty)
                         strSentAttachFiles = strSentAttachFiles + strFileName + "," + lstboxAttached.Items[i].Value ;
@@ -243,8 +243,8 @@ namespace PelvoRa.Clubs
                         strSentAttachFiles = strSentAttachFiles + ";" + strFileName + "," + lstboxAttached.Items[i].Value ;
                 }
 
-                string strStmpServer = ConfigurationSettings.AppSettings["SmtpServer"];
-                System.Web.Mail.SmtpMail.SmtpServer = strStmpServer;
+                string strSmtpServer = ConfigurationSettings.AppSettings["SmtpServer"];
+                System.Web.Mail.SmtpMail.SmtpServer = strSmtpServer;
 
                 System.Web.Mail.SmtpMail.Send(mailMessage);
             }

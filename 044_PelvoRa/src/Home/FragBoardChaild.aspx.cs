@@ -36,7 +36,7 @@ namespace PelvoRa.Home
 				else
 				{
 					string url = "/NewStudy/Lacture/GetLactureHTMLContent.aspx?ID=" + id + "&Table=" + HttpUtility.UrlEncode(tableName) + "&bypass=true";
-					LiteralControl lcontrol = new LiteralControl("<iframe src=\"" + url + "\" frameborder=0 scrolling=outo width=100% height=100% topmargin=0 leftmargin=10 marginheight=0 marginwidth=0 name=\"Content\" allowtransparency=\"true\"></iframe>");
+					LiteralControl lcontrol = new LiteralControl("<iframe src=\"" + url + "\" frameborder=0 scrolling=auto width=100% height=100% topmargin=0 leftmargin=10 marginheight=0 marginwidth=0 name=\"Content\" allowtransparency=\"true\"></iframe>");
 					tdContent.Controls.Clear();
 					tdContent.Controls.Add(lcontrol);
 				}

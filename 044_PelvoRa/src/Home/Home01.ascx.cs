@@ -55,7 +55,7 @@ namespace PelvoRa.Home
 			}
 		}
 
-		private void Page_PreRander(object sender, EventArgs e)
+		private void Page_PreRender(object sender, EventArgs e)
 		{
 			PortalSettings pSettings = (PortalSettings)HttpContext.Current.Items["PortalSettings"];
 			TabStripDetails tsd = (TabStripDetails)pSettings.DesktopTabs[ pSettings.DesktopTabs.Count - 1 ];
@@ -86,7 +86,7 @@ namespace PelvoRa.Home
 		private void InitializeComponent()
 		{    
 			this.Load += new System.EventHandler(this.Page_Load);
-			this.PreRender += new System.EventHandler(this.Page_PreRander);
+			this.PreRender += new System.EventHandler(this.Page_PreRender);
 		}
 		#endregion
 

@@ -212,8 +212,8 @@ namespace PelvoRa.WebMail
 			}
 
 			// 메일을 보내기 전에 먼지 설정을 가져온 후 설정한다.
-			string stmpServer = ConfigurationSettings.AppSettings["SmtpServer"];
-			SmtpMail.SmtpServer = stmpServer;
+			string smtpServer = ConfigurationSettings.AppSettings["SmtpServer"];
+			SmtpMail.SmtpServer = smtpServer;
             SmtpMail.Send(mail);
 		
 			// 보낸편지함에 저장하는 옵션을 선택한 경우 보낸 편지함에 저장한다.

@@ -70,7 +70,7 @@ namespace PelvoRa.Clubs.Board
 				string url = "/Clubs/Board/GetClubHTMLContent.aspx?PID="+_pid.ToString()+
 					"&Table="+_blInfo.BBSTable+"&bypass=true";
 				LiteralControl ctlLiteral = new LiteralControl(
-					"<iframe src=\""+url+"\" frameborder=0 scrolling=outo width=100% height=500 "+
+					"<iframe src=\""+url+"\" frameborder=0 scrolling=auto width=100% height=500 "+
 					"topmargin=0 leftmargin=10 marginheight=0 marginwidth=0 "+
 					"name=\"Content\" allowtransparency=\"true\"></iframe>");
 				lblContent.Controls.Clear();

@@ -116,7 +116,7 @@ function _BelvoTro_DownloadDeleteConfirm(id)
 		{
 		}
 
-		private void Page_PreLander(object sender, System.EventArgs e)
+		private void Page_PreRender(object sender, System.EventArgs e)
 		{
 			if (this.Page.User.Identity.Name == _WriterID.Trim())
 			{
@@ -158,7 +158,7 @@ function _BelvoTro_DownloadDeleteConfirm(id)
 		{    
 			this.lnkbtnDelete.Command +=new CommandEventHandler(lnkbtnDelete_Command);
 			this.Load += new System.EventHandler(this.Page_Load);
-			this.PreRender +=new EventHandler(Page_PreLander);
+			this.PreRender +=new EventHandler(Page_PreRender);
 		}
 		#endregion
 

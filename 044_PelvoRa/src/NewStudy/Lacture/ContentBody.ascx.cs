@@ -47,14 +47,14 @@ namespace PelvoRa.NewStudy.Lacture
 				
 			// initial data
 			if(!IsPostBack){
-				ArrayList arr_QueryStingKey = new ArrayList();
+				ArrayList arr_QueryStringKey = new ArrayList();
 				foreach(string key in Request.QueryString.AllKeys)
 					if(key!=null && key.StartsWith("group"))
-						arr_QueryStingKey.Add(key);
+						arr_QueryStringKey.Add(key);
 
 				
 				_parsedParams = new ArrayList();
-				foreach(string value in arr_QueryStingKey){						
+				foreach(string value in arr_QueryStringKey){						
 					string line = Request.QueryString[value];
 					string[] lines = line.Split(new char[]{':'});
 					if(lines.Length != 2) throw new Exception(value+"의 형식이 올바르지 않습니다.");

@@ -60,7 +60,7 @@ namespace PelvoRa.NewStudy.Lacture
 			{
 				string sourceUrl = "/NewStudy/Lacture/GetLactureHTMLContent.aspx?ID=" + _id.ToString() + "&Table=" + _blInfo.BBSTable + "&bypass=true";
 
-				LiteralControl myFrame = new LiteralControl("<iframe src=\"" + sourceUrl + "\" frameborder=0 scrolling=outo width=100% height=500 topmargin=0 leftmargin=10 marginheight=0 marginwidth=0 name=\"Content\" allowtransparency=\"true\"></iframe>");
+				LiteralControl myFrame = new LiteralControl("<iframe src=\"" + sourceUrl + "\" frameborder=0 scrolling=auto width=100% height=500 topmargin=0 leftmargin=10 marginheight=0 marginwidth=0 name=\"Content\" allowtransparency=\"true\"></iframe>");
 				
 				lblContent.Controls.Clear();
 				lblContent.Controls.Add(myFrame);
