@@ -20,15 +20,10 @@ namespace Chapter20.Ex06
 
 		private void BindData ()
 		{
-			SqlDataReader dataReader = GetData();
-			try
+			using (SqlDataReader dataReader = GetData())
 			{
 				DataGrid1.DataSource = dataReader;
 				DataGrid1.DataBind();
-			}
-			finally
-			{
-				dataReader.Close();
 			}
 		}
 

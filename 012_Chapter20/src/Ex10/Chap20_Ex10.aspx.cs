@@ -24,15 +24,10 @@ namespace Chapter20.Ex10
         {
                 if (!IsPostBack)
                 {
-                        SqlDataReader dataReader = GetData();
-                        try
+                        using (SqlDataReader dataReader = GetData())
                         {
                                 DataGrid1.DataSource = dataReader;
                                 DataGrid1.DataBind();
-                        }
-                        finally
-                        {
-                                dataReader.Close();
                         }
                 }
         }
@@ -135,15 +130,10 @@ namespace Chapter20.Ex10
 
         private void Button2_Click(object sender, System.EventArgs e)
         {
-                SqlDataReader dataReader = GetData();
-                try
+                using (SqlDataReader dataReader = GetData())
                 {
                         DataGrid1.DataSource = dataReader;
                         DataGrid1.DataBind();
-                }
-                finally
-                {
-                        dataReader.Close();
                 }
         }
 	}
