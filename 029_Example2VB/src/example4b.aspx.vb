@@ -65,10 +65,10 @@ Public Class AuthorsRowPage
         session("ds") = ds
         session("da") = da
 
-        Me.dgAuthors.DataBind()
-
         'Immediately mark the newly added row as being edited
-        Me.dgAuthors.EditItemIndex = dgAuthors.Items.Count - 1
+        Me.dgAuthors.EditItemIndex = ds.Tables("Authors").DefaultView.Count - 1
+
+        Me.dgAuthors.DataBind()
 
         ' The row just added is the table's last row.
         dr = ds.Tables("Authors").Rows(ds.Tables("Authors").Rows.Count - 1)
@@ -81,11 +81,11 @@ Public Class AuthorsRowPage
         ' This takes the last row as the new one. With an empty table the index is -1 and Rows
         ' throws.
         dr = ds.Tables("Authors").Rows(ds.Tables("Authors").Rows.Count - 1)
-        ' This inserts only this row into the database. Afterwards the row counts as Unchanged, so
-        ' the Delete below marks it Deleted instead of removing it.
-        da.Update(New DataRow() {dr})
-        ' The database row stays until btnConfirm's Update sends this pending deletion.
-        ds.Tables("Authors").Rows(ds.Tables("Authors").Rows.Count - 1).Delete()
+        ' Only a row that is still Added is dropped; Delete removes it from the table and the
+        ' database is not touched.
+        If dr.RowState = DataRowState.Added Then
+            dr.Delete()
+        End If
 
 
         session("ds") = ds
@@ -102,7 +102,7 @@ Public Class AuthorsRowPage
 
         Me.dgAuthors.EditItemIndex = -1
 
-        ' This sends all pending rows, including a deletion left by btnUndo.
+        ' This sends all pending rows.
         da.Update(ds, "Authors")
         Me.dgAuthors.DataBind()
     End Sub

@@ -120,16 +120,19 @@ Public Class Example2VBTests
     End Sub
 
     <Fact>
-    Public Sub Example4b_UndoStoresTheRowAndConfirmDeletesIt()
+    Public Sub Example4b_AddRowInEditMode_UndoStoresNothing_ConfirmStoresIt()
         Const Dump As String = "DUMP VALUE, ENOUGH FILLER"
         Using cn As SqlConnection = Northwind()
             Try
                 Dim b As New Browser("example4b.aspx")
-                Assert.Equal(1, Rows(b.Click("btnAddRow"), "<td>" & Dump & "</td><td>DUMP FNAME, ENOUGH FILLER</td>"))
+                Assert.Equal(1, Rows(b.Click("btnAddRow"), "<input [^>]*value=""" & Dump & """"))
                 Assert.Equal(0, Rows(b.Click("btnUndo"), Dump))
-                Assert.Equal(1, Stored(cn, Dump))
-                Assert.Equal(1, Rows(b.Click("btnConfirm"), "<td>3</td><td>Novak</td>"))
                 Assert.Equal(0, Stored(cn, Dump))
+                ' Undo with no row added, then Confirm, keeps the authors stored.
+                Dim authors As Object = Execute(cn, "SELECT COUNT(*) FROM Authors")
+                b.Click("btnUndo")
+                Assert.Equal(1, Rows(b.Click("btnConfirm"), "<td>3</td><td>Novak</td>"))
+                Assert.Equal(authors, Execute(cn, "SELECT COUNT(*) FROM Authors"))
 
                 b.Click("btnAddRow")
                 Assert.Equal(1, Rows(b.Click("btnConfirm"), Dump))
