@@ -31,17 +31,20 @@ Public Class NorthwindDataFormCopy
 
         ' Open the connection
         connection.Open()
+        Try
+            ' Execute the command
+            Dim reader As SqlDataReader = cmd.ExecuteReader()
 
-        ' Execute the command
-        Dim reader As SqlDataReader = cmd.ExecuteReader()
+            ' Iterate results
+            Do While reader.Read() = True
+                ' Items are appended and never cleared, so a second call lists every country again.
+                cboCountries.Items.Add(reader.GetString(0))
+            Loop
 
-        ' Iterate results
-        Do While reader.Read() = True
-            ' Items are appended and never cleared, so a second call lists every country again.
-            cboCountries.Items.Add(reader.GetString(0))
-        Loop
-
-        connection.Close()
+        Finally
+            ' Closing the connection also releases the reader
+            connection.Close()
+        End Try
     End Sub
 
     ' Fill dataset with countries from the SQL database
