@@ -34,7 +34,11 @@ Public Class Form1
 
 		dbConn.Open()
 
-		Da.Fill(m_userTable)
+		Try
+			Da.Fill(m_userTable)
+		Finally
+			dbConn.Close()
+		End Try
 		Dim pk(1) As DataColumn
 		' Lookup ignores case; setting the key throws if a contact name repeats or is null.
 		pk(0) = m_userTable.Columns("contactName")
