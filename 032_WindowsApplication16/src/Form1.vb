@@ -35,13 +35,16 @@ Public Class Form1
         Dim cmd As New SqlCommand(SQL_COUNTRIES, cnNwind)
 
         cnNwind.Open()
-        drNwind = cmd.ExecuteReader
-        While drNwind.Read
-            ' Items are appended, so each run adds all the countries again. GetString needs a
-            ' non-NULL value.
-            cboCountries.Items.Add(drNwind.GetString(0))
-        End While
-        cnNwind.Close()
+        Try
+            drNwind = cmd.ExecuteReader
+            While drNwind.Read
+                ' Items are appended, so each run adds all the countries again. GetString needs a
+                ' non-NULL value.
+                cboCountries.Items.Add(drNwind.GetString(0))
+            End While
+        Finally
+            cnNwind.Close()
+        End Try
 
     End Sub
 
