@@ -126,9 +126,11 @@ namespace Enterprise.Tests
                 Assert.DoesNotContain(changed, ChildrenOfParent2(url));
 
                 // Inserted after the deleted row, the new row gets an id past the grid's highest; it is deleted by that id.
+                // A "<" in the value is shown as text.
                 page = Web.PostBack(browser, url, page,
-                    new Dictionary<string, string> { { "txtNewValue", text }, { "btnInsert", "추가" } });
-                page = Click(browser, url, page, @"DataGrid2\$ctl\d+\$ctl01(?=&#39;,&#39;&#39;\)"">삭제</a></td><td>\d+</td><td>2</td><td>" + text + "<)");
+                    new Dictionary<string, string> { { "txtNewValue", text + " 1 < 2" }, { "btnInsert", "추가" } });
+                Assert.Contains("<td>2</td><td>" + text + " 1 &lt; 2</td>", Grid(page, "DataGrid2"));
+                page = Click(browser, url, page, @"DataGrid2\$ctl\d+\$ctl01(?=&#39;,&#39;&#39;\)"">삭제</a></td><td>\d+</td><td>2</td><td>" + text + " 1 &lt; 2<)");
                 Assert.DoesNotContain(text, ChildrenOfParent2(url));
             }
         }

@@ -38,6 +38,7 @@ namespace Chapter18.Ex08
 			this.DataGrid2.EditCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DataGrid2_EditCommand);
 			this.DataGrid2.UpdateCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DataGrid2_UpdateCommand);
 			this.DataGrid2.DeleteCommand += new System.Web.UI.WebControls.DataGridCommandEventHandler(this.DataGrid2_DeleteCommand);
+			this.DataGrid2.ItemDataBound += new System.Web.UI.WebControls.DataGridItemEventHandler(this.DataGrid_ItemDataBound);
 			this.btnInsert.Click += new System.EventHandler(this.btnInsert_Click);
 			this.Load += new System.EventHandler(this.Page_Load);
 		}
@@ -116,6 +117,20 @@ namespace Chapter18.Ex08
 			// The data set is not kept between requests, so every handler reloads both tables.
 			ParentChildDS ds = GetDsParentChild();
 			BindChild(ds);
+		}
+
+		private void DataGrid_ItemDataBound(object sender, System.Web.UI.WebControls.DataGridItemEventArgs e)
+		{
+			ListItemType type = e.Item.ItemType;
+			if (type != ListItemType.Item && type != ListItemType.AlternatingItem
+				&& type != ListItemType.SelectedItem && type != ListItemType.EditItem)
+				return;
+
+			foreach (TableCell cell in e.Item.Cells)
+			{
+				if (cell.Controls.Count == 0 && cell.Text != "&nbsp;")
+					cell.Text = HttpUtility.HtmlEncode(cell.Text);
+			}
 		}
 
 		private void DataGrid2_DeleteCommand(object source, System.Web.UI.WebControls.DataGridCommandEventArgs e)
